@@ -1,0 +1,420 @@
+''' <summary>
+''' Keeps the output toolbar combos in step with stored choices: code 350 is the layer (combo 45),
+''' 351 the method (43), 352 the group (47), 353/354 the two points (49/51) and 355/356 the two
+''' periods (53/55). Stored choices are 1-based while SelectedIndex is 0-based. The Initialize
+''' routines therefore set N - 1, and Validate_Output_Options stores the index plus 1.
+''' </summary>
+Public Class clsOutput_Options
+    '
+    Friend Sub Initialize_Output_Options()
+        ' Fills the method, group and layer, period and point combos with Initializing_Output
+        ' raised, and lowers it once the last fill returns.
+        cAdmin.AppLog.Add("...Initialize_Output_Options()")
+        '
+        Initializing_Output = True
+        '
+        Call Initialize_Output_Method()
+        Call Initialize_Output_Groups()
+        Call Initialize_Output_Periods()
+        Call Initialize_Output_Coordinates()
+        '
+        Initializing_Output = False
+        '
+    End Sub
+    '
+    Private Sub Initialize_Output_Method()
+        '
+        Dim Marker As Boolean = Save_Marker
+        '
+        Dim i As Integer, N As Integer, j As Integer
+        '
+        cToolbar.myComboBox(43).Items.Clear()
+        '
+        For i = 1 To 3
+            ' Save_Marker is captured on entry and restored on exit, so list changes and stored
+            ' writes here leave it unchanged. Only non-empty Method_List names are added, so the
+            ' combo may hold fewer than three items.
+            If Method_List(i) <> "" Then      'Add Only Valid Names
+                cToolbar.myComboBox(43).Items.Add(Method_List(i))
+            End If
+        Next
+        '
+        N = cVariables.Get_Base_Variable(351, 0, 0, 1)      'Get Available Method Selection
+        '
+        Select Case Method_Analysis
+
+            ' For methods 1 to 3 the stored method is forced to Method_Analysis itself, and the
+            ' combo shows its first item.
+            Case 1, 2, 3
+                N = Method_Analysis : j = 0     'End Point
+                'Forcing Output For a Specific Method
+                'which Makes sence only for Effective Stress.
+
+            Case 12 'Coarse Analysis
+                '
+                If N < 1 Then N = 1
+                ' Method 12 offers two choices, so a stored 3 becomes 2 and the combo shows index
+                ' 1.
+                If N > 2 Then N = 2
+                '
+                j = N - 1
+
+            ' Any other method clamps the stored value to 1..3. In every case j must be below the
+            ' number of names added, or setting SelectedIndex throws ArgumentOutOfRangeException.
+            Case Else 'Others
+                '
+                If N < 1 Then N = 1
+                If N > 3 Then N = 3
+                '
+                j = N - 1       'Method Dependent
+                '
+        End Select
+        '
+        cVariables.Set_Base_Variable(N, 351, 0, 0, 1)     'Set Valid Selection Based on AnalyID
+        '
+        cToolbar.myComboBox(43).SelectedIndex = j   'Set Value To Selector
+        '
+        Save_Marker = Marker
+        '
+    End Sub
+    '
+    Private Sub Initialize_Output_Groups()
+        '
+        Dim Marker As Boolean = Save_Marker
+        '
+        Dim i As Integer, N As Integer
+        '
+        N = cVariables.Get_Base_Variable(350, 0, 0, 1)      'Get Requested Output Layer N
+        '
+        If N < 1 Or N > GroupInfo(0).nLayer Then
+            ' An out-of-range stored layer is reset to 1 and saved. SelectedIndex N - 1 is then
+            ' valid whenever at least one layer exists.
+            N = 1                                   'First Layer is Always A Soil
+            cVariables.Set_Base_Variable(N, 350, 0, 0, 1)
+        End If
+        '
+        cToolbar.myComboBox(45).Items.Clear()
+        '
+        For i = 1 To GroupInfo(0).nLayer
+            '                                               '
+            cToolbar.myComboBox(45).Items.Add(GroupInfo(i).Text)
+            '
+        Next
+        '
+        cToolbar.myComboBox(45).SelectedIndex = N - 1
+        '
+        N = cVariables.Get_Base_Variable(352, 0, 0, 1)      'Goet Requested Output Group N
+        '
+        If N < 1 Or N > GroupInfo(0).Count Then
+            ' The group list reads entries 1..GroupInfo(0).Count of the same array whose entries
+            ' 1..nLayer fill the layer list, and it is clamped the same way.
+            N = 1
+            cVariables.Set_Base_Variable(N, 352, 0, 0, 1)
+        End If
+        '
+        cToolbar.myComboBox(47).Items.Clear()
+        '
+        For i = 1 To GroupInfo(0).Count
+            '                                               '
+            cToolbar.myComboBox(47).Items.Add(GroupInfo(i).Text)
+            '
+        Next
+        '
+        cToolbar.myComboBox(47).SelectedIndex = N - 1
+        '
+        Save_Marker = Marker
+        '
+    End Sub
+    '
+    Private Sub Initialize_Output_Periods()
+        '
+        Dim Marker As Boolean = Save_Marker
+        '
+        Dim i As Integer, N1 As Integer, N2 As Integer
+        '
+        Dim strPeriod(Coord_T1(0)) As String, tStr As String
+        ' strPeriod is sized by the count in Coord_T1(0) and filled from 1, so its labels line up
+        ' with the 1-based stored periods.
+        Dim Time As Double
+        '
+        For i = 1 To Coord_T1(0)
+            '
+            Select Case Coord_T1(i)
+                '
+                Case 0 : tStr = "Initial"
+                    '
+                Case 3650001 : tStr = "Final"
+                    '
+                Case Else
+                    ' Times other than the two values with fixed labels are formatted by
+                    ' xConvert_Double and given a unit.
+                    Time = Coord_T1(i)
+                    tStr = cVariables.xConvert_Double(CStr(Time), 19, 2)
+                    ' The unit depends on the formatted text: a value that formats to 1 or less
+                    ' reads "month", and anything larger reads "months".
+                    If CDbl(tStr) > 1 Then
+                        tStr = tStr & " months"
+                    Else
+                        tStr = tStr & " month"
+                    End If
+            End Select
+            '
+            strPeriod(i) = tStr         'Create a String Array of Periods
+            '
+        Next
+        'First, Initialize Start Period Combo
+        N1 = cVariables.Get_Base_Variable(355, 0, 0, 1)      'Get Requested Start Period N1
+        If N1 < 1 Or N1 > Coord_T1(0) Then
+            N1 = 1
+            cVariables.Set_Base_Variable(N1, 355, 0, 0, 1)   'Save
+        End If
+        '
+        cToolbar.myComboBox(53).Items.Clear()  'Set Period List
+        ' Both period combos get the same list, and each keeps its own stored choice with the same
+        ' fallback to 1.
+        For i = 1 To Coord_T1(0)                    '
+            cToolbar.myComboBox(53).Items.Add(strPeriod(i))
+        Next
+        '
+        cToolbar.myComboBox(53).SelectedIndex = N1 - 1   'Display Value
+        '
+        'Then, Initialize Second Period Combo
+        N2 = cVariables.Get_Base_Variable(356, 0, 0, 1)      'Get Requested Second Period N2
+        ' The second period is checked independently, so both combos may name the same period.
+        If N2 < 1 Or N2 > Coord_T1(0) Then
+            N2 = 1
+            cVariables.Set_Base_Variable(N2, 356, 0, 0, 1)   'Save
+        End If
+        '
+        cToolbar.myComboBox(55).Items.Clear()  'Set Period List
+        For i = 1 To Coord_T1(0)                    '
+            cToolbar.myComboBox(55).Items.Add(strPeriod(i))
+        Next
+        '
+        cToolbar.myComboBox(55).SelectedIndex = N2 - 1   'Display Value
+        '
+        Save_Marker = Marker
+        '
+    End Sub
+    '
+    Friend Sub Initialize_Output_Coordinates()
+        '
+        Dim Marker As Boolean = Save_Marker
+        '
+        Dim i As Integer, N1 As Integer, N2 As Integer
+        '
+        Dim strXY(Coord_X(0)) As String
+        Dim tX As String, tY As String
+        '
+        For i = 1 To Coord_X(0)
+            '
+            tX = CStr(Coord_X(i))
+            ' Coord_X(0) holds the point count, and Coord_Y and Coord_L are read at the same
+            ' positions, so they need at least that many entries.
+            tY = CStr(Coord_Y(i))
+            '
+            tX = cVariables.xConvert_Double(tX, 950, 2)   'Format950(X) is with 2 digits check the variables
+            tY = cVariables.xConvert_Double(tY, 950, 2)   'Format950(Y) is with 2 digits
+            '
+            If Len(Coord_L(i)) > 0 Then
+                ' A non-empty label goes before the coordinates, as in "A (x, y)"; an unlabelled
+                ' point shows only "(x, y)".
+                strXY(i) = Coord_L(i) & " (" & tX & ", " & tY & ")" 'Add Label
+            Else
+                strXY(i) = "(" & tX & ", " & tY & ")"
+            End If
+            '
+        Next
+        'Set Combo-Boxies First Coordinate Output
+        N1 = cVariables.Get_Base_Variable(353, 0, 0, 1) 'Get Requested
+        If N1 < 1 Or N1 > Coord_X(0) Then
+            N1 = 1
+            cVariables.Set_Base_Variable(N1, 353, 0, 0, 1)
+        End If
+        '
+        cToolbar.myComboBox(49).Items.Clear()
+        ' Both point combos share one list; an out-of-range stored point becomes 1 and is saved.
+        For i = 1 To Coord_X(0)
+            '                                               '
+            cToolbar.myComboBox(49).Items.Add(strXY(i))
+            '
+        Next
+        '
+        cToolbar.myComboBox(49).SelectedIndex = N1 - 1
+        '
+        'Set Combo_Boxies Second Coordinate Output
+        N2 = cVariables.Get_Base_Variable(354, 0, 0, 1) 'Get Requested
+        If N2 < 1 Or N2 > Coord_X(0) Then
+            N2 = 1
+            cVariables.Set_Base_Variable(N2, 354, 0, 0, 1)
+        End If
+        '
+        cToolbar.myComboBox(51).Items.Clear()
+        For i = 1 To Coord_X(0)
+            '
+            cToolbar.myComboBox(51).Items.Add(strXY(i))
+            '
+        Next
+        '
+        cToolbar.myComboBox(51).SelectedIndex = N2 - 1
+        '
+        Save_Marker = Marker
+        '
+    End Sub
+    '
+    Friend Function Validate_Output_Options(ByVal Name As String, ByVal Selected As Integer) As Boolean
+        '
+        Validate_Output_Options = False
+        '
+        If Analysis_Marker < 1 Then Exit Function
+        '
+        Dim A1 As Integer, A2 As Integer, A3 As Integer, A4 As Integer, A5 As Integer
+        ' Returns False and stores nothing until Analysis_Marker is at least 1. Otherwise it
+        ' stores the named combo's choice and returns True only when the stored value changed. An
+        ' unknown Name also returns False.
+        Dim A6 As Integer, A7 As Integer
+        '
+        Selected = Selected + 1
+        '
+        Select Case Name
+            '
+            Case "Method"
+                'Under Coarse Stress Method Output List
+                '                           we have 3 methods
+                'Output Lists Method Definition
+                'Depending on Analiz Method Convert Index List to Selection List (1,2)
+                Select Case Method_Analysis
+                    ' While Method_Analysis is 1, 2 or 3, the pick is ignored and Method_Analysis
+                    ' is stored, matching Initialize_Output_Method.
+                    Case 1, 2, 3 : Selected = Method_Analysis
+                End Select
+                '
+                A1 = cVariables.Get_Base_Variable(351, 0, 0, 1)      'Used to control combo list selection
+                ' Example: with method 12, picking the second item gives Selected 2. If code 351
+                ' holds 1, it becomes 2 and True is returned.
+                If A1 <> Selected Then                      'If box selection was changed
+                    A1 = Selected
+                    cVariables.Set_Base_Variable(A1, 351, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+            Case "Layer"
+                ' Selected is not range-checked. A combo with no selection (index -1) stores 0,
+                ' which the next Initialize run resets to 1.
+                A2 = cVariables.Get_Base_Variable(350, 0, 0, 1)
+                If A2 <> Selected Then
+                    A2 = Selected
+                    cVariables.Set_Base_Variable(A2, 350, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+            Case "Group"
+                A3 = cVariables.Get_Base_Variable(352, 0, 0, 1)
+                If A3 <> Selected Then
+                    A3 = Selected
+                    cVariables.Set_Base_Variable(A3, 352, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+            Case "XY1"
+                A4 = cVariables.Get_Base_Variable(353, 0, 0, 1)
+                If A4 <> Selected Then
+                    A4 = Selected
+                    cVariables.Set_Base_Variable(A4, 353, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+            Case "XY2"
+                A5 = cVariables.Get_Base_Variable(354, 0, 0, 1)
+                If A5 <> Selected Then
+                    A5 = Selected
+                    cVariables.Set_Base_Variable(A5, 354, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+            Case "Period1"
+                A6 = cVariables.Get_Base_Variable(355, 0, 0, 1)
+                If A6 <> Selected Then
+                    A6 = Selected
+                    cVariables.Set_Base_Variable(A6, 355, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+            Case "Period2"
+                A7 = cVariables.Get_Base_Variable(356, 0, 0, 1)
+                If A7 <> Selected Then
+                    A7 = Selected
+                    cVariables.Set_Base_Variable(A7, 356, 0, 0, 1)
+                    Validate_Output_Options = True
+                End If
+                '
+        End Select
+        '
+    End Function
+    '
+    Friend Sub Enable_Output_Options(ByVal frmName As String)
+        '
+        cToolbar.Modify_Toolbar_Combobox(43, False, True)        'Allows forcing Multiple Output
+        '
+        cToolbar.Modify_Toolbar_Combobox(47, False, False)         'Groups
+        ' Every combo starts inactive, and combo 43 alone keeps its second flag True. The cases
+        ' below activate particular combos, and an unknown form name keeps only this baseline.
+        cToolbar.Modify_Toolbar_Combobox(45, False, False)      'Stress Layers
+        cToolbar.Modify_Toolbar_Combobox(49, False, False)                'XY ComboBoxes
+        cToolbar.Modify_Toolbar_Combobox(51, False, False)
+        cToolbar.Modify_Toolbar_Combobox(53, False, False)                'Time ComboBoxes
+        cToolbar.Modify_Toolbar_Combobox(55, False, False)
+        '            N       The combobox user to access ComboBoxes ID
+        '                    These 2 numbers need to be synch with
+        '                    procmenu.frmMain.Initialize_ToolBar Variable
+        '            Flag1   Indicates that this Group is in Fact Active
+        '            Flag2   Indicates that ComboBox is going to be Enabled
+        '                    Certain Buttons/ComboBoxes are Enabled on some forms
+        Select Case frmName
+            '
+            Case "frmStressEff"
+                ' Effective stress uses the method, the first point and both period pickers.
+                cToolbar.Modify_Toolbar_Combobox(43, True, True)
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(53, True, True)
+                cToolbar.Modify_Toolbar_Combobox(55, True, True)
+                '
+            Case "frmStressTotal"
+                ' Total stress is the only form given the group picker.
+                cToolbar.Modify_Toolbar_Combobox(47, True, True)
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                '
+            Case "frmStressComp"
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(53, True, True)
+                cToolbar.Modify_Toolbar_Combobox(55, True, True)
+                '
+            Case "frmSettlTotal"
+                cToolbar.Modify_Toolbar_Combobox(43, True, True)
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                '
+            Case "frmSettlDiff"
+                ' Differential settlement is the only form that activates the second point picker,
+                ' paired with the first.
+                cToolbar.Modify_Toolbar_Combobox(43, True, True)
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(51, True, True)
+                '
+            Case "frmSettlComp"
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                '
+            Case "frmSettlLayer"
+                cToolbar.Modify_Toolbar_Combobox(43, True, True)
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                '
+            Case "frmSettlTime"
+                ' Settlement over time is the only form given the layer picker. The first point
+                ' picker is active on every listed form.
+                cToolbar.Modify_Toolbar_Combobox(43, True, True)
+                cToolbar.Modify_Toolbar_Combobox(45, True, True)
+                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                '
+        End Select
+        '
+    End Sub
+End Class
