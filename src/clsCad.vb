@@ -862,6 +862,164 @@ Partial Public Class clsCad
     End Sub
 
     ' ************************************************************************************
+    ' * Subroutine to draw a line workspace                                              *
+    ' ************************************************************************************
+    Private Sub Draw_Line_Load(ByVal Name As String, ByVal Show_XY As Boolean, ByVal g As Graphics)
+        ' The two end points come from DrwgInfo(1..2), filled by Integrate_Line; a 10 pixel dot
+        ' marks each end, so a short line still shows at the page scale.
+        Dim X(2), Y(2) As Integer
+        Dim i As Integer
+        Dim Radius As Integer = 10
+
+        For i = 1 To 2
+            X(i) = DrwgInfo(i).X : Y(i) = DrwgInfo(i).Y
+            Convert_Coordinate_To_Pixel(X(i), Y(i))
+        Next i
+        g.DrawLine(myPen, X(1), Y(1), X(2), Y(2))
+        For i = 1 To 2
+            Dim rect As New Rectangle(X(i) - Radius, Y(i) - Radius, Radius * 2, Radius * 2)
+            g.FillEllipse(myBrush, rect)
+            g.DrawEllipse(myPen, rect)
+        Next i
+
+        ' Show the name at the middle of the line
+        If Len(Name) > 0 Then
+            Shape_Label.Add(Name)
+            Shape_X.Add((X(1) + X(2)) \ 2)
+            Shape_Y.Add((Y(1) + Y(2)) \ 2)
+        End If
+
+        ' Show the X,Y coordinates of both ends
+        If Show_XY = True Then
+            For i = 1 To 2
+                Coord_Label.Add(Format_XY_Coordinates(DrwgInfo(i).X, DrwgInfo(i).Y))
+                Coord_X.Add(X(i))
+                Coord_Y.Add(Y(i))
+            Next i
+        End If
+    End Sub
+
+    ' ************************************************************************************
+    ' * Subroutine to draw a triangle, rectangle or polygon workspace                    *
+    ' ************************************************************************************
+    Private Sub Draw_Polygon_Load(ByVal n As Integer, ByVal Name As String, ByVal Show_XY As Boolean, ByVal g As Graphics)
+        ' The n corners are read from DrwgInfo(1..n) in perimeter order (Integrate_Rectangle and
+        ' Integrate_Polygon leave them there); the name sits at the centre of the corners.
+        Dim pts(n - 1) As Point
+        Dim X, Y As Integer
+        Dim SumX As Integer = 0
+        Dim SumY As Integer = 0
+        Dim i As Integer
+
+        For i = 1 To n
+            X = DrwgInfo(i).X : Y = DrwgInfo(i).Y
+            Convert_Coordinate_To_Pixel(X, Y)
+            pts(i - 1) = New Point(X, Y)
+            SumX += X : SumY += Y
+        Next i
+        g.FillPolygon(myBrush, pts)
+        g.DrawPolygon(myPen, pts)
+
+        ' Show the name
+        If Len(Name) > 0 Then
+            Shape_Label.Add(Name)
+            Shape_X.Add(SumX \ n)
+            Shape_Y.Add(SumY \ n)
+        End If
+
+        ' Show the X,Y coordinates of every corner
+        If Show_XY = True Then
+            For i = 1 To n
+                Coord_Label.Add(Format_XY_Coordinates(DrwgInfo(i).X, DrwgInfo(i).Y))
+                Coord_X.Add(pts(i - 1).X)
+                Coord_Y.Add(pts(i - 1).Y)
+            Next i
+        End If
+    End Sub
+
+    ' ************************************************************************************
+    ' * Subroutine to draw an embankment workspace                                       *
+    ' ************************************************************************************
+    Private Sub Draw_Embankment_Load(ByVal Name As String, ByVal Show_XY As Boolean, ByVal g As Graphics)
+        ' The toe outline (DrwgInfo X/Y) is filled, the crest outline (Xtop/Ytop) is drawn on top
+        ' of it, and each toe corner is joined to its crest corner to show the slopes. The name
+        ' and coordinates belong to the axis, IntgInfo(0,1..2), as in the mesh pass.
+        Dim n As Integer = DrwgInfo(0).nXY
+        If n < 2 Then Exit Sub
+        Dim Toe(n - 1), Top(n - 1) As Point
+        Dim X, Y As Integer
+        Dim i As Integer
+
+        For i = 1 To n
+            X = DrwgInfo(i).X : Y = DrwgInfo(i).Y
+            Convert_Coordinate_To_Pixel(X, Y)
+            Toe(i - 1) = New Point(X, Y)
+            X = DrwgInfo(i).Xtop : Y = DrwgInfo(i).Ytop
+            Convert_Coordinate_To_Pixel(X, Y)
+            Top(i - 1) = New Point(X, Y)
+        Next i
+        g.FillPolygon(myBrush, Toe)
+        g.DrawPolygon(myPen, Toe)
+        g.DrawPolygon(myPen, Top)
+        For i = 0 To n - 1
+            g.DrawLine(myPen, Toe(i), Top(i))
+        Next i
+
+        ' The axis end points, in pixels
+        Dim AX(2), AY(2) As Integer
+        For i = 1 To 2
+            AX(i) = IntgInfo(0, i).X : AY(i) = IntgInfo(0, i).Y
+            Convert_Coordinate_To_Pixel(AX(i), AY(i))
+        Next i
+
+        ' Show the name at the middle of the axis
+        If Len(Name) > 0 Then
+            Shape_Label.Add(Name)
+            Shape_X.Add((AX(1) + AX(2)) \ 2)
+            Shape_Y.Add((AY(1) + AY(2)) \ 2)
+        End If
+
+        ' Show the X,Y coordinates of the axis ends
+        If Show_XY = True Then
+            For i = 1 To 2
+                Coord_Label.Add(Format_XY_Coordinates(IntgInfo(0, i).X, IntgInfo(0, i).Y))
+                Coord_X.Add(AX(i))
+                Coord_Y.Add(AY(i))
+            Next i
+        End If
+    End Sub
+
+    ' ************************************************************************************
+    ' * Subroutine to draw a load or excavation over the entire site                     *
+    ' ************************************************************************************
+    Private Sub Draw_Entire_Site_Load(ByVal Name As String, ByVal g As Graphics)
+        ' The site is the mesh boundary (variables 901 to 904 of group 401, x1000 as in
+        ' Show_All_Mesh); when that has no area, the whole drawing extents are used.
+        Dim EntryID As Integer = 401
+        Dim X1 As Integer = CInt(Val(cVariables.Get_Base_Variable(901, EntryID, 0, 1)) * 1000)
+        Dim Y1 As Integer = CInt(Val(cVariables.Get_Base_Variable(902, EntryID, 0, 1)) * 1000)
+        Dim X2 As Integer = CInt(Val(cVariables.Get_Base_Variable(903, EntryID, 0, 1)) * 1000)
+        Dim Y2 As Integer = CInt(Val(cVariables.Get_Base_Variable(904, EntryID, 0, 1)) * 1000)
+        If X1 = X2 Or Y1 = Y2 Then
+            X1 = Min_X : Y1 = Min_Y
+            X2 = Max_X : Y2 = Max_Y
+        End If
+        Convert_Coordinate_To_Pixel(X1, Y1)
+        Convert_Coordinate_To_Pixel(X2, Y2)
+
+        Dim rect As New Rectangle(Min(X1, X2), Min(Y1, Y2), Abs(X2 - X1), Abs(Y2 - Y1))
+        g.FillRectangle(myBrush, rect)
+        g.DrawRectangle(myPen, rect)
+
+        ' Show the name near the top-left corner, inside the rectangle
+        If Len(Name) > 0 Then
+            Shape_Label.Add(Name)
+            Shape_X.Add(rect.X + 20)
+            Shape_Y.Add(rect.Y + 20)
+        End If
+    End Sub
+
+    ' ************************************************************************************
     ' * Subroutine to draw a mesh point (Version #4.0.0.57)                              *
     ' ************************************************************************************
     Private Sub Draw_Mesh_Point(ByVal X As Integer, ByVal Y As Integer, ByVal g As Graphics)

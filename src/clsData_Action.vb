@@ -61,7 +61,7 @@ Public Class clsData_Action
             Case "Open_Project"
                 ' If the user declines at the save question, no dialog is shown and the result
                 ' stays OK.
-                Proceed = cInterface.Ask_Save_Data_Question("Open Project")
+                Proceed = xInterface.Ask_Save_Data_Question("Open Project")
                 If Proceed = True Then
                     Title = "Open Project File"
                     FilePath = cFile_Action.Get_Open_File_Name(Title, FilePath, myResult)
@@ -188,7 +188,7 @@ Public Class clsData_Action
 
         ' The save question is skipped when the confirmation was refused, so a Cancel at the first
         ' prompt never leads to a second one.
-        If OKtoContinue Then OKtoContinue = cInterface.Ask_Save_Data_Question("New Project")
+        If OKtoContinue Then OKtoContinue = xInterface.Ask_Save_Data_Question("New Project")
         AppLog.Add("...Proceed: " & OKtoContinue.ToString)
 
         If OKtoContinue Then
@@ -719,7 +719,7 @@ Public Class clsData_Action
             If myResult = MsgBoxResult.No Then Import_Format = False
             If myResult = MsgBoxResult.Cancel Then Import_Format = False
 
-            If Import_Format Then Import_Format = cInterface.Ask_Save_Data_Question("Import")
+            If Import_Format Then Import_Format = xInterface.Ask_Save_Data_Question("Import")
 
             If Import_Format Then
                 Reset_Project_File()

@@ -1126,7 +1126,7 @@ Public Class clsImport
         Dim Rv_ID As Integer = RevVarID(VarID)
         Select Case VariableInfo(Rv_ID).VarType
 
-            Case VariableType.Dbl
+            Case kType_Double
                 Try
                     Dim Dec_ID As Integer = Converted_Value.IndexOf(".")
                     Dim Com_ID As Integer = Converted_Value.IndexOf(",")

@@ -425,6 +425,81 @@ Public Class frmChart
     End Sub
 
     ''' <summary>
+    ''' Creates the series of the chart shown (one per entry of its definition, so the styling loop
+    ''' in Build_Chart always finds them) and fills them from the result table that the matching
+    ''' output window shows. Charts 1 to 6 plot a value (X) against the depth in column 1 (Y),
+    ''' chart 7 plots each layer's value (Y) at X = layer number, and chart 8 plots a value (Y)
+    ''' against the time in column 1 (X). Cells that are empty or not numbers are left out.
+    ''' </summary>
+    Private Sub Set_Series_Data()
+
+        Dim N As Integer = nSeries(ChartID)
+        ReDim Series(N - 1)
+        For S As Integer = 0 To N - 1
+            Series(S) = cChart.ChartGroups(0).ChartData.SeriesList.AddNewSeries()
+        Next
+
+        If Analysis_Marker < 1 Then Exit Sub
+
+        ' The Results column that feeds each series, in the order of Initialize_Chart
+        Dim Rows() As Integer
+        Dim Cols() As Integer
+        Select Case ChartID
+            Case 1 : Rows = cUser_Results.Get_Results_Stress_Eff() : Cols = New Integer() {2, 3, 4, 5, 6, 7}
+            Case 2 : Rows = cUser_Results.Get_Results_Stress_Comp() : Cols = New Integer() {2, 3, 4, 5, 6, 7}
+            Case 3 : Rows = cUser_Results.Get_Results_Stress_Total() : Cols = New Integer() {2, 3, 4}
+            Case 4 : Rows = cUser_Results.Get_Results_Settl_Total() : Cols = New Integer() {4, 5, 6, 7}
+            Case 5 : Rows = cUser_Results.Get_Results_Settl_Diff() : Cols = New Integer() {3, 5, 7}
+            Case 6 : Rows = cUser_Results.Get_Results_Settl_Comp() : Cols = New Integer() {3, 5, 7}
+            Case 7 : Rows = cUser_Results.Get_Results_Settl_Layer() : Cols = New Integer() {4, 5, 6}
+            Case Else : Rows = cUser_Results.Get_Results_Settl_Time() : Cols = New Integer() {3, 4, 5, 6}
+        End Select
+        If Results Is Nothing OrElse Rows Is Nothing Then Exit Sub
+
+        Dim nRows As Integer = 0
+        Integer.TryParse(Results(0, 0), nRows)
+        ' The layer table ends with a "Total" row, which is not a layer
+        If ChartID = 7 Then nRows = LayerLabel(0).Count
+        nRows = Math.Min(nRows, Results.GetUpperBound(0))
+
+        For S As Integer = 0 To Math.Min(N, Cols.Length) - 1
+            Dim XList As New List(Of Double)
+            Dim YList As New List(Of Double)
+            For i As Integer = 1 To nRows
+                ' As in the output window, a depth ending in 9 (just above a load level) is left
+                ' out when a record follows it
+                If ChartID <> 8 AndAlso ChartID <> 7 AndAlso i < Rows.Length - 1 AndAlso i < nRows Then
+                    If CStr(Rows(i)).EndsWith("9") Then Continue For
+                End If
+                Dim V As Double
+                If Not Parse_Result(Results(i, Cols(S)), V) Then Continue For
+                Dim P As Double
+                If ChartID = 7 Then
+                    P = i
+                ElseIf Not Parse_Result(Results(i, 1), P) Then
+                    Continue For
+                End If
+                If ChartID >= 7 Then
+                    XList.Add(P) : YList.Add(V)
+                Else
+                    XList.Add(V) : YList.Add(P)
+                End If
+            Next
+            Series(S).X.CopyDataIn(XList.ToArray())
+            Series(S).Y.CopyDataIn(YList.ToArray())
+        Next
+
+    End Sub
+
+    ''' <summary>
+    ''' Reads a formatted result cell (group separators allowed); False when it is empty.
+    ''' </summary>
+    Private Function Parse_Result(ByVal Text As String, ByRef Value As Double) As Boolean
+        If String.IsNullOrEmpty(Text) Then Return False
+        Return Double.TryParse(Text, Globalization.NumberStyles.Any, Globalization.CultureInfo.CurrentCulture, Value)
+    End Function
+
+    ''' <summary>
     ''' Get user-set defaults from cVariable_Da_Base.
     ''' </summary>
     Private Sub Get_User_Defaults()
