@@ -35,7 +35,7 @@ Module MyApp
     Friend ReadOnly User_Manual_Path As String = My.Computer.FileSystem.CombinePath(Program_Folder, "Docs/User Manual.pdf")
     Friend ReadOnly Examples_Manual_Path As String = My.Computer.FileSystem.CombinePath(Program_Folder, "Docs/Examples Manual.pdf")
     Friend ReadOnly Redbook_Manual_Path As String = My.Computer.FileSystem.CombinePath(Program_Folder, "Docs/Redbook Manual.pdf")
-    Friend ReadOnly Setup_Log_Path As String = My.Computer.FileSystem.CombinePath(Program_Folder, "Setup.log")
+    Friend ReadOnly Setup_Log_Path As String = My.Computer.FileSystem.CombinePath(Program_Folder, "Docs/Setup.log")
     Friend ReadOnly Property Copy_Sound_Path As String
         Get
             Return My.Computer.FileSystem.CombinePath(Program_Folder, "Sounds/" & Copy_Data_Sound)

@@ -908,7 +908,6 @@ Public Class frmCad
         ' DrawImage stretches the bitmap to PageBounds, which already holds the aspect-preserving
         ' size.
         g.DrawImage(image, PageBounds)
-        g.Dispose()
         ' The plan always fits on one page.
         e.HasMorePages = False
 
