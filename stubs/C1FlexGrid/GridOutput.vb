@@ -158,6 +158,11 @@ Namespace C1.Win.C1FlexGrid
                     cur.Add(r) : used += L.H(r)
                 Next
                 _pPages.Add(cur)
+                If (_pFlags And PrintGridFlags.ExtendLastCol) <> 0 AndAlso L.TotalW < mb.Width / scale Then
+                    For c = _cols.Count - 1 To 0 Step -1
+                        If L.W(c) > 0 Then L.W(c) += CInt(mb.Width / scale) - L.TotalW : L.TotalW = CInt(mb.Width / scale) : Exit For
+                    Next
+                End If
             End If
             ' page layout: fixed rows, then this page's rows; all others get height 0
             Dim P As New Lay With {.X = L.X, .W = L.W, .FixedH = L.FixedH, .FixedW = L.FixedW, .TotalW = L.TotalW}

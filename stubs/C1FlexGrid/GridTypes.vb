@@ -98,11 +98,12 @@ Namespace C1.Win.C1FlexGrid
         LastSibling = 4
     End Enum
 
-    ''' <summary>65 (used by frmInput) = FitToPageWidth + ShowHighlight.</summary>
+    ''' <summary>65 (used by frmInput) = FitToPageWidth + ExtendLastCol.</summary>
     <Flags> Public Enum PrintGridFlags
         ActualSize = 0
         FitToPageWidth = 1
-        ShowHighlight = 64
+        ''' <summary>The last printed column fills the rest of the page width.</summary>
+        ExtendLastCol = 64
     End Enum
 
     <Flags> Public Enum ScrollFlags
@@ -365,25 +366,14 @@ Namespace C1.Win.C1FlexGrid
 
     ''' <summary>The cell under a point; -1 outside the cells.</summary>
     Public Structure HitTestInfo
-        Private _r, _c As Integer
+        Public ReadOnly Property Row() As Integer
+        Public ReadOnly Property Column() As Integer
         ''' <summary>0 = cell, 1 = tree symbol, 2 = cell button, -1 = nothing.</summary>
-        Friend Kind As Integer
+        Friend ReadOnly Kind As Integer
 
         Friend Sub New(ByVal r As Integer, ByVal c As Integer, ByVal kind As Integer)
-            _r = r : _c = c : Me.Kind = kind
+            Row = r : Column = c : Me.Kind = kind
         End Sub
-
-        Public ReadOnly Property Row() As Integer
-            Get
-                Return _r
-            End Get
-        End Property
-
-        Public ReadOnly Property Column() As Integer
-            Get
-                Return _c
-            End Get
-        End Property
     End Structure
 
 #End Region
@@ -430,15 +420,9 @@ Namespace C1.Win.C1FlexGrid
 
     ''' <summary>Footer and the PrintDocument that PrintGrid prints through (same instance every time).</summary>
     Public Class GridPrinter
-        Private ReadOnly _doc As New System.Drawing.Printing.PrintDocument
         Public Property Footer() As String = ""
         Public Property FooterFont() As System.Drawing.Font = New System.Drawing.Font("Tahoma", 10)
-
-        Public ReadOnly Property PrintDocument() As System.Drawing.Printing.PrintDocument
-            Get
-                Return _doc
-            End Get
-        End Property
+        Public ReadOnly Property PrintDocument() As New System.Drawing.Printing.PrintDocument
     End Class
 
 #End Region
@@ -447,24 +431,13 @@ Namespace C1.Win.C1FlexGrid
 
     Public Class RowColEventArgs
         Inherits EventArgs
-        Private ReadOnly _r, _c As Integer
+        Public ReadOnly Property Row() As Integer
+        Public ReadOnly Property Col() As Integer
         Public Property Cancel() As Boolean
 
         Friend Sub New(ByVal r As Integer, ByVal c As Integer)
-            _r = r : _c = c
+            Row = r : Col = c
         End Sub
-
-        Public ReadOnly Property Row() As Integer
-            Get
-                Return _r
-            End Get
-        End Property
-
-        Public ReadOnly Property Col() As Integer
-            Get
-                Return _c
-            End Get
-        End Property
     End Class
 
     Public Class ValidateEditEventArgs
@@ -477,108 +450,47 @@ Namespace C1.Win.C1FlexGrid
 
     Public Class RangeEventArgs
         Inherits EventArgs
-        Private ReadOnly _old, _new As CellRange
-
-        Friend Sub New(ByVal oldRange As CellRange, ByVal newRange As CellRange)
-            _old = oldRange : _new = newRange
-        End Sub
-
         Public ReadOnly Property OldRange() As CellRange
-            Get
-                Return _old
-            End Get
-        End Property
-
         Public ReadOnly Property NewRange() As CellRange
-            Get
-                Return _new
-            End Get
-        End Property
+
+        Friend Sub New(ByVal oldR As CellRange, ByVal newR As CellRange)
+            OldRange = oldR : NewRange = newR
+        End Sub
     End Class
 
     Public Class BeforeMouseDownEventArgs
         Inherits EventArgs
-        Private ReadOnly _e As MouseEventArgs
+        Public ReadOnly Property Button() As MouseButtons
+        Public ReadOnly Property Clicks() As Integer
+        Public ReadOnly Property X() As Integer
+        Public ReadOnly Property Y() As Integer
         Public Property Cancel() As Boolean
 
         Friend Sub New(ByVal e As MouseEventArgs)
-            _e = e
+            Button = e.Button : Clicks = e.Clicks : X = e.X : Y = e.Y
         End Sub
-
-        Public ReadOnly Property Button() As MouseButtons
-            Get
-                Return _e.Button
-            End Get
-        End Property
-
-        Public ReadOnly Property Clicks() As Integer
-            Get
-                Return _e.Clicks
-            End Get
-        End Property
-
-        Public ReadOnly Property X() As Integer
-            Get
-                Return _e.X
-            End Get
-        End Property
-
-        Public ReadOnly Property Y() As Integer
-            Get
-                Return _e.Y
-            End Get
-        End Property
     End Class
 
     ''' <summary>Raised per painted (or printed) cell when DrawMode = OwnerDraw.</summary>
     Public Class OwnerDrawCellEventArgs
         Inherits EventArgs
         Private ReadOnly _grid As C1FlexGrid
-        Private ReadOnly _g As Graphics
-        Private ReadOnly _r, _c As Integer
-        Private ReadOnly _style As CellStyle
-        Private ReadOnly _bounds As Rectangle
         Private ReadOnly _printing As Boolean
-        Public Property Handled() As Boolean
-
-        Friend Sub New(ByVal grid As C1FlexGrid, ByVal g As Graphics, ByVal r As Integer, ByVal c As Integer, ByVal style As CellStyle, ByVal bounds As Rectangle, ByVal printing As Boolean)
-            _grid = grid : _g = g : _r = r : _c = c : _style = style : _bounds = bounds : _printing = printing
-        End Sub
-
         Public ReadOnly Property Row() As Integer
-            Get
-                Return _r
-            End Get
-        End Property
-
         Public ReadOnly Property Col() As Integer
-            Get
-                Return _c
-            End Get
-        End Property
-
         ''' <summary>The fully resolved style of the cell (colours never Empty).</summary>
         Public ReadOnly Property Style() As CellStyle
-            Get
-                Return _style
-            End Get
-        End Property
-
         Public ReadOnly Property Graphics() As Graphics
-            Get
-                Return _g
-            End Get
-        End Property
-
         Public ReadOnly Property Bounds() As Rectangle
-            Get
-                Return _bounds
-            End Get
-        End Property
+        Public Property Handled() As Boolean
+
+        Friend Sub New(ByVal grid As C1FlexGrid, ByVal g As Graphics, ByVal r As Integer, ByVal c As Integer, ByVal st As CellStyle, ByVal rect As Rectangle, ByVal printing As Boolean)
+            _grid = grid : Graphics = g : Row = r : Col = c : Style = st : Bounds = rect : _printing = printing
+        End Sub
 
         ''' <summary>Draws the requested parts of the cell the way the grid would.</summary>
         Public Sub DrawCell(ByVal flags As DrawCellFlags)
-            _grid.DrawParts(_g, _r, _c, _style, _bounds, flags, _printing)
+            _grid.DrawParts(Graphics, Row, Col, Style, Bounds, flags, _printing)
         End Sub
     End Class
 

@@ -367,7 +367,7 @@ Namespace C1.Win.C1FlexGrid
             End If
         End Sub
 
-        Private Function DrawButton(ByVal g As Graphics, ByVal rect As Rectangle) As Rectangle
+        Private Sub DrawButton(ByVal g As Graphics, ByVal rect As Rectangle)
             g.FillRectangle(SystemBrushes.Control, rect)
             ControlPaint.DrawBorder3D(g, rect, Border3DStyle.Raised)
             Dim cx = rect.X + rect.Width \ 2, cy = rect.Y + rect.Height \ 2
@@ -378,8 +378,7 @@ Namespace C1.Win.C1FlexGrid
                     g.FillRectangle(Brushes.Black, cx + i * 3 - 1, cy + 2, 2, 2)
                 Next
             End If
-            Return rect
-        End Function
+        End Sub
 
 #End Region
 
@@ -738,7 +737,8 @@ Namespace C1.Win.C1FlexGrid
             If IsHandleCreated Then BeginInvoke(New MethodInvoker(Sub() If _editor Is _cb Then Commit()))
         End Sub
 
-        Private Sub Editor_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles _tb.Leave, _cb.Leave
+        ''' <summary>Focus moving elsewhere (another control or window) commits the edit.</summary>
+        Private Sub Editor_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles _tb.Leave, _cb.Leave, _tb.LostFocus, _cb.LostFocus
             If sender Is _editor AndAlso Not (sender Is _cb AndAlso _cb.DroppedDown) Then Commit()
         End Sub
 
