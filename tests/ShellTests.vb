@@ -1,0 +1,929 @@
+Imports System.Data
+Imports System.Diagnostics
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Threading
+
+' Tests of the start-up and the main window (issue 6). The program is started from its own start
+' (My.MyApplication.Main, as the start command does) on one dedicated STA thread, in an AppDomain of
+' its own, so its statics and default instances are untouched by the other tests. The tests drive
+' it through its menus as a user would; every message box and file dialog it shows is answered by
+' a watcher that presses the button the test asked for. A dialog nobody expected is answered
+' "Cancel" (or "No", "OK") after a few seconds and reported, so no test can hang on one. The test
+' of the window geometry at close runs the program as a process of its own, because
+' Exit_Application ends the process.
+
+#Region "Fixture"
+
+''' <summary>
+''' Starts the program once for all the shell tests, in a data folder of its own.
+''' </summary>
+Public Class ShellFixture
+    Implements IDisposable
+
+    Friend ReadOnly Driver As ShellDriver
+    Friend ReadOnly Start_Error As String
+    Friend ReadOnly Work_Folder As String
+
+    Public Sub New()
+        Work_Folder = Path.Combine(Path.GetTempPath(), "UniSettle4-ShellTests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Work_Folder)
+        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 shell", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Driver = CType(Domain.CreateInstanceAndUnwrap(GetType(ShellDriver).Assembly.FullName, GetType(ShellDriver).FullName), ShellDriver)
+        Start_Error = Driver.Start(Work_Folder)
+    End Sub
+
+    ''' <summary>
+    ''' Ends the program's message loop (its windows close without the exit questions); the domain
+    ''' itself is left to the process.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Driver.Shut_Down()
+    End Sub
+
+End Class
+
+<CollectionDefinition("Shell")>
+Public Class ShellCollection
+    Implements ICollectionFixture(Of ShellFixture)
+End Class
+
+#End Region
+
+<Collection("Shell")>
+Public Class ShellTests
+
+    Private ReadOnly Fx As ShellFixture
+
+    Public Sub New(ByVal Fx As ShellFixture)
+        Me.Fx = Fx
+    End Sub
+
+    ''' <summary>
+    ''' Runs one scenario of ShellDriver in the program's domain; "" means it passed.
+    ''' </summary>
+    Private Sub Run(ByVal Scenario As String)
+        Assert.True(Fx.Start_Error = "", "Start-up failed: " & Fx.Start_Error)
+        Dim Result As String = Fx.Driver.Run(Scenario)
+        Assert.True(Result = "", Result)
+    End Sub
+
+    <Fact>
+    Public Sub Main_Window_Comes_Up_With_Menus_Toolbars_Tree_And_Status_Bar()
+        Run("Start_Up")
+    End Sub
+
+    <Fact>
+    Public Sub New_Project_Gives_The_Template_Tree()
+        Run("New_Project_Template")
+    End Sub
+
+    <Fact>
+    Public Sub Value_Typed_Into_Layer_Window_Is_Stored()
+        Run("Type_Layer_Value")
+    End Sub
+
+    <Fact>
+    Public Sub Add_Copy_Paste_And_Delete_Change_Tree_And_Data()
+        Run("Add_Copy_Paste_Delete")
+    End Sub
+
+    <Fact>
+    Public Sub Save_As_Then_Open_Gives_Same_Values_And_Tree_And_Recent_List_Holds_The_File()
+        Run("Save_Open_Recent")
+    End Sub
+
+    <Fact>
+    Public Sub Units_List_Shows_Open_Window_Values_In_Other_Units()
+        Run("Switch_Units")
+    End Sub
+
+    <Fact>
+    Public Sub Import_Reads_Back_What_Export_All_Wrote()
+        Run("Export_Import")
+    End Sub
+
+    <Fact>
+    Public Sub Analyze_In_New_Mode_Is_Refused_And_Computes_Nothing()
+        Run("Analyze_Refused")
+    End Sub
+
+End Class
+
+''' <summary>
+''' The program as a process of its own: Exit_Application ends the process it runs in.
+''' </summary>
+Public Class ShellProcessTests
+
+    <Fact>
+    Public Sub Closing_Main_Window_Stores_Its_Geometry()
+        Dim Result As String = GeometryProcess.Run_And_Close()
+        Assert.True(Result = "", Result)
+    End Sub
+
+End Class
+
+#Region "Driver (runs in the program's domain)"
+
+''' <summary>
+''' Lives in the program's AppDomain. Start runs the program's own start on a new STA thread; Run
+''' carries out one scenario and returns "" or what went wrong. Everything that touches a window
+''' goes through UI, on the program's thread.
+''' </summary>
+Public Class ShellDriver
+    Inherits MarshalByRefObject
+
+    Private Main As Form
+    Private Program_Thread As Thread
+    Private Work_Folder As String
+
+    ' Answers the test expects to give: (part of caption or message, button or "file:<path>").
+    Private ReadOnly Rules As New List(Of String())
+    ' What was shown and answered ("caption | message -> answer"), and what nobody expected.
+    Private ReadOnly Seen As New List(Of String)
+    Private ReadOnly Unexpected As New List(Of String)
+    Private ReadOnly First_Seen As New Dictionary(Of Form, DateTime)
+    Private ReadOnly Gate As New Object
+    Private Checking As Integer = 0
+
+    Public Overrides Function InitializeLifetimeService() As Object
+        Return Nothing
+    End Function
+
+#Region "Start"
+
+    Public Function Start(ByVal Folder As String) As String
+        Try
+            Work_Folder = Folder
+            ' The program keeps its working databases under the per-user data folder.
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Folder, "data"))
+            Program_Thread = New Thread(Sub() Global.UniSettle4.My.MyApplication.Main(New String() {}))
+            Program_Thread.SetApartmentState(ApartmentState.STA)
+            Program_Thread.IsBackground = True
+            Program_Thread.Start()
+
+            Dim Watcher As New Thread(AddressOf Watch)
+            Watcher.IsBackground = True
+            Watcher.Start()
+
+            ' The main window appears once Load (the whole start sequence) is done.
+            Dim Until As DateTime = DateTime.Now.AddSeconds(90)
+            Do
+                Thread.Sleep(200)
+                If Not Program_Thread.IsAlive Then Return "the program's thread ended during start-up"
+                Main = Find_Open_Form("frmMain")
+                If Main IsNot Nothing AndAlso Main.IsHandleCreated AndAlso Main.Visible Then Exit Do
+                If DateTime.Now > Until Then Return "no main window after 90 s; dialogs: " & String.Join(" / ", Unexpected)
+            Loop
+            UI(Function() True)
+            If Unexpected.Count > 0 Then Return "dialogs at start-up: " & String.Join(" / ", Unexpected)
+            Return ""
+        Catch ex As Exception
+            Return ex.ToString
+        End Try
+    End Function
+
+    Public Sub Shut_Down()
+        Try
+            If Main IsNot Nothing AndAlso Main.IsHandleCreated Then Main.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
+            Program_Thread.Join(10000)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Function Find_Open_Form(ByVal Name As String) As Form
+        Try
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                If f IsNot Nothing AndAlso f.Name = Name Then Return f
+            Next
+        Catch ex As Exception
+        End Try
+        Return Nothing
+    End Function
+
+#End Region
+
+#Region "Dialogs"
+
+    ''' <summary>
+    ''' Asks the program's thread to look for open dialogs ten times a second. The check runs on
+    ''' that thread, inside whatever modal loop is running there.
+    ''' </summary>
+    Private Sub Watch()
+        Do
+            Thread.Sleep(100)
+            Dim m As Form = Main
+            If m Is Nothing Then m = Find_Open_Form("frmMain")
+            If m Is Nothing OrElse Not m.IsHandleCreated Then Continue Do
+            If Interlocked.CompareExchange(Checking, 1, 0) <> 0 Then Continue Do
+            Try
+                Dim Flow As AsyncFlowControl = ExecutionContext.SuppressFlow()
+                Try
+                    m.BeginInvoke(New MethodInvoker(AddressOf Check_Dialogs))
+                Finally
+                    Flow.Undo()
+                End Try
+            Catch ex As Exception
+                Checking = 0
+            End Try
+        Loop
+    End Sub
+
+    Private Sub Check_Dialogs()
+        Try
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                If f Is Nothing OrElse f.Name = "frmMain" Then Continue For
+                If Not (f.Visible AndAlso f.Modal) Then
+                    First_Seen.Remove(f)
+                    Continue For
+                End If
+                If Not First_Seen.ContainsKey(f) Then First_Seen(f) = DateTime.Now
+                Dim Text As String = f.Text & " | " & Message_Of(f)
+                Dim Rule() As String = Nothing
+                SyncLock Gate
+                    For Each r As String() In Rules
+                        If Text.IndexOf(r(0), StringComparison.OrdinalIgnoreCase) >= 0 Then Rule = r : Exit For
+                    Next
+                    If Rule IsNot Nothing Then
+                        Rules.Remove(Rule)
+                        Seen.Add(Text & " -> " & Rule(1))
+                    End If
+                End SyncLock
+                If Rule IsNot Nothing Then
+                    First_Seen.Remove(f)
+                    Answer(f, Rule(1))
+                ElseIf (DateTime.Now - First_Seen(f)).TotalSeconds > 3 Then
+                    SyncLock Gate
+                        Unexpected.Add(Text)
+                        Seen.Add(Text & " -> (unexpected)")
+                    End SyncLock
+                    First_Seen.Remove(f)
+                    If Not (Press(f, "Cancel") OrElse Press(f, "No") OrElse Press(f, "OK")) Then f.Close()
+                End If
+                Exit For
+            Next
+        Catch ex As Exception
+        Finally
+            Checking = 0
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The text a dialog shows: Mono's message box draws its text itself (field msgbox_text); other
+    ''' dialogs show labels and lists.
+    ''' </summary>
+    Private Function Message_Of(ByVal f As Form) As String
+        Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If fi IsNot Nothing Then Return CStr(fi.GetValue(f))
+        Dim Parts As New List(Of String)
+        For Each c As Control In All_Controls(f)
+            If TypeOf c Is Label AndAlso c.Text <> "" Then Parts.Add(c.Text)
+            If TypeOf c Is ListBox Then
+                For Each Item As Object In CType(c, ListBox).Items
+                    Parts.Add(Item.ToString)
+                Next
+            End If
+        Next
+        Return String.Join(" | ", Parts)
+    End Function
+
+    Private Sub Answer(ByVal f As Form, ByVal Reply As String)
+        If Reply.StartsWith("file:") Then
+            ' Mono's file dialog: the editable combo box takes the file name.
+            For Each c As Control In All_Controls(f)
+                If c.GetType() Is GetType(ComboBox) AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then
+                    c.Text = Reply.Substring(5)
+                    Exit For
+                End If
+            Next
+            If Not (Press(f, "Save") OrElse Press(f, "Open")) Then f.Close()
+        ElseIf Not Press(f, Reply) Then
+            f.Close()
+        End If
+    End Sub
+
+    Private Function Press(ByVal f As Form, ByVal Caption As String) As Boolean
+        For Each c As Control In All_Controls(f)
+            If TypeOf c Is Button AndAlso c.Visible AndAlso c.Enabled AndAlso
+               String.Equals(c.Text.Replace("&", ""), Caption, StringComparison.OrdinalIgnoreCase) Then
+                CType(c, Button).PerformClick()
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    Private Shared Function All_Controls(ByVal Parent As Control) As List(Of Control)
+        Dim List As New List(Of Control)
+        For Each c As Control In Parent.Controls
+            List.Add(c)
+            List.AddRange(All_Controls(c))
+        Next
+        Return List
+    End Function
+
+    ''' <summary>
+    ''' The next dialog whose caption or message holds Key is answered with Reply.
+    ''' </summary>
+    Private Sub Expect(ByVal Key As String, ByVal Reply As String)
+        SyncLock Gate
+            Rules.Add(New String() {Key, Reply})
+        End SyncLock
+    End Sub
+
+    Private Function Seen_Text() As String
+        SyncLock Gate
+            Return String.Join(vbLf, Seen)
+        End SyncLock
+    End Function
+
+#End Region
+
+#Region "Helpers"
+
+    ''' <summary>
+    ''' Runs f on the program's thread and waits for it, 120 s at most.
+    ''' </summary>
+    Private Function UI(Of T)(ByVal f As Func(Of T)) As T
+        Dim ar As IAsyncResult = Post(f)
+        If Not ar.AsyncWaitHandle.WaitOne(120000) Then Throw New TimeoutException("the program's thread did not answer in 120 s; dialogs: " & Seen_Text())
+        Return CType(Main.EndInvoke(ar), T)
+    End Function
+
+    ''' <summary>
+    ''' Posts d to the program's thread without this thread's execution context: under Mono the
+    ''' context carries the culture, and the read-only invariant culture of a test thread
+    ''' would replace the one the program set for itself.
+    ''' </summary>
+    Private Function Post(ByVal d As [Delegate]) As IAsyncResult
+        Dim Flow As AsyncFlowControl = ExecutionContext.SuppressFlow()
+        Try
+            Return Main.BeginInvoke(d)
+        Finally
+            Flow.Undo()
+        End Try
+    End Function
+
+    Private Sub UI(ByVal a As Action)
+        UI(Function()
+               a()
+               Return True
+           End Function)
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the menu item whose Name is the action, as the user does. It must be there and
+    ''' enabled.
+    ''' </summary>
+    Private Sub Click_Menu(ByVal Action As String)
+        Dim Found As String = UI(Function()
+                                     Dim Item As ToolStripMenuItem = Find_Menu_Item(Action)
+                                     If Item Is Nothing Then Return "no menu item " & Action
+                                     If Not Item.Enabled Then Return "menu item " & Action & " is disabled"
+                                     Item.PerformClick()
+                                     Return ""
+                                 End Function)
+        If Found <> "" Then Throw New Exception(Found)
+    End Sub
+
+    Private Function Find_Menu_Item(ByVal Name As String) As ToolStripMenuItem
+        For Each Item As ToolStripMenuItem In xDeclare.cMainMenu.myMenuItems
+            If Item IsNot Nothing AndAlso Item.Name = Name AndAlso Not Item.HasDropDownItems Then Return Item
+        Next
+        Return Nothing
+    End Function
+
+    Private ReadOnly Property Tree As frmTreeGrid
+        Get
+            Return Global.UniSettle4.My.MyProject.Forms.frmTreeGrid
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The tree's rows as "level:text", top to bottom.
+    ''' </summary>
+    Private Function Tree_Rows() As String()
+        Return UI(Function()
+                      Dim g = Tree.grid
+                      Dim List As New List(Of String)
+                      For r As Integer = 0 To g.Rows.Count - 1
+                          List.Add(CStr(g.Item(r, "Level")) & ":" & CStr(g.Item(r, "Text")))
+                      Next
+                      Return List.ToArray
+                  End Function)
+    End Function
+
+    ''' <summary>
+    ''' Selects the tree row of GroupID as a click on it does, which opens its window.
+    ''' </summary>
+    Private Sub Select_Group(ByVal GroupID As Integer)
+        UI(Sub()
+               Dim g = Tree.grid
+               For r As Integer = 0 To g.Rows.Count - 1
+                   If CInt(g.Item(r, "GroupID")) = GroupID Then
+                       g.Select(r, g.Tree.Column, r, g.Tree.Column)
+                       Exit Sub
+                   End If
+               Next
+               Throw New Exception("no tree row for group " & GroupID)
+           End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' GroupIDs of the tree rows whose window is frmName.
+    ''' </summary>
+    Private Function Groups_Of(ByVal frmName As String) As List(Of Integer)
+        Return UI(Function()
+                      Dim g = Tree.grid
+                      Dim List As New List(Of Integer)
+                      For r As Integer = 0 To g.Rows.Count - 1
+                          If CStr(g.Item(r, "frmName")) = frmName Then List.Add(CInt(g.Item(r, "GroupID")))
+                      Next
+                      Return List
+                  End Function)
+    End Function
+
+    Private Function Get_Value(ByVal VarID As Integer, ByVal GroupID As Integer) As String
+        Return UI(Function() xDeclare.cVariables.Get_Base_Variable(VarID, GroupID, 0, 1))
+    End Function
+
+    ''' <summary>
+    ''' A fresh project from the File menu, discarding unsaved changes.
+    ''' </summary>
+    Private Sub Fresh_Project()
+        Expect("Create new project?", "OK")
+        Expect("Some data have changed", "No")
+        Click_Menu("New_Project")
+        Clear_Rules()
+    End Sub
+
+    Private Sub Clear_Rules()
+        SyncLock Gate
+            Rules.Clear()
+        End SyncLock
+    End Sub
+
+    Private Function Temp_File(ByVal Name As String) As String
+        Return Path.Combine(Work_Folder, Name)
+    End Function
+
+#End Region
+
+#Region "Scenarios"
+
+    ''' <summary>
+    ''' Runs the scenario of that name; "" when it passed, else the failure and the dialogs seen.
+    ''' </summary>
+    Public Function Run(ByVal Scenario As String) As String
+        SyncLock Gate
+            Rules.Clear()
+            Seen.Clear()
+            Unexpected.Clear()
+        End SyncLock
+        Try
+            Me.GetType().GetMethod(Scenario, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Me, Nothing)
+            If Unexpected.Count > 0 Then Return "unexpected dialogs: " & String.Join(" / ", Unexpected)
+            Return ""
+        Catch ex As TargetInvocationException
+            Return ex.InnerException.ToString & vbLf & "Dialogs:" & vbLf & Seen_Text()
+        Catch ex As Exception
+            Return ex.ToString & vbLf & "Dialogs:" & vbLf & Seen_Text()
+        End Try
+    End Function
+
+    Private Sub Start_Up()
+        Dim Report As String = UI(Function()
+            Dim s As New List(Of String)
+            If Not Main.IsMdiContainer Then s.Add("the main window is not an MDI container")
+            If Main.Text <> MyApp.Title Then s.Add("title is '" & Main.Text & "'")
+            If CInt(Main.Tag) <> xDeclare.kfrmMain Then s.Add("Tag is not kfrmMain")
+
+            Dim Menu As MenuStrip = xDeclare.cMainMenu.MenuBar
+            If Menu Is Nothing OrElse Not Main.Controls.Contains(Menu) Then
+                s.Add("no menu bar")
+            Else
+                Dim Tops As String = String.Join(",", Menu.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text.Replace("&", "")))
+                For Each Top As String In {"File", "Data"}
+                    If Not Tops.Contains(Top) Then s.Add("menu bar has no " & Top & " menu: " & Tops)
+                Next
+                If Find_Menu_Item("New_Project") Is Nothing Then s.Add("no File/New menu item")
+                Dim Bars = Main.Controls.OfType(Of ToolStrip).Where(Function(b) Not TypeOf b Is MenuStrip AndAlso Not TypeOf b Is StatusStrip).ToList
+                If Bars.Count <> 2 Then s.Add(Bars.Count & " toolbars")
+                For Each Bar As ToolStrip In Bars
+                    If Bar.Items.Count = 0 Then s.Add("an empty toolbar")
+                    If Bar.Top < Menu.Bottom Then s.Add("a toolbar above the menu bar")
+                Next
+            End If
+
+            Dim Status As StatusStrip = Main.Controls.OfType(Of StatusStrip).FirstOrDefault
+            If Status Is Nothing Then
+                s.Add("no status bar")
+            ElseIf Not Status.Items(2).Text.StartsWith("NEW ") Then
+                s.Add("status label 3 is '" & Status.Items(2).Text & "'")
+            End If
+
+            If Not Tree.Visible OrElse Tree.MdiParent IsNot Main Then s.Add("the tree is not shown in the main window")
+            If Tree.grid.Rows.Count = 0 OrElse Tree.grid.Rows.Count <> xDeclare.TreeInfo(0).Count Then s.Add("tree rows " & Tree.grid.Rows.Count)
+            If xDeclare.Application_Mode <> "NEW" Then s.Add("mode " & xDeclare.Application_Mode)
+            Return String.Join("; ", s)
+        End Function)
+        If Report <> "" Then Throw New Exception(Report)
+    End Sub
+
+    Private Sub New_Project_Template()
+        ' The template's tree, read from the factory project file.
+        Dim Template As New DataSet
+        Template.ReadXml(Path.Combine(UI(Function() xDeclare.cDatabase.Factory_Folder()), "User Data.Data"), XmlReadMode.ReadSchema)
+        Dim Expected As New List(Of String)
+        For Each Row As DataRow In Template.Tables("tTree").Select("", "fID")
+            Expected.Add(CStr(Row("fLevel")) & ":" & CStr(Row("fText")))
+        Next
+
+        ' Change the tree first, so the new project has something to undo.
+        Select_Group(Groups_Of("frmLayer")(0))
+        Click_Menu("Add_Node")
+        If Tree_Rows().Length <> Expected.Count + 1 Then Throw New Exception("Add_Node added no row")
+
+        Fresh_Project()
+        Assert.Equal(String.Join(vbLf, Expected), String.Join(vbLf, Tree_Rows()))
+        Assert.Equal("", UI(Function() xDeclare.User_Data_Path))
+        Assert.False(UI(Function() xDeclare.Save_Marker))
+    End Sub
+
+    Private Sub Type_Layer_Value()
+        Fresh_Project()
+        Dim Layer As Integer = Groups_Of("frmLayer")(0)
+        Select_Group(Layer)
+        Dim Typed As String = "Test clay"
+        UI(Sub() Type_Into(xDeclare.frmLayer, xDeclare.kLayer_Name, Typed))
+        Assert.Equal(Typed, Get_Value(xDeclare.kLayer_Name, Layer))
+        Assert.True(UI(Function() xDeclare.Save_Marker), "the change is not marked unsaved")
+        ' The tree shows the new layer name.
+        Assert.Contains("1:" & Typed, Tree_Rows())
+    End Sub
+
+    Private Sub Add_Copy_Paste_Delete()
+        Fresh_Project()
+        Dim Layers As List(Of Integer) = Groups_Of("frmLayer")
+        Dim Rows As Integer = Tree_Rows().Length
+        Select_Group(Layers(0))
+        UI(Sub() Type_Into(xDeclare.frmLayer, xDeclare.kLayer_Thickness, "7.5"))
+        Dim Thickness As String = Get_Value(xDeclare.kLayer_Thickness, Layers(0))
+
+        ' Add: a new layer node and its data.
+        Click_Menu("Add_Node")
+        Dim After_Add As List(Of Integer) = Groups_Of("frmLayer")
+        Assert.Equal(Layers.Count + 1, After_Add.Count)
+        Assert.Equal(Rows + 1, Tree_Rows().Length)
+        Dim New_Layer As Integer = After_Add.Except(Layers).Single
+        Assert.True(UI(Function() xDeclare.cUser_Data.Get_All_GroupID_Data(New_Layer)) > 0, "the new layer has no data")
+        Assert.NotEqual(Thickness, Get_Value(xDeclare.kLayer_Thickness, New_Layer))
+
+        ' Copy the first layer, paste it over the new one.
+        Select_Group(Layers(0))
+        Click_Menu("Copy")
+        Select_Group(New_Layer)
+        Expect("Replace", "Yes")
+        Click_Menu("Paste")
+        Assert.Equal(Thickness, Get_Value(xDeclare.kLayer_Thickness, New_Layer))
+
+        ' Delete it again: both questions answered Yes.
+        Select_Group(New_Layer)
+        Expect("This action is irreversible", "Yes")
+        Expect("Are you sure?", "Yes")
+        Click_Menu("Delete_Node")
+        Assert.Equal(Rows, Tree_Rows().Length)
+        Assert.DoesNotContain(New_Layer, Groups_Of("frmLayer"))
+        Assert.Equal(0, UI(Function() xDeclare.cUser_Data.Get_All_GroupID_Data(New_Layer)))
+    End Sub
+
+    Private Sub Save_Open_Recent()
+        Fresh_Project()
+        Dim Layer As Integer = Groups_Of("frmLayer")(0)
+        Select_Group(Layer)
+        UI(Sub() Type_Into(xDeclare.frmLayer, xDeclare.kLayer_Name, "Saved sand"))
+        Click_Menu("Add_Node")
+        Dim Tree_Before As String() = Tree_Rows()
+        Dim Groups As List(Of Integer) = Groups_Of("frmLayer")
+
+        Dim File As String = Temp_File("Saved project " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".uns")
+        Expect("Save", "file:" & File)
+        Click_Menu("Save_Project_As")
+        Assert.True(IO.File.Exists(File), "no file saved; dialogs: " & Seen_Text())
+        Assert.Equal(File, UI(Function() xDeclare.User_Data_Path))
+        Assert.False(UI(Function() xDeclare.Save_Marker))
+
+        ' The recent list holds it, first.
+        Assert.Equal(File, UI(Function() xDeclare.cUser_Defaults.Get_Recent_Projects()(0)))
+
+        Fresh_Project()
+        Assert.NotEqual(String.Join(vbLf, Tree_Before), String.Join(vbLf, Tree_Rows()))
+
+        Expect("Open", "file:" & File)
+        Click_Menu("Open_Project")
+        Assert.Equal(String.Join(vbLf, Tree_Before), String.Join(vbLf, Tree_Rows()))
+        Assert.Equal("Saved sand", Get_Value(xDeclare.kLayer_Name, Layer))
+        Assert.Equal(File, UI(Function() xDeclare.User_Data_Path))
+
+        ' The Recent Projects window lists it and opens it.
+        Fresh_Project()
+        Expect("Recent Projects", "Open")
+        Click_Menu("Recent_Projects")
+        Dim Until As DateTime = DateTime.Now.AddSeconds(30)
+        Do While UI(Function() xDeclare.User_Data_Path) <> File
+            If DateTime.Now > Until Then Throw New Exception("the recent project was not opened")
+            Thread.Sleep(200)
+        Loop
+        Assert.Contains(File, Seen_Text())
+        Assert.Equal(String.Join(vbLf, Tree_Before), String.Join(vbLf, Tree_Rows()))
+    End Sub
+
+    Private Sub Switch_Units()
+        Fresh_Project()
+        Dim Layer As Integer = Groups_Of("frmLayer")(0)
+        Select_Group(Layer)
+        Set_Units("SI")
+        UI(Sub() Type_Into(xDeclare.frmLayer, xDeclare.kLayer_Thickness, "10"))
+        Dim SI_Text As String = UI(Function() Shown_Value(xDeclare.frmLayer, xDeclare.kLayer_Thickness))
+        Assert.Equal(10.0, Val(SI_Text))
+
+        Set_Units("Customary US")
+        Dim US_Text As String = UI(Function() Shown_Value(xDeclare.frmLayer, xDeclare.kLayer_Thickness))
+        ' 10 m is 32.8 ft.
+        Assert.InRange(Val(US_Text), 32.7, 32.9)
+
+        Set_Units("SI")
+        Assert.Equal(10.0, Val(UI(Function() Shown_Value(xDeclare.frmLayer, xDeclare.kLayer_Thickness))))
+    End Sub
+
+    ''' <summary>
+    ''' Picks a unit system in the toolbar's units list, as the user does.
+    ''' </summary>
+    Private Sub Set_Units(ByVal Units As String)
+        UI(Sub()
+               For Each Bar As ToolStrip In Main.Controls.OfType(Of ToolStrip)
+                   For Each Item As ToolStripItem In Bar.Items
+                       Dim Combo = TryCast(Item, ToolStripComboBox)
+                       If Combo IsNot Nothing AndAlso Combo.Items.Contains("Customary US") Then
+                           Combo.SelectedIndex = Combo.Items.IndexOf(Units)
+                           Exit Sub
+                       End If
+                   Next
+               Next
+               Throw New Exception("no units list")
+           End Sub)
+        Assert.Equal(Units, UI(Function() xDeclare.Design_Units.Name))
+    End Sub
+
+    Private Sub Export_Import()
+        Fresh_Project()
+        Dim Layer As Integer = Groups_Of("frmLayer")(0)
+        Select_Group(Layer)
+        UI(Sub() Type_Into(xDeclare.frmLayer, xDeclare.kLayer_Name, "Exported silt"))
+        UI(Sub() Type_Into(xDeclare.frmLayer, xDeclare.kLayer_Thickness, "4.25"))
+        Click_Menu("Add_Node")
+        Dim Tree_Before As String() = Tree_Rows()
+        Dim Thickness As String = Get_Value(xDeclare.kLayer_Thickness, Layer)
+
+        Dim File As String = Temp_File("Export " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".xml")
+        Expect("Export", "file:" & File)
+        Click_Menu("Export_All")
+        Assert.True(IO.File.Exists(File), "nothing exported; dialogs: " & Seen_Text())
+
+        Fresh_Project()
+        Expect("Import File", "file:" & File)
+        Expect("into a new project?", "Yes")
+        Expect("Some data have changed", "No")
+        Click_Menu("Import_File")
+        Assert.Equal(String.Join(vbLf, Tree_Before), String.Join(vbLf, Tree_Rows()))
+        Dim New_Layer As Integer = Groups_Of("frmLayer")(0)
+        Assert.Equal("Exported silt", Get_Value(xDeclare.kLayer_Name, New_Layer))
+        Assert.Equal(Thickness, Get_Value(xDeclare.kLayer_Thickness, New_Layer))
+    End Sub
+
+    Private Sub Analyze_Refused()
+        Fresh_Project()
+        Expect("not available in NEW mode", "OK")
+        Click_Menu("Analyze")
+        Assert.Contains("not available in NEW mode", Seen_Text())
+        Assert.Equal(0.0, UI(Function() xDeclare.Analysis_Marker))
+        ' The results stay out of reach.
+        Assert.False(UI(Function() Find_Menu_Item("Stress_Eff").Enabled))
+        Assert.False(UI(Function() Global.UniSettle4.My.MyProject.Forms.frmProgress.Visible))
+    End Sub
+
+#End Region
+
+#Region "Input windows"
+
+    ''' <summary>
+    ''' Types Text into the value cell (column 9) of VarID in an input window, as the user does: the cell is
+    ''' selected, F2 opens its editor, the text goes in and the edit is finished, so the window's own
+    ''' validation stores it.
+    ''' </summary>
+    Private Sub Type_Into(ByVal Window As frmInput, ByVal VarID As Integer, ByVal Text As String)
+        Dim g = Input_Grid(Window)
+        Dim Row As Integer = Row_Of(g, VarID)
+        g.Select(Row, 9, Row, 9)
+        GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, New Object() {New KeyEventArgs(Keys.F2)})
+        If g.Editor Is Nothing Then Throw New Exception("no editor opened on variable " & VarID)
+        g.Editor.Text = Text
+        g.FinishEditing()
+    End Sub
+
+    ''' <summary>
+    ''' The text the window shows for VarID.
+    ''' </summary>
+    Private Function Shown_Value(ByVal Window As frmInput, ByVal VarID As Integer) As String
+        Dim g = Input_Grid(Window)
+        Return g.GetDataDisplay(Row_Of(g, VarID), 9)
+    End Function
+
+    Private Function Input_Grid(ByVal Window As frmInput) As C1.Win.C1FlexGrid.C1FlexGrid
+        Dim fi As FieldInfo = GetType(frmInput).GetField("_grid", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return CType(fi.GetValue(Window), C1.Win.C1FlexGrid.C1FlexGrid)
+    End Function
+
+    ''' <summary>
+    ''' The row whose value variable column (4; column 3 holds the label variable) holds VarID.
+    ''' </summary>
+    Private Function Row_Of(ByVal g As C1.Win.C1FlexGrid.C1FlexGrid, ByVal VarID As Integer) As Integer
+        For r As Integer = g.Rows.Fixed To g.Rows.Count - 1
+            If Val(CStr(g.Item(r, 4))) = VarID Then Return r
+        Next
+        Throw New Exception("no row for variable " & VarID)
+    End Function
+
+#End Region
+
+End Class
+
+#End Region
+
+#Region "Own process (window geometry at close)"
+
+''' <summary>
+''' Runs the program as a process of its own under the tests' X display, moves and resizes its main
+''' window, closes it as the window manager's close button does (WM_DELETE_WINDOW), and reads the
+''' geometry the program stored in its user defaults.
+''' </summary>
+Friend Class GeometryProcess
+
+    <DllImport("libX11", EntryPoint:="XOpenDisplay")> Private Shared Function XOpenDisplay(ByVal Name As IntPtr) As IntPtr
+    End Function
+    <DllImport("libX11", EntryPoint:="XCloseDisplay")> Private Shared Function XCloseDisplay(ByVal Display As IntPtr) As Integer
+    End Function
+    <DllImport("libX11", EntryPoint:="XDefaultRootWindow")> Private Shared Function XDefaultRootWindow(ByVal Display As IntPtr) As IntPtr
+    End Function
+    <DllImport("libX11", EntryPoint:="XQueryTree")> Private Shared Function XQueryTree(ByVal Display As IntPtr, ByVal W As IntPtr, ByRef Root As IntPtr, ByRef Parent As IntPtr, ByRef Children As IntPtr, ByRef Count As Integer) As Integer
+    End Function
+    <DllImport("libX11", EntryPoint:="XFetchName")> Private Shared Function XFetchName(ByVal Display As IntPtr, ByVal W As IntPtr, ByRef Name As IntPtr) As Integer
+    End Function
+    <DllImport("libX11", EntryPoint:="XFree")> Private Shared Function XFree(ByVal Data As IntPtr) As Integer
+    End Function
+    <DllImport("libX11", EntryPoint:="XMoveResizeWindow")> Private Shared Function XMoveResizeWindow(ByVal Display As IntPtr, ByVal W As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal Width As UInteger, ByVal Height As UInteger) As Integer
+    End Function
+    <DllImport("libX11", EntryPoint:="XInternAtom")> Private Shared Function XInternAtom(ByVal Display As IntPtr, ByVal Name As String, ByVal Only_If_Exists As Boolean) As IntPtr
+    End Function
+    <DllImport("libX11", EntryPoint:="XSendEvent")> Private Shared Function XSendEvent(ByVal Display As IntPtr, ByVal W As IntPtr, ByVal Propagate As Boolean, ByVal Mask As IntPtr, ByRef Send As XClientMessageEvent) As Integer
+    End Function
+    <DllImport("libX11", EntryPoint:="XFlush")> Private Shared Function XFlush(ByVal Display As IntPtr) As Integer
+    End Function
+
+    <StructLayout(LayoutKind.Sequential)>
+    Private Structure XClientMessageEvent
+        Dim type As Integer
+        Dim serial As IntPtr
+        Dim send_event As Integer
+        Dim display As IntPtr
+        Dim window As IntPtr
+        Dim message_type As IntPtr
+        Dim format As Integer
+        Dim l0 As IntPtr
+        Dim l1 As IntPtr
+        Dim l2 As IntPtr
+        Dim l3 As IntPtr
+        Dim l4 As IntPtr
+        ' XEvent is 24 longs; the padding keeps XSendEvent from reading past the structure.
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=12)> Dim pad() As IntPtr
+    End Structure
+
+    Private Const ClientMessage As Integer = 33
+
+    Friend Shared Function Run_And_Close() As String
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "UniSettle4-Geometry-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Folder)
+        Dim Exe As String = GetType(Global.UniSettle4.frmMain).Assembly.Location
+        Dim Title As String = CType(Attribute.GetCustomAttribute(GetType(Global.UniSettle4.frmMain).Assembly, GetType(AssemblyTitleAttribute)), AssemblyTitleAttribute).Title
+
+        Dim Info As New ProcessStartInfo("mono", """" & Exe & """")
+        Info.UseShellExecute = False
+        Info.WorkingDirectory = Path.GetDirectoryName(Exe)
+        Info.EnvironmentVariables("XDG_DATA_HOME") = Folder
+        Info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Info.RedirectStandardOutput = True
+        Info.RedirectStandardError = True
+        Dim Output As New Text.StringBuilder
+        Dim Program As New Process With {.StartInfo = Info}
+        Dim Display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        If Display = IntPtr.Zero Then Return "no X display"
+        ' Windows of that title that were there before (another instance) are not the one.
+        Dim Before As List(Of IntPtr) = Find_Windows(Display, XDefaultRootWindow(Display), Title)
+        Dim Collect As DataReceivedEventHandler = Sub(s, e)
+                                                      SyncLock Output
+                                                          Output.AppendLine(e.Data)
+                                                      End SyncLock
+                                                  End Sub
+        AddHandler Program.OutputDataReceived, Collect
+        AddHandler Program.ErrorDataReceived, Collect
+        Program.Start()
+        Program.BeginOutputReadLine()
+        Program.BeginErrorReadLine()
+
+        Try
+            ' Wait for the main window: a top-level X window named with the program's title.
+            Dim Window As IntPtr = IntPtr.Zero
+            Dim Until As DateTime = DateTime.Now.AddSeconds(90)
+            Do While Window = IntPtr.Zero
+                If Program.HasExited Then Return "the program ended at start-up (exit code " & Program.ExitCode & ")"
+                If DateTime.Now > Until Then Return "no main window after 90 s"
+                Thread.Sleep(500)
+                Window = Find_Windows(Display, XDefaultRootWindow(Display), Title).Except(Before).FirstOrDefault
+            Loop
+            ' Let the start sequence finish and the window settle, then move and resize it.
+            Thread.Sleep(5000)
+            XMoveResizeWindow(Display, Window, 60, 40, 900, 640)
+            XFlush(Display)
+            Thread.Sleep(2000)
+
+            Dim e As New XClientMessageEvent
+            e.type = ClientMessage
+            e.window = Window
+            e.message_type = XInternAtom(Display, "WM_PROTOCOLS", False)
+            e.format = 32
+            e.l0 = XInternAtom(Display, "WM_DELETE_WINDOW", False)
+            e.pad = New IntPtr(11) {}
+            XSendEvent(Display, Window, False, IntPtr.Zero, e)
+            XFlush(Display)
+
+            If Not Program.WaitForExit(60000) Then
+                Program.Kill()
+                Return "the program did not end after its window was closed; output: " & Output.ToString
+            End If
+        Finally
+            XCloseDisplay(Display)
+            If Not Program.HasExited Then Program.Kill()
+        End Try
+
+        ' Variables 50-54 of group 1 (kfrmMain) in the stored user defaults.
+        Dim Defaults As New DataSet
+        Defaults.ReadXml(Path.Combine(Folder, "UniSettle 4.0", "User Defaults.Data"), XmlReadMode.ReadSchema)
+        Dim Stored As New Dictionary(Of Integer, String)
+        For Each Table As DataTable In Defaults.Tables
+            If Not Table.Columns.Contains("fVarID") Then Continue For
+            For Each Row As DataRow In Table.Select("fGroupID = 1 AND fArrayID = 0 AND fVarID >= 50 AND fVarID <= 54")
+                Stored(CInt(Row("fVarID"))) = CStr(Row("fValue"))
+            Next
+        Next
+        ' The X window is the form's client area: the stored width and height are the form's, frame
+        ' included, so they may be larger by the frame.
+        Dim Expected As New Dictionary(Of Integer, Integer) From {{50, 900}, {51, 640}, {52, 60}, {53, 40}, {54, 0}}
+        Dim Frame As New Dictionary(Of Integer, Integer) From {{50, 40}, {51, 60}, {52, 0}, {53, 0}, {54, 0}}
+        Dim Wrong As New List(Of String)
+        For Each Pair In Expected
+            Dim Value As String = If(Stored.ContainsKey(Pair.Key), Stored(Pair.Key), "(none)")
+            If Value = "(none)" OrElse Val(Value) < Pair.Value OrElse Val(Value) > Pair.Value + Frame(Pair.Key) Then
+                Wrong.Add("variable " & Pair.Key & " = " & Value & ", expected " & Pair.Value)
+            End If
+        Next
+        Return String.Join("; ", Wrong)
+    End Function
+
+    ''' <summary>
+    ''' Depth-first search of the X window tree for the windows named Title.
+    ''' </summary>
+    Private Shared Function Find_Windows(ByVal Display As IntPtr, ByVal Parent As IntPtr, ByVal Title As String) As List(Of IntPtr)
+        Dim Found As New List(Of IntPtr)
+        Dim Root, Up, Children As IntPtr
+        Dim Count As Integer
+        If XQueryTree(Display, Parent, Root, Up, Children, Count) = 0 Then Return Found
+        Try
+            For i As Integer = 0 To Count - 1
+                Dim W As IntPtr = Marshal.ReadIntPtr(Children, i * IntPtr.Size)
+                Dim NamePtr As IntPtr
+                If XFetchName(Display, W, NamePtr) <> 0 AndAlso NamePtr <> IntPtr.Zero Then
+                    Dim Name As String = Marshal.PtrToStringAnsi(NamePtr)
+                    XFree(NamePtr)
+                    If Name = Title Then Found.Add(W)
+                End If
+                Found.AddRange(Find_Windows(Display, W, Title))
+            Next
+        Finally
+            If Children <> IntPtr.Zero Then XFree(Children)
+        End Try
+        Return Found
+    End Function
+
+End Class
+
+#End Region
