@@ -66,7 +66,7 @@ Public Class frmChart_Options
         Next
         chkPoints.Checked = Is_True(Options(15))
 
-        If Me.ShowDialog() <> DialogResult.OK Then Return False
+        If Me.ShowDialog(frmMain) <> DialogResult.OK Then Return False
 
         ' Save to the project data, keyed by the chart number
         For Q As Integer = 1 To 4
@@ -104,11 +104,16 @@ Public Class frmChart_Options
         Dim Left As Boolean = (Q = 2 Or Q = 3)
         Dim Down As Boolean = (Q >= 3)
         Dim O As New Point(If(Left, 31, 4), If(Down, 4, 31))
+        Dim H As New Point(If(Left, 3, 32), O.Y)
+        Dim V As New Point(O.X, If(Down, 32, 3))
+        Dim dH As Integer = If(Left, 5, -5)
+        Dim dV As Integer = If(Down, -5, 5)
         Using P As New Pen(Color.DarkBlue, 2)
-            P.EndCap = Drawing2D.LineCap.ArrowAnchor
-            e.Graphics.DrawLine(P, O, New Point(If(Left, 3, 32), O.Y))
-            e.Graphics.DrawLine(P, O, New Point(O.X, If(Down, 32, 3)))
+            e.Graphics.DrawLine(P, O, H)
+            e.Graphics.DrawLine(P, O, V)
         End Using
+        e.Graphics.FillPolygon(Brushes.DarkBlue, New Point() {H, New Point(H.X + dH, H.Y - 4), New Point(H.X + dH, H.Y + 4)})
+        e.Graphics.FillPolygon(Brushes.DarkBlue, New Point() {V, New Point(V.X - 4, V.Y + dV), New Point(V.X + 4, V.Y + dV)})
     End Sub
 
 End Class

@@ -50,7 +50,7 @@ Public Class DataLayerTests
     ''' </summary>
     Private Function New_Project_File(ByVal Name As String) As String
         Dim Target As String = Path.Combine(Fixture.Folder, Name)
-        File.Copy(Path.Combine(Local_Folder, DB_File_Name(2)), Target, True)
+        File.Copy(Path.Combine(Fixture.Folder, DB_File_Name(2)), Target, True)
         Return Target
     End Function
 

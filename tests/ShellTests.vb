@@ -1,5 +1,6 @@
 Imports System.Data
 Imports System.Diagnostics
+Imports System.Drawing
 Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Threading
@@ -28,7 +29,13 @@ Public Class ShellFixture
     Public Sub New()
         Work_Folder = Path.Combine(Path.GetTempPath(), "UniSettle4-ShellTests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Work_Folder)
-        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 shell", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        ' The program's domain reads the program's own configuration (its binding redirects), whatever
+        ' domain the runner gives the tests.
+        Dim Exe As String = GetType(Global.UniSettle4.frmMain).Assembly.Location
+        Dim Setup As New AppDomainSetup
+        Setup.ApplicationBase = Path.GetDirectoryName(Exe)
+        Setup.ConfigurationFile = Exe & ".config"
+        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 shell", Nothing, Setup)
         Driver = CType(Domain.CreateInstanceAndUnwrap(GetType(ShellDriver).Assembly.FullName, GetType(ShellDriver).FullName), ShellDriver)
         Start_Error = Driver.Start(Work_Folder)
     End Sub
@@ -101,6 +108,11 @@ Public Class ShellTests
     <Fact>
     Public Sub Import_Reads_Back_What_Export_All_Wrote()
         Run("Export_Import")
+    End Sub
+
+    <Fact>
+    Public Sub Marked_Up_Text_Becomes_Rtf_And_Is_Drawn_In_A_Cell()
+        Run("Rtf_Markup")
     End Sub
 
     <Fact>
@@ -701,6 +713,41 @@ Public Class ShellDriver
         Assert.Equal(Thickness, Get_Value(xDeclare.kLayer_Thickness, New_Layer))
     End Sub
 
+    Private Sub Rtf_Markup()
+        Dim Report As String = UI(Function()
+            Dim s As New List(Of String)
+            Dim Box As New clsRTF
+            Dim Rtf As String = Box.Validate_RTF_String("{\rtf1\ansi H<sub>2</sub>O and m<sup>3</sup> <b>bold</b>\par}")
+            For Each Word As String In {"\sub ", "\nosupersub ", "\super ", "\b ", "\b0 "}
+                If Not Rtf.Contains(Word) Then s.Add("no " & Word & " in " & Rtf)
+            Next
+            If Rtf.Contains("<") Then s.Add("a tag is left in " & Rtf)
+            If Box.Validate_RTF_String("{\rtf1 a < b}") <> "{\rtf1 a < b}" Then s.Add("text without tags was changed")
+
+            ' Drawn into a white cell: dark pixels appear inside the cell and nowhere outside it.
+            Box.Rtf = Rtf
+            Box.ForeColor = Color.Black
+            Using bmp As New Bitmap(200, 40)
+                Using g As Graphics = Graphics.FromImage(bmp)
+                    g.Clear(Color.White)
+                    Box.RenderTo(g, New Rectangle(10, 5, 150, 25))
+                End Using
+                Dim Inside, Outside As Integer
+                For x As Integer = 0 To 199
+                    For y As Integer = 0 To 39
+                        If bmp.GetPixel(x, y).GetBrightness < 0.5 Then
+                            If x >= 10 And x < 160 And y >= 5 And y < 30 Then Inside += 1 Else Outside += 1
+                        End If
+                    Next
+                Next
+                If Inside < 20 Then s.Add("nothing drawn in the cell")
+                If Outside > 0 Then s.Add("drawn outside the cell")
+            End Using
+            Return String.Join("; ", s)
+        End Function)
+        If Report <> "" Then Throw New Exception(Report)
+    End Sub
+
     Private Sub Analyze_Refused()
         Fresh_Project()
         Expect("not available in NEW mode", "OK")
@@ -823,7 +870,7 @@ Friend Class GeometryProcess
         Info.EnvironmentVariables("MONO_IOMAP") = "all"
         Info.RedirectStandardOutput = True
         Info.RedirectStandardError = True
-        Dim Output As New Text.StringBuilder
+        Dim Output As New System.Text.StringBuilder
         Dim Program As New Process With {.StartInfo = Info}
         Dim Display As IntPtr = XOpenDisplay(IntPtr.Zero)
         If Display = IntPtr.Zero Then Return "no X display"

@@ -75,6 +75,7 @@ Namespace Atalasoft.Imaging.WinControls
         Private DragStart As Point
         Private DragScroll As Point
         Private Dragging As Boolean = False
+        Private Laying_Out As Boolean = False
         Private Band As Rectangle = Rectangle.Empty
 
         Public ReadOnly Property Magnifier As New Magnifier
@@ -134,7 +135,15 @@ Namespace Atalasoft.Imaging.WinControls
             End Get
             Set(ByVal value As ScrollBarVisibility)
                 _ScrollBarStyle = value
-                Layout_Bars()
+                ' Showing a bar paints at once under Mono, and a Paint handler may set the style
+                ' again: the nested call only stores it.
+                If Laying_Out Then Exit Property
+                Laying_Out = True
+                Try
+                    Layout_Bars()
+                Finally
+                    Laying_Out = False
+                End Try
                 Invalidate()
             End Set
         End Property

@@ -422,7 +422,15 @@ Namespace C1.Win.C1FlexGrid
     Public Class GridPrinter
         Public Property Footer() As String = ""
         Public Property FooterFont() As System.Drawing.Font = New System.Drawing.Font("Tahoma", 10)
-        Public ReadOnly Property PrintDocument() As New System.Drawing.Printing.PrintDocument
+        Private _PrintDocument As System.Drawing.Printing.PrintDocument
+
+        ' Made on first use: a PrintDocument reads the printer list, which every grid need not do.
+        Public ReadOnly Property PrintDocument() As System.Drawing.Printing.PrintDocument
+            Get
+                If _PrintDocument Is Nothing Then _PrintDocument = New System.Drawing.Printing.PrintDocument
+                Return _PrintDocument
+            End Get
+        End Property
     End Class
 
 #End Region

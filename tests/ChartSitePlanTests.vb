@@ -1,0 +1,627 @@
+Imports System.Data
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Threading
+
+' Tests of the chart and site plan windows (issue 8). As in the shell tests, the program is started
+' from its own start on one STA thread in an AppDomain of its own, and driven through its menus and
+' toolbar buttons; a watcher answers every dialog (message boxes, file dialogs, the chart options
+' dialog) on the program's thread. One project is built and analysed once for all these tests: one
+' soil layer, a 10 m x 10 m load of 100 kPa centred on (0, 0) applied at month 1, and two mesh
+' points, one at the centre and one 20 m away.
+
+#Region "Fixture"
+
+Public Class ChartSitePlanFixture
+    Implements IDisposable
+
+    Friend ReadOnly Driver As ChartSitePlanDriver
+    Friend ReadOnly Start_Error As String
+    Friend ReadOnly Work_Folder As String
+
+    Public Sub New()
+        Work_Folder = Path.Combine(Path.GetTempPath(), "UniSettle4-ChartTests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Work_Folder)
+        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 charts", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Driver = CType(Domain.CreateInstanceAndUnwrap(GetType(ChartSitePlanDriver).Assembly.FullName, GetType(ChartSitePlanDriver).FullName), ChartSitePlanDriver)
+        Start_Error = Driver.Start(Work_Folder)
+        If Start_Error = "" Then Start_Error = Driver.Run("Build_And_Analyse")
+    End Sub
+
+    ''' <summary>
+    ''' The program's thread is a background thread and goes with the process; its files are only
+    ''' removed.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Work_Folder, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+End Class
+
+<CollectionDefinition("ChartSitePlan")>
+Public Class ChartSitePlanCollection
+    Implements ICollectionFixture(Of ChartSitePlanFixture)
+End Class
+
+#End Region
+
+<Collection("ChartSitePlan")>
+Public Class ChartSitePlanTests
+
+    Private ReadOnly Fx As ChartSitePlanFixture
+
+    Public Sub New(ByVal Fx As ChartSitePlanFixture)
+        Me.Fx = Fx
+    End Sub
+
+    Private Sub Run(ByVal Scenario As String)
+        Assert.True(Fx.Start_Error = "", "Start-up or analysis failed: " & Fx.Start_Error)
+        Dim Result As String = Fx.Driver.Run(Scenario)
+        Assert.True(Result = "", Result)
+    End Sub
+
+    <Fact>
+    Public Sub Settlement_Charts_Hold_One_Series_Per_XY_Point_With_Computed_Values()
+        Run("Settlement_Charts")
+    End Sub
+
+    <Fact>
+    Public Sub Site_Plan_Shows_The_Load_Inside_Its_Outline()
+        Run("Site_Plan_Shows_Load")
+    End Sub
+
+    <Fact>
+    Public Sub Export_Chart_And_Export_Site_Plan_Write_Readable_Bitmaps()
+        Run("Export_Bitmaps")
+    End Sub
+
+    <Fact>
+    Public Sub Options_Dialog_Choice_Changes_The_Chart()
+        Run("Chart_Options")
+    End Sub
+
+End Class
+
+#Region "Driver (runs in the program's domain)"
+
+Public Class ChartSitePlanDriver
+    Inherits MarshalByRefObject
+
+    Private Main As Form
+    Private Program_Thread As Thread
+    Private Work_Folder As String
+    Private Load_Group As Integer
+
+    ' (part of caption or message, answer): a button caption, "file:<path>", or
+    ' "options:<quadrant>:<series to hide>" for the chart options dialog.
+    Private ReadOnly Rules As New List(Of String())
+    Private ReadOnly Seen As New List(Of String)
+    Private ReadOnly Unexpected As New List(Of String)
+    Private ReadOnly First_Seen As New Dictionary(Of Form, DateTime)
+    Private ReadOnly Gate As New Object
+    Private Checking As Integer = 0
+
+    Public Overrides Function InitializeLifetimeService() As Object
+        Return Nothing
+    End Function
+
+#Region "Start and dialogs"
+
+    Public Function Start(ByVal Folder As String) As String
+        Try
+            Work_Folder = Folder
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Folder, "data"))
+            Program_Thread = New Thread(Sub() Global.UniSettle4.My.MyApplication.Main(New String() {}))
+            Program_Thread.SetApartmentState(ApartmentState.STA)
+            Program_Thread.IsBackground = True
+            Program_Thread.Start()
+            Dim Watcher As New Thread(AddressOf Watch)
+            Watcher.IsBackground = True
+            Watcher.Start()
+            Dim Until As DateTime = DateTime.Now.AddSeconds(90)
+            Do
+                Thread.Sleep(200)
+                If Not Program_Thread.IsAlive Then Return "the program's thread ended during start-up"
+                Main = Find_Open_Form("frmMain")
+                If Main IsNot Nothing AndAlso Main.IsHandleCreated AndAlso Main.Visible Then Exit Do
+                If DateTime.Now > Until Then Return "no main window after 90 s; dialogs: " & String.Join(" / ", Unexpected)
+            Loop
+            ' The window shows while its Load still runs (it pumps messages); wait for the end of
+            ' the start sequence, whose new project would otherwise undo what the tests set up.
+            Do Until UI(Function() cAdmin.AppLog.Contains("Start-up complete."))
+                If DateTime.Now > Until Then Return "start-up did not complete in 90 s"
+                Thread.Sleep(200)
+            Loop
+            Return ""
+        Catch ex As Exception
+            Return ex.ToString
+        End Try
+    End Function
+
+    Private Function Find_Open_Form(ByVal Name As String) As Form
+        Try
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                If f IsNot Nothing AndAlso f.Name = Name Then Return f
+            Next
+        Catch ex As Exception
+        End Try
+        Return Nothing
+    End Function
+
+    Private Sub Watch()
+        Do
+            Thread.Sleep(100)
+            Dim m As Form = Main
+            If m Is Nothing OrElse Not m.IsHandleCreated Then Continue Do
+            If Interlocked.CompareExchange(Checking, 1, 0) <> 0 Then Continue Do
+            Try
+                m.BeginInvoke(New MethodInvoker(AddressOf Check_Dialogs))
+            Catch ex As Exception
+                Checking = 0
+            End Try
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' On the program's thread: answers the first modal dialog by the rules, or, after 3 s, with
+    ''' Cancel / No / OK as an unexpected one.
+    ''' </summary>
+    Private Sub Check_Dialogs()
+        Try
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                If f Is Nothing OrElse f.Name = "frmMain" Then Continue For
+                If Not (f.Visible AndAlso f.Modal) Then
+                    First_Seen.Remove(f)
+                    Continue For
+                End If
+                If Not First_Seen.ContainsKey(f) Then First_Seen(f) = DateTime.Now
+                Dim Text As String = f.Text & " | " & Message_Of(f)
+                Dim Rule() As String = Nothing
+                SyncLock Gate
+                    For Each r As String() In Rules
+                        If Text.IndexOf(r(0), StringComparison.OrdinalIgnoreCase) >= 0 Then Rule = r : Exit For
+                    Next
+                    If Rule IsNot Nothing Then
+                        Rules.Remove(Rule)
+                        Seen.Add(Text & " -> " & Rule(1))
+                    End If
+                End SyncLock
+                If Rule IsNot Nothing Then
+                    First_Seen.Remove(f)
+                    Answer(f, Rule(1))
+                ElseIf (DateTime.Now - First_Seen(f)).TotalSeconds > 3 Then
+                    SyncLock Gate
+                        Unexpected.Add(Text)
+                        Seen.Add(Text & " -> (unexpected)")
+                    End SyncLock
+                    First_Seen.Remove(f)
+                    If Not (Press(f, "Cancel") OrElse Press(f, "No") OrElse Press(f, "OK")) Then f.Close()
+                End If
+                Exit For
+            Next
+        Catch ex As Exception
+        Finally
+            Checking = 0
+        End Try
+    End Sub
+
+    Private Function Message_Of(ByVal f As Form) As String
+        Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        If fi IsNot Nothing Then Return CStr(fi.GetValue(f))
+        Dim Parts As New List(Of String)
+        For Each c As Control In All_Controls(f)
+            If TypeOf c Is Label AndAlso c.Text <> "" Then Parts.Add(c.Text)
+        Next
+        Return String.Join(" | ", Parts)
+    End Function
+
+    Private Sub Answer(ByVal f As Form, ByVal Reply As String)
+        If Reply.StartsWith("file:") Then
+            For Each c As Control In All_Controls(f)
+                If c.GetType() Is GetType(ComboBox) AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then
+                    c.Text = Reply.Substring(5)
+                    Exit For
+                End If
+            Next
+            If Not (Press(f, "Save") OrElse Press(f, "Open")) Then f.Close()
+        ElseIf Reply.StartsWith("options:") Then
+            ' The chart options dialog: pick the quadrant, untick one series, press OK.
+            Dim Parts() As String = Reply.Split(":"c)
+            For Each c As Control In All_Controls(f)
+                If c.Name = "Quadrant_" & Parts(1) Then CType(c, RadioButton).Checked = True
+                If c.Name = "Series_" & Parts(2) Then CType(c, CheckBox).Checked = False
+            Next
+            If Not Press(f, "OK") Then f.Close()
+        ElseIf Not Press(f, Reply) Then
+            f.Close()
+        End If
+    End Sub
+
+    Private Function Press(ByVal f As Form, ByVal Caption As String) As Boolean
+        For Each c As Control In All_Controls(f)
+            If TypeOf c Is Button AndAlso c.Visible AndAlso c.Enabled AndAlso
+               String.Equals(c.Text.Replace("&", ""), Caption, StringComparison.OrdinalIgnoreCase) Then
+                CType(c, Button).PerformClick()
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    Private Shared Function All_Controls(ByVal Parent As Control) As List(Of Control)
+        Dim List As New List(Of Control)
+        For Each c As Control In Parent.Controls
+            List.Add(c)
+            List.AddRange(All_Controls(c))
+        Next
+        Return List
+    End Function
+
+    Private Sub Expect(ByVal Key As String, ByVal Reply As String)
+        SyncLock Gate
+            Rules.Add(New String() {Key, Reply})
+        End SyncLock
+    End Sub
+
+    Private Function Seen_Text() As String
+        SyncLock Gate
+            Return String.Join(vbLf, Seen)
+        End SyncLock
+    End Function
+
+#End Region
+
+#Region "Helpers"
+
+    ''' <summary>
+    ''' Runs f on the program's thread and waits for it. The caller's execution context (and with
+    ''' it this thread's read-only culture) is not carried over, so f runs in the program's own
+    ''' culture, as a user's click does.
+    ''' </summary>
+    Private Function UI(Of T)(ByVal f As Func(Of T)) As T
+        Dim ar As IAsyncResult
+        Dim Flow As AsyncFlowControl = ExecutionContext.SuppressFlow()
+        Try
+            ar = Main.BeginInvoke(f)
+        Finally
+            Flow.Undo()
+        End Try
+        If Not ar.AsyncWaitHandle.WaitOne(180000) Then Throw New TimeoutException("the program's thread did not answer in 180 s; dialogs: " & Seen_Text())
+        Return CType(Main.EndInvoke(ar), T)
+    End Function
+
+    Private Sub UI(ByVal a As Action)
+        UI(Function()
+               a()
+               Return True
+           End Function)
+    End Sub
+
+    Private Sub Click_Menu(ByVal Action As String)
+        Dim Found As String = UI(Function()
+                                     For Each Item As ToolStripMenuItem In xDeclare.cMainMenu.myMenuItems
+                                         If Item IsNot Nothing AndAlso Item.Name = Action AndAlso Not Item.HasDropDownItems Then
+                                             If Not Item.Enabled Then Return "menu item " & Action & " is disabled"
+                                             Item.PerformClick()
+                                             Return ""
+                                         End If
+                                     Next
+                                     Return "no menu item " & Action
+                                 End Function)
+        If Found <> "" Then Throw New Exception(Found)
+    End Sub
+
+    Private Sub Set_Value(ByVal Value As Object, ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0, Optional ByVal DatasetID As Integer = 1)
+        UI(Sub() xDeclare.cVariables.Set_Base_Variable(Value, VarID, GroupID, ArrayID, DatasetID))
+    End Sub
+
+    ''' <summary>
+    ''' The chart's series as "label|display|x1;y1 x2;y2 ...", values rounded to 4 figures.
+    ''' </summary>
+    Private Function Chart_Series() As List(Of String)
+        Return UI(Function()
+                      Dim L As New List(Of String)
+                      Dim SL = Global.UniSettle4.My.MyProject.Forms.frmChart.cChart.ChartGroups(0).ChartData.SeriesList
+                      For i As Integer = 0 To SL.Count - 1
+                          Dim S = SL(i)
+                          Dim P As New List(Of String)
+                          For k As Integer = 0 To S.X.Length - 1
+                              P.Add(Round4(S.X(k)) & ";" & Round4(S.Y(k)))
+                          Next
+                          L.Add(S.Label & "|" & S.Display.ToString & "|" & String.Join(" ", P))
+                      Next
+                      Return L
+                  End Function)
+    End Function
+
+    Private Shared Function Round4(ByVal v As Double) As String
+        Return Math.Round(v, 4).ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The points (settlement; depth) the analysis stored for an XY point and result code, in
+    ''' display units, deepest last, as the chart should hold them.
+    ''' </summary>
+    Private Function Stored_Points(ByVal XYID As Integer, ByVal CalcID As Integer) As String
+        Return UI(Function()
+                      Dim ds As DataSet = CType(GetType(clsUser_Results).GetField("ds", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(xDeclare.cUser_Results), DataSet)
+                      Dim Method As String = xDeclare.cVariables.Get_Base_Variable(351, 0, 0, 1)
+                      Dim Stored As New Dictionary(Of Integer, String)
+                      For Each R As DataRow In ds.Tables("tResults").Select("fXYID = " & XYID & " AND fCalcID = " & CalcID & " AND fMethodID = " & Method)
+                          Stored(CInt(R("fMeshZ"))) = CStr(R("fValue"))
+                      Next
+                      ' Every depth of the mesh, as the output window lists them: a node just above a
+                      ' load level (ending in 9) is not shown, and a depth without a stored value
+                      ' shows 0.
+                      Dim P As New List(Of String)
+                      Dim n As Integer = xDeclare.Coord_Z(0)
+                      For i As Integer = 1 To n
+                          Dim Z As Integer = xDeclare.Coord_Z(i)
+                          If CStr(Z).EndsWith("9") AndAlso i < n Then Continue For
+                          Dim V As String = xDeclare.cVariables.xConvert_Double(If(Stored.ContainsKey(Z), Stored(Z), Nothing), 957, 2)
+                          Dim D As String = xDeclare.cVariables.xConvert_Double(CStr(Z), 951, 2)
+                          P.Add(Round4(Double.Parse(V)) & ";" & Round4(Double.Parse(D)))
+                      Next
+                      Return String.Join(" ", P)
+                  End Function)
+    End Function
+
+    ''' <summary>
+    ''' Opens a result window (which makes its chart the one shown), then the chart window.
+    ''' </summary>
+    Private Sub Show_Chart(ByVal Result_Window As String)
+        Click_Menu(Result_Window)
+        Click_Menu("Chart_Results")
+        UI(Sub() Application.DoEvents())
+        If Not UI(Function() Global.UniSettle4.My.MyProject.Forms.frmChart.Visible) Then Throw New Exception("the chart window is not shown")
+    End Sub
+
+    Private Function Temp_File(ByVal Name As String) As String
+        Return Path.Combine(Work_Folder, Name)
+    End Function
+
+    Private Sub Pause_For_Screenshot()
+        ' A developer can look at the windows: CHART_TESTS_PAUSE=<seconds>
+        Dim s As String = Environment.GetEnvironmentVariable("CHART_TESTS_PAUSE")
+        If Not String.IsNullOrEmpty(s) Then Thread.Sleep(CInt(s) * 1000)
+    End Sub
+
+#End Region
+
+#Region "Scenarios"
+
+    Public Function Run(ByVal Scenario As String) As String
+        SyncLock Gate
+            Rules.Clear()
+            Seen.Clear()
+            Unexpected.Clear()
+        End SyncLock
+        Try
+            Me.GetType().GetMethod(Scenario, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Me, Nothing)
+            If Unexpected.Count > 0 Then Return "unexpected dialogs: " & String.Join(" / ", Unexpected)
+            Return ""
+        Catch ex As TargetInvocationException
+            Return ex.InnerException.ToString & vbLf & "Dialogs:" & vbLf & Seen_Text()
+        Catch ex As Exception
+            Return ex.ToString & vbLf & "Dialogs:" & vbLf & Seen_Text()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The project of all these tests, analysed behind the licence check.
+    ''' </summary>
+    Private Sub Build_And_Analyse()
+        ' A load, added as the user does: select "Loads" and add a node.
+        UI(Sub() Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.Select_Node(140))
+        Click_Menu("Add_Node")
+        Load_Group = UI(Function()
+                            Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.Update_TreeInfo_Array()
+                            For i As Integer = 1 To xDeclare.TreeInfo(0).Count
+                                If xDeclare.TreeInfo(i).Name = "frmLoad" Then Return xDeclare.TreeInfo(i).GroupID
+                            Next
+                            Return -1
+                        End Function)
+        If Load_Group < 0 Then Throw New Exception("no load was added")
+        Set_Value("Rectangle", 607, Load_Group)
+        Set_Value("Enable", 605, Load_Group)
+        Set_Value("1", 604, Load_Group)
+        Set_Value("0", 645, Load_Group, 1) : Set_Value("0", 646, Load_Group, 1)
+        Set_Value("10", 624, Load_Group) : Set_Value("10", 627, Load_Group)
+        Set_Value("1", 640, Load_Group)
+        For k As Integer = 1 To 4
+            Set_Value("100000", 632, Load_Group, k)
+        Next
+
+        ' A 10 m layer, so the settlement profile has some depth.
+        Set_Value("10", xDeclare.kLayer_Thickness, 1100)
+
+        ' Two mesh points: the load's centre and 20 m away; the regular grid off.
+        Set_Value("0", 906, 401) : Set_Value("0", 907, 401)
+        Set_Value("2", 911, 401)
+        Set_Value("0", 912, 401, 1) : Set_Value("0", 913, 401, 1) : Set_Value("Centre", 914, 401, 1) : Set_Value("Enable", 915, 401, 1)
+        Set_Value("20", 912, 401, 2) : Set_Value("0", 913, 401, 2) : Set_Value("Far", 914, 401, 2) : Set_Value("Enable", 915, 401, 2)
+
+        UI(Sub() xDeclare.Application_Mode = "PROFESSIONAL")
+        Click_Menu("Analyze")
+        If UI(Function() xDeclare.Analysis_Marker) < 1 Then Throw New Exception("the analysis did not finish")
+        Clear_Unexpected()
+    End Sub
+
+    ''' <summary>
+    ''' Messages the analysis shows about the soil data (warnings) are not part of these tests.
+    ''' </summary>
+    Private Sub Clear_Unexpected()
+        SyncLock Gate
+            Unexpected.Clear()
+        End SyncLock
+    End Sub
+
+    Private Sub Settlement_Charts()
+        ' Differential settlement: one series per chosen XY point, each holding what the analysis
+        ' computed for that point (final settlement, 311), plus their difference.
+        Set_Value(1, 353, 0) : Set_Value(2, 354, 0)
+        Show_Chart("Settl_Diff")
+        Dim S As List(Of String) = Chart_Series()
+        Assert.Equal(3, S.Count)
+        Dim First As String = Stored_Points(1, 311), Second As String = Stored_Points(2, 311)
+        Assert.NotEqual("", First)
+        Assert.Equal(First, S(0).Split("|"c)(2))
+        Assert.Equal(Second, S(1).Split("|"c)(2))
+        ' The centre settles more than the far point.
+        Dim Top_Centre As Double = Double.Parse(First.Split(" "c)(0).Split(";"c)(0), Globalization.CultureInfo.InvariantCulture)
+        Dim Top_Far As Double = Double.Parse(Second.Split(" "c)(0).Split(";"c)(0), Globalization.CultureInfo.InvariantCulture)
+        Assert.True(Math.Abs(Top_Centre) > Math.Abs(Top_Far), "centre " & Top_Centre & ", far " & Top_Far)
+
+        ' Total settlement at each XY point in turn: the "Total" series holds that point's values.
+        For XY As Integer = 1 To 2
+            Set_Value(XY, 353, 0)
+            Show_Chart("Settl_Total")
+            S = Chart_Series()
+            Assert.Equal(4, S.Count)
+            Assert.StartsWith("Total|", S(3))
+            Assert.Equal(Stored_Points(XY, 311), S(3).Split("|"c)(2))
+        Next
+        Pause_For_Screenshot()
+    End Sub
+
+    ''' <summary>
+    ''' Loads only on the plan: the whole picture is then the load's box padded by 5 m, so the
+    ''' load's outline is known in pixels.
+    ''' </summary>
+    Private Sub Site_Plan_Shows_Load()
+        Show_Only_Loads()
+        Click_Menu("Site_Plan")
+        Dim Report As String = UI(Function()
+                                      Dim Cad As frmCad = Global.UniSettle4.My.MyProject.Forms.frmCad
+                                      If Not Cad.Visible Then Return "the site plan window is not shown"
+                                      Dim B As Bitmap = TryCast(Cad.img1.Image, Bitmap)
+                                      If B Is Nothing Then Return "the viewer holds no bitmap"
+                                      Return Check_Plan(B)
+                                  End Function)
+        Assert.True(Report = "", Report)
+        Pause_For_Screenshot()
+    End Sub
+
+    Private Sub Show_Only_Loads()
+        For VarID As Integer = 60 To 68
+            Set_Value(VarID = 60, VarID, 1, 0, 0)
+        Next
+        UI(Sub() xDeclare.Site_Plan_Marker = True)
+    End Sub
+
+    ''' <summary>
+    ''' The load spans -5..5 m both ways, the padded page -10..10 m, so 2700 pixels cover 20 m
+    ''' and the page is 3300 x 3300 with a 300 pixel margin.
+    ''' </summary>
+    Private Shared Function Check_Plan(ByVal B As Bitmap) As String
+        If B.Width <> 3300 Or B.Height <> 3300 Then Return "plan size " & B.Width & " x " & B.Height
+        Dim Px = Function(m As Double) CInt((m * 1000 + 10000) / (20000 / 2700.0)) + 300
+        Dim Py = Function(m As Double) CInt((10000 - m * 1000) / (20000 / 2700.0)) + 300
+        Dim White As Integer = Color.White.ToArgb()
+        Dim s As New List(Of String)
+        For Each P As Double() In {New Double() {0, 0}, New Double() {-4, -4}, New Double() {4, 3}, New Double() {-3, 4.5}}
+            Dim C As Color = B.GetPixel(Px(P(0)), Py(P(1)))
+            If C.ToArgb() = White Then s.Add("background at (" & P(0) & ", " & P(1) & ") inside the load")
+            If C.B <= C.R Then s.Add("not the load's blue at (" & P(0) & ", " & P(1) & "): " & C.ToString)
+        Next
+        For Each P As Double() In {New Double() {-8, -8}, New Double() {7, 0}, New Double() {0, -7}}
+            If B.GetPixel(Px(P(0)), Py(P(1))).ToArgb() <> White Then s.Add("drawing outside the load at (" & P(0) & ", " & P(1) & ")")
+        Next
+        ' The outline itself, on the left edge
+        If B.GetPixel(Px(-5), Py(0)).ToArgb() = White Then s.Add("no outline at x = -5 m")
+        Return String.Join("; ", s)
+    End Function
+
+    Private Sub Export_Bitmaps()
+        ' Chart: the bitmap is the chart as shown.
+        Show_Chart("Settl_Total")
+        Dim Size As Size = UI(Function() Global.UniSettle4.My.MyProject.Forms.frmChart.cChart.Size)
+        Dim File As String = Temp_File("chart " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".bmp")
+        Expect("Export Chart", "file:" & File)
+        Click_Menu("Export_Chart")
+        Assert.True(IO.File.Exists(File), "no chart file; dialogs: " & Seen_Text())
+        Using B As New Bitmap(File)
+            Assert.Equal(Size, B.Size)
+            Assert.True(Count_Colours(B) > 3, "the exported chart is blank")
+        End Using
+
+        ' Site plan: the full drawing, whatever the viewer's zoom.
+        Show_Only_Loads()
+        File = Temp_File("plan " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".bmp")
+        Expect("Export Site Plan", "file:" & File)
+        Click_Menu("Export_Site_Plan")
+        Assert.True(IO.File.Exists(File), "no site plan file; dialogs: " & Seen_Text())
+        Using B As New Bitmap(File)
+            Dim Report As String = Check_Plan(B)
+            Assert.True(Report = "", Report)
+        End Using
+    End Sub
+
+    Private Shared Function Count_Colours(ByVal B As Bitmap) As Integer
+        Dim Seen As New HashSet(Of Integer)
+        For x As Integer = 0 To B.Width - 1 Step 3
+            For y As Integer = 0 To B.Height - 1 Step 3
+                Seen.Add(B.GetPixel(x, y).ToArgb())
+                If Seen.Count > 10 Then Return Seen.Count
+            Next
+        Next
+        Return Seen.Count
+    End Function
+
+    ''' <summary>
+    ''' The Chart Options button: the dialog's quadrant and series choices reach the chart.
+    ''' </summary>
+    Private Sub Chart_Options()
+        Show_Chart("Settl_Total")
+        Dim Before As List(Of String) = Chart_Series()
+        Assert.StartsWith("Immediate|Show|", Before(0))
+        ' Quadrant 1: X along the bottom, Y up, neither reversed.
+        Expect("Chart Options", "options:1:0")
+        Dim Clicked As String = UI(Function()
+                                       For Each Bar As ToolStrip In Global.UniSettle4.My.MyProject.Forms.frmChart.Controls.OfType(Of ToolStrip)()
+                                           For Each Item As ToolStripItem In Bar.Items
+                                               If Item.Name = "Chart_Options" Then Item.PerformClick() : Return ""
+                                           Next
+                                       Next
+                                       Return "no Chart Options button"
+                                   End Function)
+        Assert.Equal("", Clicked)
+        Assert.Contains("Chart Options", Seen_Text())
+
+        Dim After As List(Of String) = Chart_Series()
+        Assert.StartsWith("Immediate|Exclude|", After(0))
+        Assert.StartsWith("Total|Show|", After(3))
+        Dim Axes As String = UI(Function()
+                                    Dim A = Global.UniSettle4.My.MyProject.Forms.frmChart.cChart.ChartArea
+                                    Return A.AxisX.Compass.ToString & " " & A.AxisX.Reversed & " " & A.AxisY.Compass.ToString & " " & A.AxisY.Reversed
+                                End Function)
+        Assert.Equal("South False West False", Axes)
+        Assert.Equal("1", UI(Function() xDeclare.cVariables.Get_Base_Variable(75, 4, 0, 1)))
+        Assert.False(CBool(UI(Function() xDeclare.cVariables.Get_Base_Variable(76, 4, 0, 1))))
+        Pause_For_Screenshot()
+
+        ' Cancel changes nothing.
+        Expect("Chart Options", "Cancel")
+        UI(Sub()
+               For Each Bar As ToolStrip In Global.UniSettle4.My.MyProject.Forms.frmChart.Controls.OfType(Of ToolStrip)()
+                   For Each Item As ToolStripItem In Bar.Items
+                       If Item.Name = "Chart_Options" Then Item.PerformClick()
+                   Next
+               Next
+           End Sub)
+        Assert.Equal("1", UI(Function() xDeclare.cVariables.Get_Base_Variable(75, 4, 0, 1)))
+        Assert.StartsWith("Immediate|Exclude|", Chart_Series()(0))
+
+        ' Back to the defaults for the other tests.
+        Set_Value(4, 75, 4)
+        Set_Value(True, 76, 4, 0)
+    End Sub
+
+#End Region
+
+End Class
+
+#End Region
