@@ -20,12 +20,20 @@ Public Class ChartSitePlanFixture
     Friend ReadOnly Work_Folder As String
 
     Public Sub New()
-        Work_Folder = Path.Combine(Path.GetTempPath(), "UniSettle4-ChartTests-" & Guid.NewGuid().ToString("N"))
+        Me.New(GetType(ChartSitePlanDriver), "Build_And_Analyse")
+    End Sub
+
+    ''' <summary>
+    ''' Starts the program under a driver of type Driver_Type (this driver or one derived from it)
+    ''' and runs its set-up scenario.
+    ''' </summary>
+    Protected Sub New(ByVal Driver_Type As Type, ByVal Scenario As String)
+        Work_Folder = Path.Combine(Path.GetTempPath(), "UniSettle4-" & Driver_Type.Name & "-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Work_Folder)
-        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 charts", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        Driver = CType(Domain.CreateInstanceAndUnwrap(GetType(ChartSitePlanDriver).Assembly.FullName, GetType(ChartSitePlanDriver).FullName), ChartSitePlanDriver)
+        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 " & Driver_Type.Name, Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Driver = CType(Domain.CreateInstanceAndUnwrap(Driver_Type.Assembly.FullName, Driver_Type.FullName), ChartSitePlanDriver)
         Start_Error = Driver.Start(Work_Folder)
-        If Start_Error = "" Then Start_Error = Driver.Run("Build_And_Analyse")
+        If Start_Error = "" Then Start_Error = Driver.Run(Scenario)
     End Sub
 
     ''' <summary>
@@ -260,13 +268,13 @@ Public Class ChartSitePlanDriver
         Return List
     End Function
 
-    Private Sub Expect(ByVal Key As String, ByVal Reply As String)
+    Friend Sub Expect(ByVal Key As String, ByVal Reply As String)
         SyncLock Gate
             Rules.Add(New String() {Key, Reply})
         End SyncLock
     End Sub
 
-    Private Function Seen_Text() As String
+    Friend Function Seen_Text() As String
         SyncLock Gate
             Return String.Join(vbLf, Seen)
         End SyncLock
@@ -281,7 +289,7 @@ Public Class ChartSitePlanDriver
     ''' it this thread's read-only culture) is not carried over, so f runs in the program's own
     ''' culture, as a user's click does.
     ''' </summary>
-    Private Function UI(Of T)(ByVal f As Func(Of T)) As T
+    Friend Function UI(Of T)(ByVal f As Func(Of T)) As T
         Dim ar As IAsyncResult
         Dim Flow As AsyncFlowControl = ExecutionContext.SuppressFlow()
         Try
@@ -293,14 +301,14 @@ Public Class ChartSitePlanDriver
         Return CType(Main.EndInvoke(ar), T)
     End Function
 
-    Private Sub UI(ByVal a As Action)
+    Friend Sub UI(ByVal a As Action)
         UI(Function()
                a()
                Return True
            End Function)
     End Sub
 
-    Private Sub Click_Menu(ByVal Action As String)
+    Friend Sub Click_Menu(ByVal Action As String)
         Dim Found As String = UI(Function()
                                      For Each Item As ToolStripMenuItem In xDeclare.cMainMenu.myMenuItems
                                          If Item IsNot Nothing AndAlso Item.Name = Action AndAlso Not Item.HasDropDownItems Then
@@ -314,9 +322,30 @@ Public Class ChartSitePlanDriver
         If Found <> "" Then Throw New Exception(Found)
     End Sub
 
-    Private Sub Set_Value(ByVal Value As Object, ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0, Optional ByVal DatasetID As Integer = 1)
+    Friend Sub Set_Value(ByVal Value As Object, ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0, Optional ByVal DatasetID As Integer = 1)
         UI(Sub() xDeclare.cVariables.Set_Base_Variable(Value, VarID, GroupID, ArrayID, DatasetID))
     End Sub
+
+    ''' <summary>
+    ''' Adds a node under a tree folder (140 loads, 150 excavations, ...) as the user does: the
+    ''' folder is selected and Add Node clicked. Returns the new group's ID.
+    ''' </summary>
+    Friend Function Add_Node(ByVal Folder As Integer, ByVal Form_Name As String) As Integer
+        Dim Groups = Function() UI(Function()
+                                       Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.Update_TreeInfo_Array()
+                                       Dim L As New List(Of Integer)
+                                       For i As Integer = 1 To xDeclare.TreeInfo(0).Count
+                                           If xDeclare.TreeInfo(i).Name = Form_Name Then L.Add(xDeclare.TreeInfo(i).GroupID)
+                                       Next
+                                       Return L
+                                   End Function)
+        Dim Before As List(Of Integer) = Groups()
+        UI(Sub() Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.Select_Node(Folder))
+        Click_Menu("Add_Node")
+        Dim Added As List(Of Integer) = Groups().Except(Before).ToList()
+        If Added.Count <> 1 Then Throw New Exception("no " & Form_Name & " was added")
+        Return Added(0)
+    End Function
 
     ''' <summary>
     ''' The chart's series as "label|display|x1;y1 x2;y2 ...", values rounded to 4 figures.
@@ -379,7 +408,7 @@ Public Class ChartSitePlanDriver
         If Not UI(Function() Global.UniSettle4.My.MyProject.Forms.frmChart.Visible) Then Throw New Exception("the chart window is not shown")
     End Sub
 
-    Private Function Temp_File(ByVal Name As String) As String
+    Friend Function Temp_File(ByVal Name As String) As String
         Return Path.Combine(Work_Folder, Name)
     End Function
 
@@ -414,17 +443,8 @@ Public Class ChartSitePlanDriver
     ''' The project of all these tests, analysed behind the licence check.
     ''' </summary>
     Private Sub Build_And_Analyse()
-        ' A load, added as the user does: select "Loads" and add a node.
-        UI(Sub() Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.Select_Node(140))
-        Click_Menu("Add_Node")
-        Load_Group = UI(Function()
-                            Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.Update_TreeInfo_Array()
-                            For i As Integer = 1 To xDeclare.TreeInfo(0).Count
-                                If xDeclare.TreeInfo(i).Name = "frmLoad" Then Return xDeclare.TreeInfo(i).GroupID
-                            Next
-                            Return -1
-                        End Function)
-        If Load_Group < 0 Then Throw New Exception("no load was added")
+        ' A load, added as the user does.
+        Load_Group = Add_Node(140, "frmLoad")
         Set_Value("Rectangle", 607, Load_Group)
         Set_Value("Enable", 605, Load_Group)
         Set_Value("1", 604, Load_Group)
@@ -453,7 +473,7 @@ Public Class ChartSitePlanDriver
     ''' <summary>
     ''' Messages the analysis shows about the soil data (warnings) are not part of these tests.
     ''' </summary>
-    Private Sub Clear_Unexpected()
+    Friend Sub Clear_Unexpected()
         SyncLock Gate
             Unexpected.Clear()
         End SyncLock

@@ -235,8 +235,9 @@ Public Class PrintingHelpDriver
                 Perform_Menu_Action("User_Manual", -1)
                 Perform_Menu_Action("Visit_Website", -1)
             End Sub, AddressOf Close_Dialog))
-        Dim Requests = Stub_Requests(Before + 2).Skip(Before)
-        Assert.Equal({"xdg-open " & MyApp.User_Manual_Path, "xdg-open " & MyApp.Website_Home_URL}, Requests)
+        ' The two openers run side by side, so their requests may be logged in either order.
+        Dim Requests = Stub_Requests(Before + 2).Skip(Before).OrderBy(Function(s) s)
+        Assert.Equal({"xdg-open " & MyApp.User_Manual_Path, "xdg-open " & MyApp.Website_Home_URL}.OrderBy(Function(s) s), Requests)
         Assert.True(File.Exists(MyApp.User_Manual_Path), MyApp.User_Manual_Path)
     End Sub
 
