@@ -206,9 +206,9 @@ Public Class frmOutput
         Panel.Dock = DockStyle.Fill
         Panel.RowCount = 2
         Panel.ColumnCount = 1
-        ' Only the first panel row gets a style, so the toolbar row auto-sizes to the strip and
-        ' the grid fills the rest.
+        ' The toolbar row auto-sizes to the strip and the grid row fills the rest.
         Panel.RowStyles.Add(New System.Windows.Forms.RowStyle(SizeType.AutoSize))
+        Panel.RowStyles.Add(New System.Windows.Forms.RowStyle(SizeType.Percent, 100))
         Panel.Controls.Add(Me.ToolStrip, 0, 0)
         Panel.Controls.Add(Me.grid, 0, 1)
 

@@ -13,38 +13,10 @@ Imports System.Threading
 #Region "Fixture"
 
 Public Class ChartSitePlanFixture
-    Implements IDisposable
-
-    Friend ReadOnly Driver As ChartSitePlanDriver
-    Friend ReadOnly Start_Error As String
-    Friend ReadOnly Work_Folder As String
+    Inherits ProgramFixture
 
     Public Sub New()
-        Me.New(GetType(ChartSitePlanDriver), "Build_And_Analyse")
-    End Sub
-
-    ''' <summary>
-    ''' Starts the program under a driver of type Driver_Type (this driver or one derived from it)
-    ''' and runs its set-up scenario.
-    ''' </summary>
-    Protected Sub New(ByVal Driver_Type As Type, ByVal Scenario As String)
-        Work_Folder = Path.Combine(Path.GetTempPath(), "UniSettle4-" & Driver_Type.Name & "-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Work_Folder)
-        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 " & Driver_Type.Name, Nothing, AppDomain.CurrentDomain.SetupInformation)
-        Driver = CType(Domain.CreateInstanceAndUnwrap(Driver_Type.Assembly.FullName, Driver_Type.FullName), ChartSitePlanDriver)
-        Start_Error = Driver.Start(Work_Folder)
-        If Start_Error = "" Then Start_Error = Driver.Run(Scenario)
-    End Sub
-
-    ''' <summary>
-    ''' The program's thread is a background thread and goes with the process; its files are only
-    ''' removed.
-    ''' </summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            Directory.Delete(Work_Folder, True)
-        Catch ex As Exception
-        End Try
+        MyBase.New(GetType(ChartSitePlanDriver), "Build_And_Analyse")
     End Sub
 
 End Class
@@ -95,232 +67,15 @@ End Class
 
 #Region "Driver (runs in the program's domain)"
 
+''' <summary>
+''' The shared driver (ProgramDriver) with this file's project and scenarios.
+''' </summary>
 Public Class ChartSitePlanDriver
-    Inherits MarshalByRefObject
+    Inherits ProgramDriver
 
-    Private Main As Form
-    Private Program_Thread As Thread
-    Private Work_Folder As String
     Private Load_Group As Integer
 
-    ' (part of caption or message, answer): a button caption, "file:<path>", or
-    ' "options:<quadrant>:<series to hide>" for the chart options dialog.
-    Private ReadOnly Rules As New List(Of String())
-    Private ReadOnly Seen As New List(Of String)
-    Private ReadOnly Unexpected As New List(Of String)
-    Private ReadOnly First_Seen As New Dictionary(Of Form, DateTime)
-    Private ReadOnly Gate As New Object
-    Private Checking As Integer = 0
-
-    Public Overrides Function InitializeLifetimeService() As Object
-        Return Nothing
-    End Function
-
-#Region "Start and dialogs"
-
-    Public Function Start(ByVal Folder As String) As String
-        Try
-            Work_Folder = Folder
-            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Folder, "data"))
-            Program_Thread = New Thread(Sub() Global.UniSettle4.My.MyApplication.Main(New String() {}))
-            Program_Thread.SetApartmentState(ApartmentState.STA)
-            Program_Thread.IsBackground = True
-            Program_Thread.Start()
-            Dim Watcher As New Thread(AddressOf Watch)
-            Watcher.IsBackground = True
-            Watcher.Start()
-            Dim Until As DateTime = DateTime.Now.AddSeconds(90)
-            Do
-                Thread.Sleep(200)
-                If Not Program_Thread.IsAlive Then Return "the program's thread ended during start-up"
-                Main = Find_Open_Form("frmMain")
-                If Main IsNot Nothing AndAlso Main.IsHandleCreated AndAlso Main.Visible Then Exit Do
-                If DateTime.Now > Until Then Return "no main window after 90 s; dialogs: " & String.Join(" / ", Unexpected)
-            Loop
-            ' The window shows while its Load still runs (it pumps messages); wait for the end of
-            ' the start sequence, whose new project would otherwise undo what the tests set up.
-            Do Until UI(Function() cAdmin.AppLog.Contains("Start-up complete."))
-                If DateTime.Now > Until Then Return "start-up did not complete in 90 s"
-                Thread.Sleep(200)
-            Loop
-            Return ""
-        Catch ex As Exception
-            Return ex.ToString
-        End Try
-    End Function
-
-    Private Function Find_Open_Form(ByVal Name As String) As Form
-        Try
-            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                If f IsNot Nothing AndAlso f.Name = Name Then Return f
-            Next
-        Catch ex As Exception
-        End Try
-        Return Nothing
-    End Function
-
-    Private Sub Watch()
-        Do
-            Thread.Sleep(100)
-            Dim m As Form = Main
-            If m Is Nothing OrElse Not m.IsHandleCreated Then Continue Do
-            If Interlocked.CompareExchange(Checking, 1, 0) <> 0 Then Continue Do
-            Try
-                m.BeginInvoke(New MethodInvoker(AddressOf Check_Dialogs))
-            Catch ex As Exception
-                Checking = 0
-            End Try
-        Loop
-    End Sub
-
-    ''' <summary>
-    ''' On the program's thread: answers the first modal dialog by the rules, or, after 3 s, with
-    ''' Cancel / No / OK as an unexpected one.
-    ''' </summary>
-    Private Sub Check_Dialogs()
-        Try
-            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                If f Is Nothing OrElse f.Name = "frmMain" Then Continue For
-                If Not (f.Visible AndAlso f.Modal) Then
-                    First_Seen.Remove(f)
-                    Continue For
-                End If
-                If Not First_Seen.ContainsKey(f) Then First_Seen(f) = DateTime.Now
-                Dim Text As String = f.Text & " | " & Message_Of(f)
-                Dim Rule() As String = Nothing
-                SyncLock Gate
-                    For Each r As String() In Rules
-                        If Text.IndexOf(r(0), StringComparison.OrdinalIgnoreCase) >= 0 Then Rule = r : Exit For
-                    Next
-                    If Rule IsNot Nothing Then
-                        Rules.Remove(Rule)
-                        Seen.Add(Text & " -> " & Rule(1))
-                    End If
-                End SyncLock
-                If Rule IsNot Nothing Then
-                    First_Seen.Remove(f)
-                    Answer(f, Rule(1))
-                ElseIf (DateTime.Now - First_Seen(f)).TotalSeconds > 3 Then
-                    SyncLock Gate
-                        Unexpected.Add(Text)
-                        Seen.Add(Text & " -> (unexpected)")
-                    End SyncLock
-                    First_Seen.Remove(f)
-                    If Not (Press(f, "Cancel") OrElse Press(f, "No") OrElse Press(f, "OK")) Then f.Close()
-                End If
-                Exit For
-            Next
-        Catch ex As Exception
-        Finally
-            Checking = 0
-        End Try
-    End Sub
-
-    Private Function Message_Of(ByVal f As Form) As String
-        Dim fi As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-        If fi IsNot Nothing Then Return CStr(fi.GetValue(f))
-        Dim Parts As New List(Of String)
-        For Each c As Control In All_Controls(f)
-            If TypeOf c Is Label AndAlso c.Text <> "" Then Parts.Add(c.Text)
-        Next
-        Return String.Join(" | ", Parts)
-    End Function
-
-    Private Sub Answer(ByVal f As Form, ByVal Reply As String)
-        If Reply.StartsWith("file:") Then
-            For Each c As Control In All_Controls(f)
-                If c.GetType() Is GetType(ComboBox) AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then
-                    c.Text = Reply.Substring(5)
-                    Exit For
-                End If
-            Next
-            If Not (Press(f, "Save") OrElse Press(f, "Open")) Then f.Close()
-        ElseIf Reply.StartsWith("options:") Then
-            ' The chart options dialog: pick the quadrant, untick one series, press OK.
-            Dim Parts() As String = Reply.Split(":"c)
-            For Each c As Control In All_Controls(f)
-                If c.Name = "Quadrant_" & Parts(1) Then CType(c, RadioButton).Checked = True
-                If c.Name = "Series_" & Parts(2) Then CType(c, CheckBox).Checked = False
-            Next
-            If Not Press(f, "OK") Then f.Close()
-        ElseIf Not Press(f, Reply) Then
-            f.Close()
-        End If
-    End Sub
-
-    Private Function Press(ByVal f As Form, ByVal Caption As String) As Boolean
-        For Each c As Control In All_Controls(f)
-            If TypeOf c Is Button AndAlso c.Visible AndAlso c.Enabled AndAlso
-               String.Equals(c.Text.Replace("&", ""), Caption, StringComparison.OrdinalIgnoreCase) Then
-                CType(c, Button).PerformClick()
-                Return True
-            End If
-        Next
-        Return False
-    End Function
-
-    Private Shared Function All_Controls(ByVal Parent As Control) As List(Of Control)
-        Dim List As New List(Of Control)
-        For Each c As Control In Parent.Controls
-            List.Add(c)
-            List.AddRange(All_Controls(c))
-        Next
-        Return List
-    End Function
-
-    Friend Sub Expect(ByVal Key As String, ByVal Reply As String)
-        SyncLock Gate
-            Rules.Add(New String() {Key, Reply})
-        End SyncLock
-    End Sub
-
-    Friend Function Seen_Text() As String
-        SyncLock Gate
-            Return String.Join(vbLf, Seen)
-        End SyncLock
-    End Function
-
-#End Region
-
 #Region "Helpers"
-
-    ''' <summary>
-    ''' Runs f on the program's thread and waits for it. The caller's execution context (and with
-    ''' it this thread's read-only culture) is not carried over, so f runs in the program's own
-    ''' culture, as a user's click does.
-    ''' </summary>
-    Friend Function UI(Of T)(ByVal f As Func(Of T)) As T
-        Dim ar As IAsyncResult
-        Dim Flow As AsyncFlowControl = ExecutionContext.SuppressFlow()
-        Try
-            ar = Main.BeginInvoke(f)
-        Finally
-            Flow.Undo()
-        End Try
-        If Not ar.AsyncWaitHandle.WaitOne(180000) Then Throw New TimeoutException("the program's thread did not answer in 180 s; dialogs: " & Seen_Text())
-        Return CType(Main.EndInvoke(ar), T)
-    End Function
-
-    Friend Sub UI(ByVal a As Action)
-        UI(Function()
-               a()
-               Return True
-           End Function)
-    End Sub
-
-    Friend Sub Click_Menu(ByVal Action As String)
-        Dim Found As String = UI(Function()
-                                     For Each Item As ToolStripMenuItem In xDeclare.cMainMenu.myMenuItems
-                                         If Item IsNot Nothing AndAlso Item.Name = Action AndAlso Not Item.HasDropDownItems Then
-                                             If Not Item.Enabled Then Return "menu item " & Action & " is disabled"
-                                             Item.PerformClick()
-                                             Return ""
-                                         End If
-                                     Next
-                                     Return "no menu item " & Action
-                                 End Function)
-        If Found <> "" Then Throw New Exception(Found)
-    End Sub
 
     Friend Sub Set_Value(ByVal Value As Object, ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0, Optional ByVal DatasetID As Integer = 1)
         UI(Sub() xDeclare.cVariables.Set_Base_Variable(Value, VarID, GroupID, ArrayID, DatasetID))
@@ -408,10 +163,6 @@ Public Class ChartSitePlanDriver
         If Not UI(Function() Global.UniSettle4.My.MyProject.Forms.frmChart.Visible) Then Throw New Exception("the chart window is not shown")
     End Sub
 
-    Friend Function Temp_File(ByVal Name As String) As String
-        Return Path.Combine(Work_Folder, Name)
-    End Function
-
     Private Sub Pause_For_Screenshot()
         ' A developer can look at the windows: CHART_TESTS_PAUSE=<seconds>
         Dim s As String = Environment.GetEnvironmentVariable("CHART_TESTS_PAUSE")
@@ -421,23 +172,6 @@ Public Class ChartSitePlanDriver
 #End Region
 
 #Region "Scenarios"
-
-    Public Function Run(ByVal Scenario As String) As String
-        SyncLock Gate
-            Rules.Clear()
-            Seen.Clear()
-            Unexpected.Clear()
-        End SyncLock
-        Try
-            Me.GetType().GetMethod(Scenario, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Me, Nothing)
-            If Unexpected.Count > 0 Then Return "unexpected dialogs: " & String.Join(" / ", Unexpected)
-            Return ""
-        Catch ex As TargetInvocationException
-            Return ex.InnerException.ToString & vbLf & "Dialogs:" & vbLf & Seen_Text()
-        Catch ex As Exception
-            Return ex.ToString & vbLf & "Dialogs:" & vbLf & Seen_Text()
-        End Try
-    End Function
 
     ''' <summary>
     ''' The project of all these tests, analysed behind the licence check.
@@ -468,15 +202,6 @@ Public Class ChartSitePlanDriver
         Click_Menu("Analyze")
         If UI(Function() xDeclare.Analysis_Marker) < 1 Then Throw New Exception("the analysis did not finish")
         Clear_Unexpected()
-    End Sub
-
-    ''' <summary>
-    ''' Messages the analysis shows about the soil data (warnings) are not part of these tests.
-    ''' </summary>
-    Friend Sub Clear_Unexpected()
-        SyncLock Gate
-            Unexpected.Clear()
-        End SyncLock
     End Sub
 
     Private Sub Settlement_Charts()

@@ -9,21 +9,10 @@ Imports System.Threading
 #Region "Fixture"
 
 Public Class PrintingHelpFixture
-    Implements IDisposable
-
-    Friend ReadOnly Driver As PrintingHelpDriver
-    Friend ReadOnly Start_Error As String
+    Inherits ProgramFixture
 
     Public Sub New()
-        Dim Folder As String = Path.Combine(Path.GetTempPath(), "UniSettle4-PrintTests-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Folder)
-        Dim Domain As AppDomain = AppDomain.CreateDomain("UniSettle4 printing", Nothing, AppDomain.CurrentDomain.SetupInformation)
-        Driver = CType(Domain.CreateInstanceAndUnwrap(GetType(PrintingHelpDriver).Assembly.FullName, GetType(PrintingHelpDriver).FullName), PrintingHelpDriver)
-        Start_Error = Driver.Start(Folder)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Driver.Shut_Down()
+        MyBase.New(GetType(PrintingHelpDriver))
     End Sub
 
 End Class
@@ -47,6 +36,9 @@ Public Class PrintingHelpTests
     Private Sub Run(ByVal Scenario As String)
         Assert.True(Fx.Start_Error = "", "Start-up failed: " & Fx.Start_Error)
         Dim Result As String = Fx.Driver.Run(Scenario)
+        ' Mono's printer list, rebuilt on every PrinterSettings, now and then fails with "Item has
+        ' already been added"; the scenario is then run once more.
+        If Result.StartsWith("Item has already been added") Then Result = Fx.Driver.Run(Scenario)
         Assert.True(Result = "", Result)
     End Sub
 
@@ -95,20 +87,17 @@ End Class
 
 #Region "Driver (runs in the program's domain)"
 
+''' <summary>
+''' The shared driver (ProgramDriver), started with the desktop's stand-ins first on the PATH; its
+''' scenarios run whole on the program's thread, their dialogs answered by With_Dialogs.
+''' </summary>
 Public Class PrintingHelpDriver
-    Inherits MarshalByRefObject
+    Inherits ProgramDriver
 
-    Private Main As Form
-    Private Program_Thread As Thread
     Private Stub_Log As String
 
-    Public Overrides Function InitializeLifetimeService() As Object
-        Return Nothing
-    End Function
-
-    Public Function Start(ByVal Folder As String) As String
+    Public Overrides Function Start(ByVal Folder As String) As String
         Try
-            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Folder, "data"))
             Dim Repo As String = AppDomain.CurrentDomain.BaseDirectory
             Do Until Directory.Exists(Path.Combine(Repo, "stubs", "Desktop"))
                 Repo = Path.GetDirectoryName(Repo.TrimEnd(Path.DirectorySeparatorChar))
@@ -117,51 +106,25 @@ Public Class PrintingHelpDriver
             Stub_Log = Path.Combine(Folder, "desktop.log")
             Environment.SetEnvironmentVariable("DESKTOP_STUB_LOG", Stub_Log)
             Environment.SetEnvironmentVariable("DESKTOP_STUB_SHOW", "0")
-
-            Program_Thread = New Thread(Sub() Global.UniSettle4.My.MyApplication.Main(New String() {}))
-            Program_Thread.SetApartmentState(ApartmentState.STA)
-            Program_Thread.IsBackground = True
-            Program_Thread.Start()
-            Dim Until As Date = Now.AddSeconds(90)
-            Do
-                Thread.Sleep(200)
-                If Not Program_Thread.IsAlive Then Return "the program's thread ended during start-up"
-                Main = Application.OpenForms.Cast(Of Form)().ToArray().FirstOrDefault(Function(f) f IsNot Nothing AndAlso f.Name = "frmMain")
-                If Main IsNot Nothing AndAlso Main.IsHandleCreated AndAlso Main.Visible Then
-                    ' A message box still open means the start sequence stopped on an error.
-                    Thread.Sleep(1000)
-                    Return CStr(Main.Invoke(New Func(Of String)(
-                        Function() String.Join(" / ", Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).Select(Function(f) f.Text & ": " & CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(f)))))))
-                End If
-            Loop Until Now > Until
-            Return "no main window after 90 s"
         Catch ex As Exception
             Return ex.ToString
         End Try
+        Return MyBase.Start(Folder)
     End Function
 
-    Public Sub Shut_Down()
-        Try
-            If Main IsNot Nothing AndAlso Main.IsHandleCreated Then Main.BeginInvoke(New MethodInvoker(AddressOf Application.ExitThread))
-            Program_Thread.Join(10000)
-        Catch ex As Exception
-        End Try
-    End Sub
-
     ''' <summary>
-    ''' Runs the scenario (a method of this class) on the program's thread; "" means it passed.
+    ''' Runs the scenario (a public method of this class) on the program's thread; "" means it passed.
     ''' </summary>
-    Public Function Run(ByVal Scenario As String) As String
-        Return CStr(Main.Invoke(New Func(Of String)(
-            Function()
-                Try
-                    CallByName(Me, Scenario, CallType.Method)
-                    Return ""
-                Catch ex As Exception
-                    Dim e As Exception = If(ex.InnerException, ex)
-                    Return e.Message & vbLf & e.StackTrace
-                End Try
-            End Function)))
+    Public Overrides Function Run(ByVal Scenario As String) As String
+        Return UI(Function()
+                      Try
+                          CallByName(Me, Scenario, CallType.Method)
+                          Return ""
+                      Catch ex As Exception
+                          Dim e As Exception = If(ex.InnerException, ex)
+                          Return e.Message & vbLf & e.StackTrace
+                      End Try
+                  End Function)
     End Function
 
 #Region "Scenarios"

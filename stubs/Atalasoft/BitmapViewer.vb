@@ -204,10 +204,11 @@ Namespace Atalasoft.Imaging.WinControls
         Private Sub Set_Bar(ByVal B As ScrollBar, ByVal Show As Boolean, ByVal Total As Integer, ByVal View As Integer)
             Dim Limit As Integer = Math.Max(0, Total - View)
             Dim V As Integer = Math.Min(Math.Max(B.Value, 0), Limit)
+            ' The range first: Mono cuts a LargeChange beyond the present range down to it.
             B.Minimum = 0
+            B.Maximum = Limit + Math.Max(View, 1) - 1
             B.LargeChange = Math.Max(View, 1)
             B.SmallChange = Math.Max(View \ 10, 1)
-            B.Maximum = Limit + B.LargeChange - 1
             B.Value = V
             B.Visible = Show
         End Sub

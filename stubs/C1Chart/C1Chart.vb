@@ -105,10 +105,12 @@ Namespace C1.Win.C1Chart
         ''' </summary>
         Private Sub Set_Bar(ByVal B As ScrollBar, ByVal A As Axis, ByVal Show As Boolean, ByVal Forward As Boolean)
             B.Tag = New Object() {A, Forward}
+            ' The range first: Mono cuts a LargeChange beyond the present range down to it.
+            Dim Page As Integer = Math.Max(1, CInt(A.ScrollBar.Scale * Steps))
             B.Minimum = 0
-            B.LargeChange = Math.Max(1, CInt(A.ScrollBar.Scale * Steps))
-            B.SmallChange = Math.Max(1, B.LargeChange \ 10)
-            B.Maximum = Steps + B.LargeChange - 1
+            B.Maximum = Steps + Page - 1
+            B.LargeChange = Page
+            B.SmallChange = Math.Max(1, Page \ 10)
             B.Value = CInt(If(Forward, A.ScrollBar.Position, 1 - A.ScrollBar.Position) * Steps)
             B.Visible = Show
         End Sub
@@ -148,10 +150,16 @@ Namespace C1.Win.C1Chart
         ''' Builds the ZedGraph pane for the rectangle R from the chart model. With Window, a zoomed
         ''' axis shows only its scroll bar window.
         ''' </summary>
-        Private Function Build_Pane(ByVal R As RectangleF, ByVal Window As Boolean) As GraphPane
+        Private Function Build_Pane(ByVal R As RectangleF, ByVal Window As Boolean, Optional ByVal Factor As Single = 1) As GraphPane
             Dim P As New GraphPane(R, "", "", "")
-            P.IsFontsScaled = False
-            P.IsPenWidthScaled = False
+            ' Fonts, pens, symbols and margins are given in screen pixels and scaled by Factor:
+            ' ZedGraph's scale factor is its pane length (as it measures it) over BaseDimension * 72.
+            Dim Length As Single = R.Width
+            If R.Width / R.Height > 1.5 Then Length = R.Height * 1.5F
+            If R.Width / R.Height < 1 / 1.5 Then Length = R.Width * 1.5F
+            P.IsFontsScaled = True
+            P.IsPenWidthScaled = True
+            P.BaseDimension = Length / Factor / 72
             P.Fill = New Fill(BackColor)
             P.Border.IsVisible = False
             P.Margin.Right = 20
@@ -174,7 +182,7 @@ Namespace C1.Win.C1Chart
                 ' The footer sits below everything, in a bottom margin made tall enough for it.
                 Dim T As New TextObj(_Footer.Text, 0.5, 1, CoordType.PaneFraction, AlignH.Center, AlignV.Bottom)
                 T.FontSpec = Font_Spec(_Footer.Style.Font, True)
-                T.Location.Y = (R.Height - 4) / R.Height
+                T.Location.Y = (R.Height - 4 * Factor) / R.Height
                 P.GraphObjList.Add(T)
                 Using B As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(B), F As Font = New Font(T.FontSpec.Family, T.FontSpec.Size, FontStyle.Bold, GraphicsUnit.Pixel)
                     P.Margin.Bottom += g.MeasureString(_Footer.Text, F).Height + 4
@@ -299,16 +307,22 @@ Namespace C1.Win.C1Chart
         End Function
 
         ''' <summary>
-        ''' Draws the chart in control pixels (leaving room for the scroll bars when Bars is True).
+        ''' Draws the chart in control pixels times Factor (leaving room for the scroll bars when
+        ''' Bars is True). No transform is used: Mono clips ZedGraph's turned axes wrongly under one.
         ''' </summary>
-        Private Sub Render(ByVal g As Graphics, ByVal Bars As Boolean)
+        Private Sub Render(ByVal g As Graphics, ByVal Bars As Boolean, Optional ByVal Factor As Integer = 1)
             Using B As New SolidBrush(BackColor)
-                g.FillRectangle(B, 0, 0, Width, Height)
+                g.FillRectangle(B, 0, 0, Width * Factor, Height * Factor)
             End Using
-            Dim P As GraphPane = Build_Pane(Pane_Rect(Bars), True)
+            Dim R As RectangleF = Pane_Rect(Bars)
+            Dim P As GraphPane = Build_Pane(New RectangleF(R.X * Factor, R.Y * Factor, R.Width * Factor, R.Height * Factor), True, Factor)
             P.AxisChange(g)
             P.Draw(g)
-            If _BorderStyle <> BorderStyle.None Then g.DrawRectangle(Pens.Black, 0, 0, Width - 1, Height - 1)
+            If _BorderStyle <> BorderStyle.None Then
+                Using Pen As New Pen(Color.Black, Factor)
+                    g.DrawRectangle(Pen, Factor / 2.0F, Factor / 2.0F, Width * Factor - Factor, Height * Factor - Factor)
+                End Using
+            End If
         End Sub
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
@@ -335,8 +349,7 @@ Namespace C1.Win.C1Chart
         Private Function Render_Bitmap(ByVal Factor As Integer) As Bitmap
             Dim B As New Bitmap(Math.Max(Width, 1) * Factor, Math.Max(Height, 1) * Factor)
             Using g As Graphics = Graphics.FromImage(B)
-                g.ScaleTransform(Factor, Factor)
-                Render(g, False)
+                Render(g, False, Factor)
             End Using
             Return B
         End Function
@@ -346,6 +359,13 @@ Namespace C1.Win.C1Chart
         ''' an inch from the printable origin), with the given page settings.
         ''' </summary>
         Public Sub PrintChart(ByVal Scale As PrintScaleEnum, ByVal Bounds As Rectangle, ByVal PageSettings As PageSettings)
+            If PageSettings.PrintableArea.Width <= 0 OrElse PageSettings.PrintableArea.Height <= 0 Then
+                ' Mono reports no printable area, so a rectangle measured from it is no size at all:
+                ' the chart then fills the paper inside margins equal to the rectangle's offsets.
+                Dim PW As Integer = If(PageSettings.Landscape, PageSettings.PaperSize.Height, PageSettings.PaperSize.Width)
+                Dim PH As Integer = If(PageSettings.Landscape, PageSettings.PaperSize.Width, PageSettings.PaperSize.Height)
+                Bounds = New Rectangle(Bounds.X, Bounds.Y, Math.Max(PW - 2 * Bounds.X, 100), Math.Max(PH - 2 * Bounds.Y, 100))
+            End If
             Using D As New PrintDocument
                 D.PrinterSettings = PageSettings.PrinterSettings
                 D.DefaultPageSettings = PageSettings

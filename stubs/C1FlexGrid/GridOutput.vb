@@ -116,6 +116,20 @@ Namespace C1.Win.C1FlexGrid
         Private _pPages As List(Of List(Of Integer))
         Private _pPage As Integer
         Private _pFlags As PrintGridFlags
+        Private _pScale As Single
+        Private ReadOnly _pFonts As New Dictionary(Of Font, Font)
+        ' Mono's printer graphics draw text 1/0.72 times its size (a point taken for a hundredth of an inch).
+        Private Shared ReadOnly TextFix As Single = If(Type.GetType("Mono.Runtime") Is Nothing, 1.0F, 0.72F)
+
+        ''' <summary>
+        ''' The font a cell prints in: its size follows the page scale (a screen pixel prints as 1/96
+        ''' inch, or less to fit the page width), so the text keeps its place in the cell.
+        ''' </summary>
+        Friend Function PrintFont(ByVal f As Font, Optional ByVal Scale As Single = 0) As Font
+            If Scale = 0 Then Scale = _pScale * 0.96F
+            If Not _pFonts.ContainsKey(f) Then _pFonts(f) = New Font(f.FontFamily, f.SizeInPoints * Scale * TextFix, f.Style, GraphicsUnit.Point)
+            Return _pFonts(f)
+        End Function
 
         ''' <summary>
         ''' Prints the visible rows and columns through PrintParameters.PrintDocument (as the caller
@@ -137,17 +151,29 @@ Namespace C1.Win.C1FlexGrid
                 Return False
             Finally
                 RemoveHandler doc.PrintPage, AddressOf PrintPage
+                For Each f In _pFonts.Values
+                    f.Dispose()
+                Next
+                _pFonts.Clear()
             End Try
         End Function
 
+        ''' <summary>
+        ''' Hundredths of an inch per screen pixel: a pixel prints as 1/96 inch, less where the grid
+        ''' must shrink to fit the page width.
+        ''' </summary>
         Private Function PrintScale(ByVal mb As Rectangle) As Single
-            If (_pFlags And PrintGridFlags.FitToPageWidth) = 0 OrElse _pLay.TotalW <= 0 Then Return 1
-            Return Math.Min(1.0F, CSng(mb.Width / _pLay.TotalW))
+            If (_pFlags And PrintGridFlags.FitToPageWidth) = 0 OrElse _pLay.TotalW <= 0 Then Return 100 / 96.0F
+            Return Math.Min(100 / 96.0F, CSng(mb.Width / _pLay.TotalW))
         End Function
 
         Private Sub PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
             Dim g = e.Graphics, mb = e.MarginBounds, L = _pLay, scale = PrintScale(mb)
-            Dim footH = If(String.IsNullOrEmpty(_printer.Footer), 0, CInt(Math.Ceiling(_printer.FooterFont.GetHeight(g))) + 6)
+            ' The page is drawn in points with no transform (0.72 points to the hundredth of an
+            ' inch): Mono's printer graphics place and size text correctly only so.
+            g.PageUnit = GraphicsUnit.Point
+            _pScale = scale
+            Dim footH = If(String.IsNullOrEmpty(_printer.Footer), 0, CInt(Math.Ceiling(_printer.FooterFont.GetHeight(100))) + 6)
             If _pPages Is Nothing Then
                 ' split the scrollable rows into pages under the repeated fixed rows
                 _pPages = New List(Of List(Of Integer))
@@ -164,29 +190,34 @@ Namespace C1.Win.C1FlexGrid
                     Next
                 End If
             End If
-            ' page layout: fixed rows, then this page's rows; all others get height 0
-            Dim P As New Lay With {.X = L.X, .W = L.W, .FixedH = L.FixedH, .FixedW = L.FixedW, .TotalW = L.TotalW}
-            ReDim P.Y(_rows.Count), P.H(_rows.Count)
+            ' page layout in points: fixed rows, then this page's rows; all others get height 0
+            Dim Pt = Function(v As Double) CInt(v * 0.72)
+            Dim P As New Lay
+            ReDim P.X(_cols.Count), P.W(_cols.Count), P.Y(_rows.Count), P.H(_rows.Count)
+            For c = 0 To _cols.Count - 1
+                P.X(c) = Pt(mb.X + L.X(c) * scale)
+                If L.W(c) > 0 Then P.W(c) = Pt(mb.X + (L.X(c) + L.W(c)) * scale) - P.X(c)
+            Next
             Dim y = 0
+            Dim Place = Sub(r As Integer)
+                            P.Y(r) = Pt(mb.Y + y * scale)
+                            P.H(r) = Pt(mb.Y + (y + L.H(r)) * scale) - P.Y(r)
+                            y += L.H(r)
+                        End Sub
             For r = 0 To _rowColl.Fixed - 1
-                P.Y(r) = y : P.H(r) = L.H(r) : y += L.H(r)
+                Place(r)
             Next
             For Each r In _pPages(_pPage)
-                P.Y(r) = y : P.H(r) = L.H(r) : y += L.H(r)
+                Place(r)
             Next
-            Dim state = g.Save()
-            g.TranslateTransform(mb.X, mb.Y)
-            g.ScaleTransform(scale, scale)
-            Dim area As New Rectangle(0, 0, L.TotalW, y)
-            DrawRows(g, P, 0, _rows.Count - 1, area, True)
-            g.Restore(state)
+            DrawRows(g, P, 0, _rows.Count - 1, New Rectangle(0, 0, Integer.MaxValue \ 2, Integer.MaxValue \ 2), True)
             If footH > 0 Then
                 Dim parts = _printer.Footer.Split(ControlChars.Tab)
-                Dim fr As New RectangleF(mb.X, mb.Bottom - footH + 6, mb.Width, footH - 6)
+                Dim fr As New RectangleF(Pt(mb.X), Pt(mb.Bottom - footH + 6), Pt(mb.Width), Pt(footH - 6))
                 For i = 0 To Math.Min(parts.Length, 3) - 1
                     Dim t = parts(i).Replace("{0}", CStr(_pPage + 1)).Replace("{1}", CStr(_pPages.Count))
                     Using sf As New StringFormat With {.Alignment = CType(i, StringAlignment), .LineAlignment = StringAlignment.Center}
-                        g.DrawString(t, _printer.FooterFont, Brushes.Black, fr, sf)
+                        g.DrawString(t, PrintFont(_printer.FooterFont, 1), Brushes.Black, fr, sf)
                     End Using
                 Next
             End If

@@ -307,7 +307,8 @@ Namespace C1.Win.C1FlexGrid
                 Dim txt = GetDataDisplay(r, c)
                 If txt.Length > 0 AndAlso tr.Width > 0 Then
                     Using sf = MakeFormat(st, Item(r, c)), b As New SolidBrush(st._fore)
-                        g.DrawString(txt, st._font, b, RectangleF.op_Implicit(tr), sf)
+                        If printing Then sf.FormatFlags = sf.FormatFlags Or StringFormatFlags.LineLimit
+                        g.DrawString(txt, If(printing, PrintFont(st._font), st._font), b, RectangleF.op_Implicit(tr), sf)
                     End Using
                 End If
                 If isCursor AndAlso _focusRect = FocusRectEnum.Light AndAlso rect.Width > 4 AndAlso rect.Height > 4 Then

@@ -20,5 +20,7 @@ fi
 if ! lpstat -p PDF >/dev/null 2>&1; then
     lpadmin -p PDF -E -v cups-pdf:/ -P /usr/share/ppd/cups-pdf/CUPS-PDF_opt.ppd
 fi
+# Not shared, so the queue is listed once and not again as a network printer.
+lpadmin -p PDF -o printer-is-shared=false
 lpadmin -d PDF
 lpstat -d
