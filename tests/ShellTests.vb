@@ -69,6 +69,11 @@ Public Class ShellTests
     End Sub
 
     <Fact>
+    Public Sub Keys_Typed_On_A_Selected_Cell_Edit_It_And_Open_No_Menu()
+        Run("Type_Keys_Into_Cells")
+    End Sub
+
+    <Fact>
     Public Sub Add_Copy_Paste_And_Delete_Change_Tree_And_Data()
         Run("Add_Copy_Paste_Delete")
     End Sub
@@ -259,6 +264,20 @@ Public Class ShellDriver
         Assert.True(UI(Function() xDeclare.Save_Marker), "the change is not marked unsaved")
         ' The tree shows the new layer name.
         Assert.Contains("1:" & Typed, Tree_Rows())
+    End Sub
+
+    ' Keystrokes through the message loop on a selected cell, with no F2 first: "A" is also the
+    ' Analysis menu's access letter. A drop-down cell that takes free text starts with the key too.
+    Private Sub Type_Keys_Into_Cells()
+        Fresh_Project()
+        Dim Layer As Integer = Groups_Of("frmLayer")(0)
+        Select_Group(Layer)
+        Type_Keys(xDeclare.frmLayer, xDeclare.kLayer_Name, "Ann" & vbCr)
+        Assert.Equal("Ann", Get_Value(xDeclare.kLayer_Name, Layer))
+        Select_Group(Groups_Of("frmSettings")(0))
+        Type_Keys(xDeclare.frmSettings, xDeclare.kDrain_Period, "3" & vbCr)
+        Assert.Equal(3.0, Val(UI(Function() Shown_Value(xDeclare.frmSettings, xDeclare.kDrain_Period))))
+        Assert.False(UI(Function() xDeclare.cMainMenu.MenuBar.Items.Cast(Of ToolStripMenuItem).Any(Function(m) m.DropDown.Visible)), "a menu is open")
     End Sub
 
     Private Sub Add_Copy_Paste_Delete()
@@ -463,6 +482,30 @@ Public Class ShellDriver
         If g.Editor Is Nothing Then Throw New Exception("no editor opened on variable " & VarID)
         g.Editor.Text = Text
         g.FinishEditing()
+    End Sub
+
+    ''' <summary>
+    ''' Selects the value cell of VarID (one click, no F2), then hands the program's message loop
+    ''' each key as the keyboard does: a character (WM_CHAR), or Return (WM_KEYDOWN) for vbCr, to
+    ''' the control that has the focus at that moment.
+    ''' </summary>
+    Private Sub Type_Keys(ByVal Window As frmInput, ByVal VarID As Integer, ByVal Keys As String)
+        UI(Sub()
+               Dim g = Input_Grid(Window)
+               Dim Row As Integer = Row_Of(g, VarID)
+               g.Select(Row, 9, Row, 9)
+               g.Focus()
+           End Sub)
+        Dim XplatUI As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI")
+        Dim Msg As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.Msg")
+        Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static
+        For Each Key As Char In Keys
+            Dim Focused As IntPtr = UI(Function() CType(XplatUI.GetMethod("GetFocus", Flags).Invoke(Nothing, Nothing), IntPtr))
+            Dim Kind As Object = [Enum].ToObject(Msg, If(Key = vbCr, &H100, &H102))
+            XplatUI.GetMethod("PostMessage", Flags, Nothing, New Type() {GetType(IntPtr), Msg, GetType(IntPtr), GetType(IntPtr)}, Nothing).Invoke(Nothing, New Object() {Focused, Kind, New IntPtr(AscW(Key)), IntPtr.Zero})
+            ' The loop reaches this call after the key.
+            UI(Sub() Application.DoEvents())
+        Next
     End Sub
 
     ''' <summary>

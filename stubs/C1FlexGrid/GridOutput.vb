@@ -168,7 +168,14 @@ Namespace C1.Win.C1FlexGrid
         End Function
 
         Private Sub PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs)
-            Dim g = e.Graphics, mb = e.MarginBounds, L = _pLay, scale = PrintScale(mb)
+            Dim g = e.Graphics, mb = e.MarginBounds, L = _pLay
+            ' Mono turns a landscape page's margin bounds from the portrait ones (its width is the
+            ' paper's height less the top and bottom margins); they are taken from paper and margins.
+            If e.PageSettings.Landscape Then
+                Dim m = e.PageSettings.Margins, paper = e.PageSettings.PaperSize
+                mb = New Rectangle(m.Left, m.Top, paper.Height - m.Left - m.Right, paper.Width - m.Top - m.Bottom)
+            End If
+            Dim scale = PrintScale(mb)
             ' The page is drawn in points with no transform (0.72 points to the hundredth of an
             ' inch): Mono's printer graphics place and size text correctly only so.
             g.PageUnit = GraphicsUnit.Point

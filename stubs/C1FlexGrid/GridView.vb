@@ -515,6 +515,14 @@ Namespace C1.Win.C1FlexGrid
             Return MyBase.IsInputKey(keyData)
         End Function
 
+        ''' <summary>
+        ''' Every printable character, Alt aside, is the grid's: under Mono one the control leaves
+        ''' unclaimed goes to the form's mnemonics (the menu bar's access letters) instead.
+        ''' </summary>
+        Protected Overrides Function IsInputChar(ByVal charCode As Char) As Boolean
+            Return (Not Char.IsControl(charCode) AndAlso (ModifierKeys And Keys.Alt) = 0) OrElse MyBase.IsInputChar(charCode)
+        End Function
+
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
             MyBase.OnKeyDown(e)
             If e.Handled OrElse _editor IsNot Nothing Then Return
@@ -645,7 +653,7 @@ Namespace C1.Win.C1FlexGrid
                 For Each s In list.Split("|"c)
                     If s <> "" Then _cb.Items.Add(s)
                 Next
-                _cb.Text = GetDataDisplay(r, c)
+                _cb.Text = If(initial IsNot Nothing AndAlso Not _pureList, initial, GetDataDisplay(r, c))
                 _editor = _cb
             End If
             _editRow = r : _editCol = c
@@ -660,6 +668,8 @@ Namespace C1.Win.C1FlexGrid
             _editor.Focus()
             If _editor Is _tb Then
                 If initial IsNot Nothing Then _tb.SelectionStart = _tb.Text.Length Else _tb.SelectAll()
+            ElseIf initial IsNot Nothing AndAlso Not _pureList Then
+                _cb.SelectionStart = _cb.Text.Length
             ElseIf drop Then
                 _cb.DroppedDown = True
             End If
