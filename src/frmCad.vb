@@ -473,6 +473,9 @@ Public Class frmCad
 
         ' Give form focus
         Me.Activate()
+        ' Mono never deactivates a window covered while the tree had the focus, so Activate raises
+        ' no Activated when it is chosen again; the handler then runs here.
+        If PrintInfo.Form <> Me.Name Then Me.OnActivated(EventArgs.Empty)
         ' Focusing the viewer routes mouse wheel messages to img1, so img1_MouseWheel zooms
         ' straight away without a click first.
         Me.img1.Focus()

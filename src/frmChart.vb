@@ -352,6 +352,9 @@ Public Class frmChart
 
         Me.Visible = True
         Me.Activate()
+        ' Mono never deactivates a window covered while the tree had the focus, so Activate raises
+        ' no Activated when it is chosen again; the handler then runs here.
+        If PrintInfo.Form <> Me.Name Then Me.OnActivated(EventArgs.Empty)
 
     End Sub
 

@@ -455,6 +455,9 @@ Public Class frmInput
         Refresh_Form(False)
         Me.Visible = True
         Me.Activate()
+        ' Mono never deactivates a window covered while the tree had the focus, so Activate raises
+        ' no Activated when it is chosen again; the handler then runs here.
+        If PrintInfo.Form <> Me.Name Then Me.OnActivated(EventArgs.Empty)
 
     End Sub
 

@@ -225,6 +225,9 @@ Public Class frmOutput
         Me.Refresh_Form(False)
         Me.Visible = True
         Me.Activate()
+        ' Mono never deactivates a window covered while the tree had the focus, so Activate raises
+        ' no Activated when it is chosen again; the handler then runs here.
+        If PrintInfo.Form <> Me.Name Then Me.OnActivated(EventArgs.Empty)
     End Sub
     '*************************************************************************************************************
     Friend Sub Refresh_Form(ByVal Force_Refresh As Boolean)

@@ -59,6 +59,11 @@ Public Class ChartSitePlanTests
     End Sub
 
     <Fact>
+    Public Sub Result_Window_Chosen_Again_Comes_To_The_Front_And_Is_Exported()
+        Run("Result_Window_Chosen_Again")
+    End Sub
+
+    <Fact>
     Public Sub Options_Dialog_Choice_Changes_The_Chart()
         Run("Chart_Options")
     End Sub
@@ -363,6 +368,26 @@ Public Class ChartSitePlanDriver
         ' Back to the defaults for the other tests.
         Set_Value(4, 75, 4)
         Set_Value(True, 76, 4, 0)
+    End Sub
+
+    ''' <summary>
+    ''' A result window chosen again from the Results menu while another covers it comes to the
+    ''' front as the active window, and Export to Text File writes its table. The tree has the
+    ''' focus when the covering window is chosen.
+    ''' </summary>
+    Private Sub Result_Window_Chosen_Again()
+        Click_Menu("Settl_Time")
+        UI(Sub() Global.UniSettle4.My.MyProject.Forms.frmTreeGrid.grid.Focus())
+        Click_Menu("Settl_Layer")
+        Click_Menu("Settl_Time")
+        Dim Chosen As Form = xDeclare.frmSettlTime
+        Assert.Same(Chosen, UI(Function() Main.ActiveMdiChild))
+        Assert.Equal(0, UI(Function() Chosen.Parent.Controls.GetChildIndex(Chosen)))
+        Dim File As String = Temp_File("time.csv"), Own As String = Temp_File("time own.csv")
+        Expect("Export Results", "file:" & File)
+        Click_Menu("Export_Results")
+        UI(Function() xDeclare.frmSettlTime.Export_Form_To_Text(Own))
+        Assert.Equal(IO.File.ReadAllText(Own), IO.File.ReadAllText(File))
     End Sub
 
 #End Region
