@@ -12,8 +12,7 @@ Public Class frmMain
     ''' <summary>
     ''' The start sequence, in the order the data forces: log headers, developer mode, licence, the
     ''' databases (stop when Crash), culture and display, window geometry, toolbars, menu (after the
-    ''' toolbars so it docks above them), status bar, the windows, and a new project or the project
-    ''' file named on the command line.
+    ''' toolbars so it docks above them), status bar, the windows, and a new project.
     ''' </summary>
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim v As Version = My.Application.Info.Version
@@ -48,7 +47,7 @@ Public Class frmMain
 
             cForm_Action.Initialize_All_Forms()
 
-            cData_Action.New_Project(Command_Line_Project(), False)
+            cData_Action.New_Project("", False)
             If Crash Then
                 Stop_Application("The project could not be loaded.")
                 Exit Sub
@@ -66,16 +65,6 @@ Public Class frmMain
             Stop_Application("Unexpected error during start-up: " & ex.Message)
         End Try
     End Sub
-
-    ''' <summary>
-    ''' The first command-line argument that names an existing file, or "" for a new project.
-    ''' </summary>
-    Private Function Command_Line_Project() As String
-        For Each Arg As String In My.Application.CommandLineArgs
-            If Len(Arg) > 0 AndAlso IO.File.Exists(Arg) Then Return IO.Path.GetFullPath(Arg)
-        Next
-        Return ""
-    End Function
 
     ''' <summary>
     ''' A fatal start-up error: tell the user, write and show the application log, and end.

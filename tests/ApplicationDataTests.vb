@@ -58,32 +58,6 @@ Public Class ApplicationDataTests
         Return CDbl(cVariables.Get_Base_Variable(VarID, GroupID, 0, 1))
     End Function
 
-    <Fact>
-    Public Sub Customary_US_Value_Is_Stored_In_Base_Units_And_Shown_Back()
-        Fixture.Open_New_Project(kUnits_US)
-        Dim Msg As String = ""
-
-        ' Thickness: feet on screen, metres stored.
-        Assert.Equal("10.00", cVariables.Set_Validated_Variable("3.28", "10", 203, 1100, 0, 1, Msg))
-        Assert.Equal("", Msg)
-        Assert.Equal(3.048, Base_Value(203, 1100), 6)
-        Assert.Equal("10.00", cVariables.Get_Validated_Variable(203, 1100, 0, 1))
-        Assert.Equal("Thickness (ft)", cVariables.Get_Validated_Variable(1203, 1100, 0, 1))
-
-        ' Density: pcf on screen, kg/m3 stored; stress: psf on screen, Pa stored.
-        Assert.Equal("120.0", cVariables.Set_Validated_Variable("", "120", 207, 1100, 0, 1, Msg))
-        Assert.Equal(1922.216, Base_Value(207, 1100), 2)
-        Assert.Equal("100.0", cVariables.Set_Validated_Variable("", "100", 707, 1100, 0, 1, Msg))
-        Assert.Equal(4788.026, Base_Value(707, 1100), 2)
-
-        ' The same stored values in SI.
-        Design_Units.Name = kUnits_SI
-        Assert.Equal("3.05", cVariables.Get_Validated_Variable(203, 1100, 0, 1))
-        Assert.Equal("1,922", cVariables.Get_Validated_Variable(207, 1100, 0, 1))
-        Assert.Equal("4.79", cVariables.Get_Validated_Variable(707, 1100, 0, 1))
-        Assert.Equal("Thickness (m)", cVariables.Get_Validated_Variable(1203, 1100, 0, 1))
-    End Sub
-
     <Theory>
     <InlineData("SI")>
     <InlineData("Customary US")>

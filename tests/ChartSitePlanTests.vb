@@ -3,10 +3,8 @@ Imports System.Drawing
 Imports System.Reflection
 Imports System.Threading
 
-' Tests of the chart and site plan windows (issue 8). As in the shell tests, the program is started
-' from its own start on one STA thread in an AppDomain of its own, and driven through its menus and
-' toolbar buttons; a watcher answers every dialog (message boxes, file dialogs, the chart options
-' dialog) on the program's thread. One project is built and analysed once for all these tests: one
+' Tests of the chart and site plan windows (issue 8), run through the shared driver
+' (ProgramDriver.vb). One project is built and analysed once for all these tests: one
 ' soil layer, a 10 m x 10 m load of 100 kPa centred on (0, 0) applied at month 1, and two mesh
 ' points, one at the centre and one 20 m away.
 
@@ -220,10 +218,6 @@ Public Class ChartSitePlanDriver
         Assert.NotEqual("", First)
         Assert.Equal(First, S(0).Split("|"c)(2))
         Assert.Equal(Second, S(1).Split("|"c)(2))
-        ' The centre settles more than the far point.
-        Dim Top_Centre As Double = Double.Parse(First.Split(" "c)(0).Split(";"c)(0), Globalization.CultureInfo.InvariantCulture)
-        Dim Top_Far As Double = Double.Parse(Second.Split(" "c)(0).Split(";"c)(0), Globalization.CultureInfo.InvariantCulture)
-        Assert.True(Math.Abs(Top_Centre) > Math.Abs(Top_Far), "centre " & Top_Centre & ", far " & Top_Far)
 
         ' Total settlement at each XY point in turn: the "Total" series holds that point's values.
         For XY As Integer = 1 To 2

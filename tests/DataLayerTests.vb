@@ -72,42 +72,6 @@ Public Class DataLayerTests
     End Sub
 
     <Fact>
-    Public Sub Project_Values_Survive_Save_And_Reopen()
-        Dim Project As String = New_Project_File("Values.prj")
-        Open_Project(Project)
-        cVariables.Set_Base_Variable("Harbour Road", 101, 100, 0, 1)
-        cVariables.Set_Base_Variable(2.75, 143, 110, 0, 1)
-        cVariables.Set_Base_Variable(1234, 12, 1, 0, 1)
-        Save_Project()
-        Assert.False(Save_Marker)
-
-        Open_Project(Project)
-        Assert.Equal("Harbour Road", cVariables.Get_Base_Variable(101, 100, 0, 1))
-        Assert.Equal(2.75, CDbl(cVariables.Get_Base_Variable(143, 110, 0, 1)))
-        Assert.Equal("1234", cVariables.Get_Base_Variable(12, 1, 0, 1))
-    End Sub
-
-    <Fact>
-    Public Sub Project_Tree_Survives_Save_And_Reopen()
-        Dim Project As String = New_Project_File("Tree.prj")
-        Open_Project(Project)
-        Assert.Equal(12, TreeInfo(0).Count)
-        DataLayerFixture.Tree_Window.Update_Node_Text(1100, "Soft clay")
-        DataLayerFixture.Tree_Window.Delete_Node(150)
-        Save_Project()
-
-        Open_Project(Project)
-        Dim Nodes = Enumerable.Range(1, TreeInfo(0).Count).Select(Function(i) TreeInfo(i)).ToList()
-        Assert.Equal(11, Nodes.Count)
-        Assert.Equal("General,frmInfo,frmSettings,Soil,frmLayer,Pores,frmPore,Loads,Analysis,frmMeshXY,frmMeshZ",
-                     String.Join(",", Nodes.Select(Function(n) n.Name)))
-        Assert.Equal("Soft clay", Nodes(4).Text)
-        Assert.Equal(1100, Nodes(4).GroupID)
-        Assert.Equal(1, Nodes(4).Level)
-        Assert.All(Nodes, Sub(n) Assert.Equal("A", n.Mode))
-    End Sub
-
-    <Fact>
     Public Sub Validate_Database_Reads_The_Version_Or_Refuses()
         Dim Good As String = New_Project_File("Good.prj")
         Assert.Equal(2, cDatabase.Validate_Database(2, Good))

@@ -1,10 +1,10 @@
 Imports System.Threading
 
 ' Printing, help and the desktop's other programs (issue 9), run through the menu actions as the
-' user runs them. As in the shell tests, the program starts from its own start on an STA thread in
-' an AppDomain of its own. The desktop's stand-ins in stubs/Desktop come first on the PATH, with
+' user runs them through the shared driver (ProgramDriver.vb). The desktop's stand-ins in
+' stubs/Desktop come first on the PATH, with
 ' their windows off; they note each request in a log of their own. Printing is checked on the PDF
-' printer of stubs/Desktop/start-printer.sh, where it is installed.
+' printer that stubs/Desktop/start-printer.sh sets up.
 
 #Region "Fixture"
 
@@ -49,10 +49,8 @@ Public Class PrintingHelpTests
 
     <Fact>
     Public Sub Print_Data_On_An_Input_Window_Writes_A_PDF_Page()
-        If Not Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().Contains("PDF") Then
-            Console.WriteLine("No PDF printer installed (stubs/Desktop/start-printer.sh): printing not tested.")
-            Exit Sub
-        End If
+        Assert.True(Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().Contains("PDF"),
+                    "No PDF printer: stubs/Desktop/start-printer.sh sets it up (as root).")
         ' cups-pdf writes to the printing user's home, in PDF.
         Dim Output As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Dim Started As Date = Now.AddSeconds(-2)

@@ -5,14 +5,9 @@ Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Threading
 
-' Tests of the start-up and the main window (issue 6). The program is started from its own start
-' (My.MyApplication.Main, as the start command does) on one dedicated STA thread, in an AppDomain of
-' its own, so its statics and default instances are untouched by the other tests. The tests drive
-' it through its menus as a user would; every message box and file dialog it shows is answered by
-' a watcher that presses the button the test asked for. A dialog nobody expected is answered
-' "Cancel" (or "No", "OK") after a few seconds and reported, so no test can hang on one. The test
-' of the window geometry at close runs the program as a process of its own, because
-' Exit_Application ends the process.
+' Tests of the start-up and the main window (issue 6), run through the shared driver
+' (ProgramDriver.vb) as a user would. The test of the window geometry at close runs the program as
+' a process of its own, because Exit_Application ends the process.
 
 #Region "Fixture"
 
@@ -237,7 +232,7 @@ Public Class ShellDriver
     Private Sub New_Project_Template()
         ' The template's tree, read from the factory project file.
         Dim Template As New DataSet
-        Template.ReadXml(Path.Combine(UI(Function() xDeclare.cDatabase.Factory_Folder()), "User Data.Data"), XmlReadMode.ReadSchema)
+        Template.ReadXml(Path.Combine(UI(Function() MyApp.Program_Folder), "Data", "User Data.Data"), XmlReadMode.ReadSchema)
         Dim Expected As New List(Of String)
         For Each Row As DataRow In Template.Tables("tTree").Select("", "fID")
             Expected.Add(CStr(Row("fLevel")) & ":" & CStr(Row("fText")))
@@ -419,37 +414,46 @@ Public Class ShellDriver
         Assert.Equal(Thickness, Get_Value(xDeclare.kLayer_Thickness, New_Layer))
     End Sub
 
+    ' A label whose definition holds <sub> markup becomes RTF in the layer window and is drawn by
+    ' the window's owner-draw handler (clsRTF): the cell shows ink, and the handler drew it.
     Private Sub Rtf_Markup()
+        Fresh_Project()
+        Select_Group(Groups_Of("frmLayer")(0))
         Dim Report As String = UI(Function()
-            Dim s As New List(Of String)
-            Dim Box As New clsRTF
-            Dim Rtf As String = Box.Validate_RTF_String("{\rtf1\ansi H<sub>2</sub>O and m<sup>3</sup> <b>bold</b>\par}")
-            For Each Word As String In {"\sub ", "\nosupersub ", "\super ", "\b ", "\b0 "}
-                If Not Rtf.Contains(Word) Then s.Add("no " & Word & " in " & Rtf)
-            Next
-            If Rtf.Contains("<") Then s.Add("a tag is left in " & Rtf)
-            If Box.Validate_RTF_String("{\rtf1 a < b}") <> "{\rtf1 a < b}" Then s.Add("text without tags was changed")
-
-            ' Drawn into a white cell: dark pixels appear inside the cell and nowhere outside it.
-            Box.Rtf = Rtf
-            Box.ForeColor = Color.Black
-            Using bmp As New Bitmap(200, 40)
-                Using g As Graphics = Graphics.FromImage(bmp)
-                    g.Clear(Color.White)
-                    Box.RenderTo(g, New Rectangle(10, 5, 150, 25))
-                End Using
-                Dim Inside, Outside As Integer
-                For x As Integer = 0 To 199
-                    For y As Integer = 0 To 39
-                        If bmp.GetPixel(x, y).GetBrightness < 0.5 Then
-                            If x >= 10 And x < 160 And y >= 5 And y < 30 Then Inside += 1 Else Outside += 1
-                        End If
+            Dim g = Input_Grid(xDeclare.frmLayer)
+            Dim Row As Integer = Row_Of(g, xDeclare.kLayer_Name)
+            Dim Label As Integer = xDeclare.RevVarID(CInt(g(Row, 3)))
+            Dim Definition As String = xDeclare.VariableInfo(Label).Definition
+            xDeclare.VariableInfo(Label).Definition = "H<sub>2</sub>O"
+            Try
+                xDeclare.frmLayer.Refresh_Form(True)
+                Row = Row_Of(g, xDeclare.kLayer_Name)
+                Dim Rtf As String = CStr(g(Row, 8))
+                If Not Rtf.StartsWith("{\rtf") OrElse Not Rtf.Contains("\sub ") OrElse Rtf.Contains("<") Then Return "the label is not RTF with a subscript: " & Rtf
+                g.Select(Row, 8, Row, 8)
+                Dim Cell As Rectangle, Drawn As Boolean
+                Dim Watch As EventHandler(Of C1.Win.C1FlexGrid.OwnerDrawCellEventArgs) =
+                    Sub(s, e)
+                        If e.Row = Row And e.Col = 8 Then Cell = e.Bounds : Drawn = e.Handled
+                    End Sub
+                AddHandler g.OwnerDrawCell, Watch
+                Using bmp As New Bitmap(g.Width, g.Height)
+                    g.DrawToBitmap(bmp, New Rectangle(0, 0, g.Width, g.Height))
+                    RemoveHandler g.OwnerDrawCell, Watch
+                    If Not Drawn Then Return "the window's handler did not draw the cell"
+                    Dim Ink As Integer
+                    For x As Integer = Cell.Left To Cell.Right - 1
+                        For y As Integer = Cell.Top To Cell.Bottom - 1
+                            If bmp.GetPixel(x, y).GetBrightness < 0.5 Then Ink += 1
+                        Next
                     Next
-                Next
-                If Inside < 20 Then s.Add("nothing drawn in the cell")
-                If Outside > 0 Then s.Add("drawn outside the cell")
-            End Using
-            Return String.Join("; ", s)
+                    If Ink < 20 Then Return "nothing drawn in the cell"
+                End Using
+                Return ""
+            Finally
+                xDeclare.VariableInfo(Label).Definition = Definition
+                xDeclare.frmLayer.Refresh_Form(True)
+            End Try
         End Function)
         If Report <> "" Then Throw New Exception(Report)
     End Sub
