@@ -17,7 +17,9 @@ Public Class clsLoad_Action
     Friend Function Set_Visibility(ByVal FormID As Integer, ByVal GroupID As Integer) As Integer
         'Shows the rows of the chosen shape, sets the vertex row count 640 and returns the index
         'of the shape picture
-        Dim Shape As String = cVariables.Get_Base_Variable(If(FormID = 9, 606, 607), GroupID, 0, 1)
+        Dim Shape_Var As Integer = 607
+        If FormID = 9 Then Shape_Var = 606
+        Dim Shape As String = cVariables.Get_Base_Variable(Shape_Var, GroupID, 0, 1)
         Dim ID As Integer = Array.IndexOf(Shapes, Shape)
         Dim Show() As Integer
         '
@@ -32,7 +34,7 @@ Public Class clsLoad_Action
             Case Else : Show = New Integer() {}
         End Select
         '
-        Dim Hide As New List(Of Integer)
+        Dim Hide As New ArrayList
         For Each VarID As Integer In Shape_Vars
             If Array.IndexOf(Show, VarID) < 0 Then Hide.Add(VarID)
         Next
@@ -59,7 +61,7 @@ Public Class clsLoad_Action
         Dim X(4), Y(4), P(4) As Double
         Dim k As Integer
         For k = 1 To 4
-            X(k) = Num(645, GroupID, k) : Y(k) = Num(646, GroupID, k) : P(k) = Num(632, GroupID, k)
+            X(k) = clsMath.Num(645, GroupID, k) : Y(k) = clsMath.Num(646, GroupID, k) : P(k) = clsMath.Num(632, GroupID, k)
         Next
         '
         Dim det As Double = (X(2) - X(1)) * (Y(3) - Y(1)) - (X(3) - X(1)) * (Y(2) - Y(1))
@@ -69,12 +71,6 @@ Public Class clsLoad_Action
         '
         cVariables.Set_Base_Variable(P(1) + a * (X(4) - X(1)) + b * (Y(4) - Y(1)), 632, GroupID, 4, 1)
         Update_Polygon_4th_Corner = 4
-    End Function
-
-    Private Function Num(ByVal VarID As Integer, ByVal GroupID As Integer, ByVal ArrayID As Integer) As Double
-        Dim s As String = cVariables.Get_Base_Variable(VarID, GroupID, ArrayID, 1)
-        If IsNumeric(s) Then Return CDbl(s)
-        Return 0
     End Function
 
 End Class

@@ -15,7 +15,7 @@ Public Class clsMath
     Private Const kDefault_Steps As Integer = 20
 
     'Sub-areas collected by the Integrate routines: {x1, y1, x2, y2 (mm), Qo (Pa)}
-    Private Rects As New List(Of Double())
+    Private Rects As New ArrayList
     'Resultant of the collected sub-areas (N)
     Private Total_Force As Double
 
@@ -29,7 +29,7 @@ Public Class clsMath
         Dim Qo As Double = 0
         '
         Row0(0).nXY = 1
-        Row0(0).X = mm(X) : Row0(0).Y = mm(Y)
+        Row0(0).X = To_Units(X) : Row0(0).Y = To_Units(Y)
         Row0(1).X = Row0(0).X : Row0(1).Y = Row0(0).Y
         '
         If Full_Intg Then
@@ -47,12 +47,12 @@ Public Class clsMath
         Dim X1 As Double = Num(643, GroupID, 1), Y1 As Double = Num(644, GroupID, 1)
         Dim X2 As Double = Num(643, GroupID, 2), Y2 As Double = Num(644, GroupID, 2)
         Dim w1 As Double = Num(633, GroupID, 1), w2 As Double = Num(633, GroupID, 2)
-        Dim Length As Double = Math.Sqrt((X2 - X1) ^ 2 + (Y2 - Y1) ^ 2)
+        Dim Length As Double = Dist(X1, Y1, X2, Y2)
         '
         Row0(0).nXY = 2
-        Row0(0).X = mm((X1 + X2) / 2) : Row0(0).Y = mm((Y1 + Y2) / 2)
-        Row0(1).X = mm(X1) : Row0(1).Y = mm(Y1)
-        Row0(2).X = mm(X2) : Row0(2).Y = mm(Y2)
+        Row0(0).X = To_Units((X1 + X2) / 2) : Row0(0).Y = To_Units((Y1 + Y2) / 2)
+        Row0(1).X = To_Units(X1) : Row0(1).Y = To_Units(Y1)
+        Row0(2).X = To_Units(X2) : Row0(2).Y = To_Units(Y2)
         '
         If Full_Intg And Length > 0 Then
             Dim N As Integer = Steps(618, GroupID)
@@ -80,11 +80,11 @@ Public Class clsMath
         Dim Qo As Double = 0
         '
         Row0(0).nXY = 4
-        Row0(0).X = mm(Xc) : Row0(0).Y = mm(Yc)
-        Row0(0).W = mm(W) : Row0(0).L = mm(L)
-        Row0(1).X = mm(Xc - W / 2) : Row0(1).Y = mm(Yc - L / 2)
-        Row0(2).X = Row0(1).X : Row0(2).Y = mm(Yc + L / 2)
-        Row0(3).X = mm(Xc + W / 2) : Row0(3).Y = Row0(2).Y
+        Row0(0).X = To_Units(Xc) : Row0(0).Y = To_Units(Yc)
+        Row0(0).W = To_Units(W) : Row0(0).L = To_Units(L)
+        Row0(1).X = To_Units(Xc - W / 2) : Row0(1).Y = To_Units(Yc - L / 2)
+        Row0(2).X = Row0(1).X : Row0(2).Y = To_Units(Yc + L / 2)
+        Row0(3).X = To_Units(Xc + W / 2) : Row0(3).Y = Row0(2).Y
         Row0(4).X = Row0(3).X : Row0(4).Y = Row0(1).Y
         '
         If Full_Intg Then
@@ -107,7 +107,7 @@ Public Class clsMath
         Row0(0).nXY = nVertices
         For k = 1 To nVertices
             PX(k) = Num(645, GroupID, k) : PY(k) = Num(646, GroupID, k)
-            Row0(k).X = mm(PX(k)) : Row0(k).Y = mm(PY(k))
+            Row0(k).X = To_Units(PX(k)) : Row0(k).Y = To_Units(PY(k))
             Row0(0).X += Row0(k).X \ nVertices : Row0(0).Y += Row0(k).Y \ nVertices
         Next
         '
@@ -137,15 +137,16 @@ Public Class clsMath
                 Dim Yb As Double = Ymin + (Ymax - Ymin) * j / nY
                 Dim Ym As Double = (Ya + Yb) / 2
                 'Crossings of the mid-height line with the edges, in increasing X
-                Dim Cuts As New List(Of Double)
+                Dim Cuts(nVertices) As Double, nCuts As Integer = 0
                 For k = 1 To nVertices
                     Dim k2 As Integer = k Mod nVertices + 1
                     If (PY(k) <= Ym And Ym < PY(k2)) Or (PY(k2) <= Ym And Ym < PY(k)) Then
-                        Cuts.Add(PX(k) + (Ym - PY(k)) * (PX(k2) - PX(k)) / (PY(k2) - PY(k)))
+                        Cuts(nCuts) = PX(k) + (Ym - PY(k)) * (PX(k2) - PX(k)) / (PY(k2) - PY(k))
+                        nCuts += 1
                     End If
                 Next
-                Cuts.Sort()
-                For m = 0 To Cuts.Count - 2 Step 2
+                Array.Sort(Cuts, 0, nCuts)
+                For m = 0 To nCuts - 2 Step 2
                     For c = 1 To nX
                         Dim Xa As Double = Cuts(m) + (Cuts(m + 1) - Cuts(m)) * (c - 1) / nX
                         Dim Xb As Double = Cuts(m) + (Cuts(m + 1) - Cuts(m)) * c / nX
@@ -169,7 +170,7 @@ Public Class clsMath
         Dim Qo As Double = 0
         '
         Row0(0).nXY = 2
-        Row0(0).X = mm(Xc) : Row0(0).Y = mm(Yc) : Row0(0).R = mm(R)
+        Row0(0).X = To_Units(Xc) : Row0(0).Y = To_Units(Yc) : Row0(0).R = To_Units(R)
         Row0(1).X = Row0(0).X : Row0(1).Y = Row0(0).Y
         Row0(2).X = Row0(0).R
         '
@@ -264,14 +265,14 @@ Public Class clsMath
         'Returns -1 outside, 0 on the circle, +1 inside
         Dim d2 As Long = CLng(X - Xc) * (X - Xc) + CLng(Y - Yc) * (Y - Yc)
         Dim r2 As Long = CLng(R) * R
-        Return If(d2 < r2, 1, If(d2 = r2, 0, -1))
+        Return Math.Sign(r2 - d2)
     End Function
 
     Friend Function Check_XY_Inside_Polygon(ByVal X As Integer, ByVal Y As Integer, ByVal PX() As Integer, ByVal PY() As Integer) As Integer
         'Returns -1 outside, 0 on an edge, +1 inside. Vertices are PX(1..UBound), any order.
         Dim n As Integer = UBound(PX)
         Dim i, j As Integer
-        Dim Inside As Boolean = False
+        Dim Inside As Integer = -1
         For i = 1 To n
             j = i Mod n + 1
             Dim xi As Double = PX(i), yi As Double = PY(i), xj As Double = PX(j), yj As Double = PY(j)
@@ -279,10 +280,10 @@ Public Class clsMath
             If (xj - xi) * (Y - yi) - (yj - yi) * (X - xi) = 0 AndAlso _
                X >= Math.Min(xi, xj) AndAlso X <= Math.Max(xi, xj) AndAlso Y >= Math.Min(yi, yj) AndAlso Y <= Math.Max(yi, yj) Then Return 0
             If (yi > Y) <> (yj > Y) Then
-                If X < xi + (Y - yi) * (xj - xi) / (yj - yi) Then Inside = Not Inside
+                If X < xi + (Y - yi) * (xj - xi) / (yj - yi) Then Inside = -Inside
             End If
         Next
-        Return If(Inside, 1, -1)
+        Return Inside
     End Function
 
     Friend Function Check_Shapes_Intersect(ByVal nXY() As Integer, ByVal SX(,) As Integer, ByVal SY(,) As Integer) As Integer
@@ -291,10 +292,12 @@ Public Class clsMath
         If nXY(1) = 0 Or nXY(2) = 0 Then Return 1
         If nXY(1) = 2 And nXY(2) = 2 Then
             Dim d As Double = Dist(SX(1, 1), SY(1, 1), SX(2, 1), SY(2, 1))
-            Return If(d < CDbl(SX(1, 2)) + SX(2, 2), 1, 0)
+            If d < CDbl(SX(1, 2)) + SX(2, 2) Then Return 1
+            Return 0
         End If
         If nXY(1) = 2 Or nXY(2) = 2 Then
-            Dim C As Integer = If(nXY(1) = 2, 1, 2), P As Integer = 3 - C
+            Dim C As Integer = 2, P As Integer = 1
+            If nXY(1) = 2 Then C = 1 : P = 2
             Dim PX(nXY(P)), PY(nXY(P)) As Integer
             Dim k As Integer
             For k = 1 To nXY(P) : PX(k) = SX(P, k) : PY(k) = SY(P, k) : Next
@@ -306,12 +309,12 @@ Public Class clsMath
             Return 0
         End If
         'Two polygons: split both into triangles and look for a common area
-        For Each T1 As Double()() In Triangles(nXY(1), SX, SY, 1)
-            For Each T2 As Double()() In Triangles(nXY(2), SX, SY, 2)
-                Dim Common As List(Of Double()) = New List(Of Double())(T1)
+        For Each T1 As Double(,) In Triangles(nXY(1), SX, SY, 1)
+            For Each T2 As Double(,) In Triangles(nXY(2), SX, SY, 2)
+                Dim Common(,) As Double = T1
                 Dim k As Integer
                 For k = 0 To 2
-                    Common = Clip(Common, T2(k), T2((k + 1) Mod 3))
+                    Common = Clip(Common, T2(0, k), T2(1, k), T2(0, (k + 1) Mod 3), T2(1, (k + 1) Mod 3))
                 Next
                 If Area(Common) > 1 Then Return 1
             Next
@@ -334,7 +337,7 @@ Public Class clsMath
         Dim Bb As Double = Math.Abs(Num(625, GroupID)), Bt As Double = Math.Abs(Num(626, GroupID))
         Dim H As Double = Num(628, GroupID)
         Bb = Math.Max(Bb, Bt)
-        Dim Length As Double = Math.Sqrt((Bx - Ax) ^ 2 + (By - Ay) ^ 2)
+        Dim Length As Double = Dist(Ax, Ay, Bx, By)
         Dim ux As Double = 1, uy As Double = 0
         If Length > 0 Then ux = (Bx - Ax) / Length : uy = (By - Ay) / Length
         'Left normal of the axis, toe and crest offsets (left, right)
@@ -343,9 +346,9 @@ Public Class clsMath
         If Half Then dL = Bb : dR = 0 : cL = Bt : cR = 0
         '
         Row0(0).nXY = 2
-        Row0(0).X = mm((Ax + Bx) / 2) : Row0(0).Y = mm((Ay + By) / 2)
-        Row0(1).X = mm(Ax) : Row0(1).Y = mm(Ay)
-        Row0(2).X = mm(Bx) : Row0(2).Y = mm(By)
+        Row0(0).X = To_Units((Ax + Bx) / 2) : Row0(0).Y = To_Units((Ay + By) / 2)
+        Row0(1).X = To_Units(Ax) : Row0(1).Y = To_Units(Ay)
+        Row0(2).X = To_Units(Bx) : Row0(2).Y = To_Units(By)
         '
         If Full_Intg And Length > 0 And Bb > 0 Then
             Dim q As Double = Num(634, GroupID) * Num(127, 110) * H
@@ -361,11 +364,9 @@ Public Class clsMath
                 Next
             Else
                 'Sloping axis: dX x dY (616 x 617) cells over the footprint box, kept by their centre
-                Dim Xs() As Double = {Ax + dL * nx, Bx + dL * nx, Bx + dR * nx, Ax + dR * nx}
-                Dim Ys() As Double = {Ay + dL * ny, By + dL * ny, By + dR * ny, Ay + dR * ny}
                 Dim nXc As Integer = Steps(616, GroupID), nYc As Integer = Steps(617, GroupID)
-                Dim X0 As Double = Xs.Min, Y0 As Double = Ys.Min
-                Dim sX As Double = (Xs.Max - X0) / nXc, sY As Double = (Ys.Max - Y0) / nYc
+                Dim X0 As Double = Math.Min(Ax, Bx) + Math.Min(dL * nx, dR * nx), Y0 As Double = Math.Min(Ay, By) + Math.Min(dL * ny, dR * ny)
+                Dim sX As Double = (Math.Max(Ax, Bx) + Math.Max(dL * nx, dR * nx) - X0) / nXc, sY As Double = (Math.Max(Ay, By) + Math.Max(dL * ny, dR * ny) - Y0) / nYc
                 Dim i, j As Integer
                 For i = 1 To nXc
                     For j = 1 To nYc
@@ -388,8 +389,8 @@ Public Class clsMath
         Dim Toe() As Double = {0, dL, dL, dR, dR}, Top() As Double = {0, cL, cL, cR, cR}
         Dim k As Integer
         For k = 1 To 4
-            DrwgInfo(k).X = mm(Ends(k) + Toe(k) * nx) : DrwgInfo(k).Y = mm(EndsY(k) + Toe(k) * ny)
-            DrwgInfo(k).Xtop = mm(Ends(k) + Top(k) * nx) : DrwgInfo(k).Ytop = mm(EndsY(k) + Top(k) * ny)
+            DrwgInfo(k).X = To_Units(Ends(k) + Toe(k) * nx) : DrwgInfo(k).Y = To_Units(EndsY(k) + Toe(k) * ny)
+            DrwgInfo(k).Xtop = To_Units(Ends(k) + Top(k) * nx) : DrwgInfo(k).Ytop = To_Units(EndsY(k) + Top(k) * ny)
         Next
     End Function
 
@@ -440,7 +441,7 @@ Public Class clsMath
 
     Private Sub Add_Rect(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double, ByVal Qo As Double)
         'Adds one sub-area given in m; cells that collapse to nothing at mm precision are dropped
-        Dim r() As Double = {mm(X1), mm(Y1), mm(X2), mm(Y2), Qo}
+        Dim r() As Double = {To_Units(X1), To_Units(Y1), To_Units(X2), To_Units(Y2), Qo}
         If r(2) <= r(0) Or r(3) <= r(1) Then Exit Sub
         Rects.Add(r)
         Total_Force += Qo * (r(2) - r(0)) * (r(3) - r(1)) / 1000000.0
@@ -468,7 +469,7 @@ Public Class clsMath
         Return Y * Math.Sqrt(Math.Max(0.0, R * R - Y * Y)) + R * R * Math.Asin(t)
     End Function
 
-    Private Function Num(ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0) As Double
+    Friend Shared Function Num(ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0) As Double
         Dim s As String = xDeclare.cVariables.Get_Base_Variable(VarID, GroupID, ArrayID, 1)
         If IsNumeric(s) Then Return CDbl(s)
         Return 0
@@ -480,8 +481,8 @@ Public Class clsMath
         Return n
     End Function
 
-    Private Function mm(ByVal Value As Double) As Integer
-        Return CInt(Math.Round(Value * xDeclare.kFact_XY))
+    Private Function To_Units(ByVal Metres As Double) As Integer
+        Return CInt(Math.Round(Metres * xDeclare.kFact_XY))
     End Function
 
     Private Function Dist(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double
@@ -492,52 +493,53 @@ Public Class clsMath
         Return (X2 - X1) * (Y - Y1) - (Y2 - Y1) * (X - X1)
     End Function
 
-    Private Function Area(ByVal P As List(Of Double())) As Double
-        'Signed area of a polygon (positive when counter-clockwise)
+    Private Function Area(ByVal P(,) As Double) As Double
+        'Signed area of a polygon P(0 = X / 1 = Y, corner) (positive when counter-clockwise)
         Dim k As Integer
-        For k = 0 To P.Count - 1
-            Dim k2 As Integer = (k + 1) Mod P.Count
-            Area += (P(k)(0) * P(k2)(1) - P(k2)(0) * P(k)(1)) / 2
+        For k = 0 To UBound(P, 2)
+            Dim k2 As Integer = (k + 1) Mod (UBound(P, 2) + 1)
+            Area += (P(0, k) * P(1, k2) - P(0, k2) * P(1, k)) / 2
         Next
     End Function
 
-    Private Function Triangles(ByVal n As Integer, ByVal SX(,) As Integer, ByVal SY(,) As Integer, ByVal K As Integer) As List(Of Double()())
+    Private Function Triangles(ByVal n As Integer, ByVal SX(,) As Integer, ByVal SY(,) As Integer, ByVal K As Integer) As ArrayList
         'Splits outline K (3 or 4 corners, convex or not) into counter-clockwise triangles
-        Dim P As New List(Of Double())
+        Dim P(1, n - 1) As Double
         Dim i As Integer
-        For i = 1 To n : P.Add(New Double() {SX(K, i), SY(K, i)}) : Next
-        Dim Sets As Integer()() = {New Integer() {0, 1, 2}}
+        For i = 1 To n : P(0, i - 1) = SX(K, i) : P(1, i - 1) = SY(K, i) : Next
+        Dim Sets(,) As Integer = {{0, 1, 2}, {0, 2, 3}}
         If n = 4 Then
-            Sets = {New Integer() {0, 1, 2}, New Integer() {0, 2, 3}}
             Dim Sign As Double = Math.Sign(Area(P))
-            For Each Tr As Integer() In Sets
-                If Math.Sign(Area(New List(Of Double()) From {P(Tr(0)), P(Tr(1)), P(Tr(2))})) = -Sign Then
-                    Sets = {New Integer() {1, 2, 3}, New Integer() {1, 3, 0}}
-                End If
-            Next
+            If Math.Sign(Area(Corners(P, 0, 1, 2))) = -Sign Or Math.Sign(Area(Corners(P, 0, 2, 3))) = -Sign Then Sets = {{1, 2, 3}, {1, 3, 0}}
         End If
-        Triangles = New List(Of Double()())
-        For Each Tr As Integer() In Sets
-            Dim T As Double()() = {P(Tr(0)), P(Tr(1)), P(Tr(2))}
-            If Area(New List(Of Double())(T)) < 0 Then T = {P(Tr(0)), P(Tr(2)), P(Tr(1))}
+        Triangles = New ArrayList
+        For i = 0 To n - 3
+            Dim T(,) As Double = Corners(P, Sets(i, 0), Sets(i, 1), Sets(i, 2))
+            If Area(T) < 0 Then T = Corners(P, Sets(i, 0), Sets(i, 2), Sets(i, 1))
             Triangles.Add(T)
         Next
     End Function
 
-    Private Function Clip(ByVal P As List(Of Double()), ByVal A() As Double, ByVal B() As Double) As List(Of Double())
+    Private Function Corners(ByVal P(,) As Double, ByVal a As Integer, ByVal b As Integer, ByVal c As Integer) As Double(,)
+        Return {{P(0, a), P(0, b), P(0, c)}, {P(1, a), P(1, b), P(1, c)}}
+    End Function
+
+    Private Function Clip(ByVal P(,) As Double, ByVal Ax As Double, ByVal Ay As Double, ByVal Bx As Double, ByVal By As Double) As Double(,)
         'Keeps the part of polygon P on the left of the line A -> B (Sutherland-Hodgman)
-        Clip = New List(Of Double())
-        Dim k As Integer
-        For k = 0 To P.Count - 1
-            Dim C() As Double = P(k), D() As Double = P((k + 1) Mod P.Count)
-            Dim sC As Double = Cross(A(0), A(1), B(0), B(1), C(0), C(1))
-            Dim sD As Double = Cross(A(0), A(1), B(0), B(1), D(0), D(1))
-            If sC >= 0 Then Clip.Add(C)
+        Dim Q(1, 2 * UBound(P, 2) + 1) As Double
+        Dim k, m As Integer
+        For k = 0 To UBound(P, 2)
+            Dim k2 As Integer = (k + 1) Mod (UBound(P, 2) + 1)
+            Dim sC As Double = Cross(Ax, Ay, Bx, By, P(0, k), P(1, k))
+            Dim sD As Double = Cross(Ax, Ay, Bx, By, P(0, k2), P(1, k2))
+            If sC >= 0 Then Q(0, m) = P(0, k) : Q(1, m) = P(1, k) : m += 1
             If (sC > 0 And sD < 0) Or (sC < 0 And sD > 0) Then
                 Dim t As Double = sC / (sC - sD)
-                Clip.Add(New Double() {C(0) + t * (D(0) - C(0)), C(1) + t * (D(1) - C(1))})
+                Q(0, m) = P(0, k) + t * (P(0, k2) - P(0, k)) : Q(1, m) = P(1, k) + t * (P(1, k2) - P(1, k)) : m += 1
             End If
         Next
+        ReDim Preserve Q(1, m - 1)
+        Return Q
     End Function
 
     Private Function Dist_To_Segment(ByVal X As Double, ByVal Y As Double, ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double

@@ -11,14 +11,14 @@ Public Class clsPore_Action
 
     Friend Sub Calculate_Equivalent_Pressure(ByVal VarID As Integer, ByVal GroupID As Integer, ByVal ArrayID As Integer)
         'Derives 519 from an edited 518, or 518 from an edited 519
-        Dim Unit_Weight As Double = Num(126, 110, 0) * Num(127, 110, 0)     'Water density x gravity
+        Dim Unit_Weight As Double = clsMath.Num(126, 110) * clsMath.Num(127, 110)     'Water density x gravity
         '
         Select Case VarID
             Case 518
-                cVariables.Set_Base_Variable(Num(518, GroupID, ArrayID) * Unit_Weight, 519, GroupID, ArrayID, 1)
+                cVariables.Set_Base_Variable(clsMath.Num(518, GroupID, ArrayID) * Unit_Weight, 519, GroupID, ArrayID, 1)
             Case 519
                 If Unit_Weight > 0 Then
-                    cVariables.Set_Base_Variable(Num(519, GroupID, ArrayID) / Unit_Weight, 518, GroupID, ArrayID, 1)
+                    cVariables.Set_Base_Variable(clsMath.Num(519, GroupID, ArrayID) / Unit_Weight, 518, GroupID, ArrayID, 1)
                 End If
         End Select
         '
@@ -28,7 +28,7 @@ Public Class clsPore_Action
         'After the water density or gravity changed: every profile keeps its heads (518) and gets
         'its pressures (519) again
         Dim i, k As Integer
-        Dim Groups As New List(Of Integer)
+        Dim Groups As New ArrayList
         '
         Groups.Add(131)
         frmTreeGrid.Update_TreeInfo_Array()
@@ -39,7 +39,7 @@ Public Class clsPore_Action
         End If
         '
         For Each GroupID As Integer In Groups
-            For k = 1 To CInt(Num(516, GroupID, 0))
+            For k = 1 To CInt(clsMath.Num(516, GroupID))
                 Calculate_Equivalent_Pressure(518, GroupID, k)
             Next
         Next
@@ -54,16 +54,16 @@ Public Class clsPore_Action
         'Sorts the records by depth (517), moving head and pressure with their depth, and returns
         'the new position of record ArrayID (0 when fewer than two records exist). Equal depths
         'keep their order, since a repeated depth is a deliberate jump in pressure.
-        Dim N As Integer = CInt(Num(516, GroupID, 0))
+        Dim N As Integer = CInt(clsMath.Num(516, GroupID))
         Dim I, J As Integer
         Sort_Profile_By_Depth = 0
         If N < 2 Then Exit Function
         '
-        Dim Order As New List(Of Integer)
+        Dim Order As New ArrayList
         Dim Depth(N) As Double
         Dim Values(N, 2) As String
         For I = 1 To N
-            Depth(I) = Num(517, GroupID, I)
+            Depth(I) = clsMath.Num(517, GroupID, I)
             For J = 0 To 2
                 Values(I, J) = cVariables.Get_Base_Variable(517 + J, GroupID, I, 1)
             Next
@@ -89,7 +89,7 @@ Public Class clsPore_Action
     Friend Sub Add_New_Record(ByVal ArrayID As Integer, ByVal Where As String, ByVal GroupID As Integer)
         'Inserts a record at ArrayID ("Above") or just after it ("Below"). The new record copies
         'depth, head and pressure of record ArrayID, so the profile stays in depth order.
-        Dim Last As Integer = CInt(Num(516, GroupID, 0))
+        Dim Last As Integer = CInt(clsMath.Num(516, GroupID))
         Dim i, Rec, J As Integer
         Dim Copy(2) As String
         '
@@ -117,7 +117,7 @@ Public Class clsPore_Action
     Friend Function Delete_Record(ByVal ArrayID As Integer, ByVal GroupID As Integer) As Integer
         'Removes record ArrayID and returns the position to select next; a profile keeps at least
         'one record, so deleting the only one changes nothing and returns 0
-        Dim Last As Integer = CInt(Num(516, GroupID, 0))
+        Dim Last As Integer = CInt(clsMath.Num(516, GroupID))
         Dim i, J As Integer
         Delete_Record = 0
         If Last <= 1 Then Exit Function
@@ -147,7 +147,7 @@ Public Class clsPore_Action
         'own name (501) and period (525), later profiles use 503 and 526; a hydrostatic profile
         'needs only the water table (511), a non-hydrostatic one the depth/head/pressure table.
         Dim Col As Integer = 8
-        Dim Hide As New List(Of Integer)
+        Dim Hide As New ArrayList
         '
         If GroupID = 131 Then
             Hide.AddRange(New Integer() {503, 526})
@@ -171,7 +171,7 @@ Public Class clsPore_Action
     ''' Makes every row of form column Col visible, then hides each row that carries any of the
     ''' variables in Hide. frmInput reads the visibility of a row's first variable.
     ''' </summary>
-    Friend Shared Sub Show_Rows(ByVal Col As Integer, ByVal Hide As List(Of Integer))
+    Friend Shared Sub Show_Rows(ByVal Col As Integer, ByVal Hide As ArrayList)
         Dim Row As Integer
         For Row = 1 To InputInfo(Col, 0).Count
             With InputInfo(Col, Row)
@@ -184,11 +184,5 @@ Public Class clsPore_Action
             End With
         Next
     End Sub
-
-    Private Function Num(ByVal VarID As Integer, ByVal GroupID As Integer, ByVal ArrayID As Integer) As Double
-        Dim s As String = cVariables.Get_Base_Variable(VarID, GroupID, ArrayID, 1)
-        If IsNumeric(s) Then Return CDbl(s)
-        Return 0
-    End Function
 
 End Class
