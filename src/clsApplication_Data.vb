@@ -70,25 +70,27 @@ Public Class clsApplication_Data
 
 #Region "Field readers"
 
-    ' A missing column or DBNull reads as "", 0 or False, so no field is ever left Nothing.
+    ' A missing column or DBNull reads as Blank ("", 0 or False), so no field is ever left Nothing.
+    Private Function Get_Field(ByVal dr As DataRow, ByVal Column As String, ByVal Blank As Object) As Object
+        If Not dr.Table.Columns.Contains(Column) Then Return Blank
+        If IsDBNull(dr(Column)) Then Return Blank
+        Return dr(Column)
+    End Function
+
     Private Function Get_Text(ByVal dr As DataRow, ByVal Column As String) As String
-        If Not dr.Table.Columns.Contains(Column) OrElse IsDBNull(dr(Column)) Then Return ""
-        Return CStr(dr(Column))
+        Return CStr(Get_Field(dr, Column, ""))
     End Function
 
     Private Function Get_Integer(ByVal dr As DataRow, ByVal Column As String) As Integer
-        If Not dr.Table.Columns.Contains(Column) OrElse IsDBNull(dr(Column)) Then Return 0
-        Return CInt(dr(Column))
+        Return CInt(Get_Field(dr, Column, 0))
     End Function
 
     Private Function Get_Double(ByVal dr As DataRow, ByVal Column As String) As Double
-        If Not dr.Table.Columns.Contains(Column) OrElse IsDBNull(dr(Column)) Then Return 0
-        Return CDbl(dr(Column))
+        Return CDbl(Get_Field(dr, Column, 0))
     End Function
 
     Private Function Get_Boolean(ByVal dr As DataRow, ByVal Column As String) As Boolean
-        If Not dr.Table.Columns.Contains(Column) OrElse IsDBNull(dr(Column)) Then Return False
-        Return CBool(dr(Column))
+        Return CBool(Get_Field(dr, Column, False))
     End Function
 
     ''' <summary>
@@ -158,23 +160,24 @@ Public Class clsApplication_Data
         UnitsInfo(0).Count = M
         For Each dr As DataRow In dt.Rows
             Dim ID As Integer = Get_Integer(dr, "fUnitID")
-            If ID < 1 Then Continue For
-            With UnitsInfo(ID)
-                .UnitID = ID
-                .Description = Get_Text(dr, "fDescription")
-                .BaseUnit = Get_Text(dr, "fBaseUnit")
-                .BaseMin = Get_Double(dr, "fBaseMin")
-                .BaseMax = Get_Double(dr, "fBaseMax")
-                .BasePrecision = Get_Integer(dr, "fBasePrecision")
-                .Rounding = Get_Integer(dr, "fRounding")
-                .SIUnit = Get_Text(dr, "fSIUnit")
-                .SIPrecision = Get_Integer(dr, "fSIPrecision")
-                .SIConversion = Get_Double(dr, "fSIConversion")
-                .USUnit = Get_Text(dr, "fUSUnit")
-                .USPrecision = Get_Integer(dr, "fUSPrecision")
-                .USSoftConversion = Get_Double(dr, "fUSSoftConversion")
-                .USHardConversion = Get_Double(dr, "fUSHardConversion")
-            End With
+            If ID > 0 Then
+                With UnitsInfo(ID)
+                    .UnitID = ID
+                    .Description = Get_Text(dr, "fDescription")
+                    .BaseUnit = Get_Text(dr, "fBaseUnit")
+                    .BaseMin = Get_Double(dr, "fBaseMin")
+                    .BaseMax = Get_Double(dr, "fBaseMax")
+                    .BasePrecision = Get_Integer(dr, "fBasePrecision")
+                    .Rounding = Get_Integer(dr, "fRounding")
+                    .SIUnit = Get_Text(dr, "fSIUnit")
+                    .SIPrecision = Get_Integer(dr, "fSIPrecision")
+                    .SIConversion = Get_Double(dr, "fSIConversion")
+                    .USUnit = Get_Text(dr, "fUSUnit")
+                    .USPrecision = Get_Integer(dr, "fUSPrecision")
+                    .USSoftConversion = Get_Double(dr, "fUSSoftConversion")
+                    .USHardConversion = Get_Double(dr, "fUSHardConversion")
+                End With
+            End If
         Next
     End Sub
 
@@ -188,10 +191,11 @@ Public Class clsApplication_Data
         ListInfo(0).ID = M
         For Each dr As DataRow In dt.Rows
             Dim ID As Integer = Get_Integer(dr, "fListID")
-            If ID < 1 Then Continue For
-            ListInfo(ID).ID = ID
-            ListInfo(ID).List = Get_Text(dr, "fList")
-            ListInfo(ID).Count = Get_Integer(dr, "fCount")
+            If ID > 0 Then
+                ListInfo(ID).ID = ID
+                ListInfo(ID).List = Get_Text(dr, "fList")
+                ListInfo(ID).Count = Get_Integer(dr, "fCount")
+            End If
         Next
     End Sub
 
@@ -255,21 +259,22 @@ Public Class clsApplication_Data
         ToolButtonInfo(0).Count = M
         For Each dr As DataRow In dt.Rows
             Dim ID As Integer = Get_Integer(dr, "fButtonID")
-            If ID < 1 Then Continue For
-            With ToolButtonInfo(ID)
-                .ID = ID
-                .Rank = Get_Integer(dr, "fRank")
-                .ToolbarID = Get_Integer(dr, "fToolbarID")
-                .Style = Get_Integer(dr, "fStyle")
-                .Text = Get_Text(dr, "fText")
-                .Name = Get_Text(dr, "fName")
-                .ImageID = Get_Integer(dr, "fImageID")
-                .Mode = Get_Text(dr, "fMode")
-                .ToolTipText = Get_Text(dr, "fToolTipText")
-                .Enabled = Get_Boolean(dr, "fEnabled")
-                .Checked = Get_Boolean(dr, "fChecked")
-                .Visible = Get_Boolean(dr, "fVisible")
-            End With
+            If ID > 0 Then
+                With ToolButtonInfo(ID)
+                    .ID = ID
+                    .Rank = Get_Integer(dr, "fRank")
+                    .ToolbarID = Get_Integer(dr, "fToolbarID")
+                    .Style = Get_Integer(dr, "fStyle")
+                    .Text = Get_Text(dr, "fText")
+                    .Name = Get_Text(dr, "fName")
+                    .ImageID = Get_Integer(dr, "fImageID")
+                    .Mode = Get_Text(dr, "fMode")
+                    .ToolTipText = Get_Text(dr, "fToolTipText")
+                    .Enabled = Get_Boolean(dr, "fEnabled")
+                    .Checked = Get_Boolean(dr, "fChecked")
+                    .Visible = Get_Boolean(dr, "fVisible")
+                End With
+            End If
         Next
     End Sub
 
@@ -290,23 +295,24 @@ Public Class clsApplication_Data
         MenuInfo(0).Count = M
         For Each dr As DataRow In dt.Rows
             Dim ID As Integer = Get_Integer(dr, "fMenuID")
-            If ID < 1 Then Continue For
-            With MenuInfo(ID)
-                .ID = ID
-                .Rank = Get_Integer(dr, "fRank")
-                .Level = Get_Integer(dr, "fLevel")
-                .Style = Get_Integer(dr, "fStyle")
-                .Text = Get_Text(dr, "fText")
-                .Name = Get_Text(dr, "fName")
-                .ImageID = Get_Integer(dr, "fImageID")
-                .Mode = Get_Text(dr, "fMode")
-                .ToolTipText = Get_Text(dr, "fToolTipText")
-                .Enabled = Get_Boolean(dr, "fEnabled")
-                .Checked = Get_Boolean(dr, "fChecked")
-                .ShortCutCode = Get_Integer(dr, "fShortCutCode")
-                .ShortCutText = Get_Text(dr, "fShortCutText")
-                .Visible = Get_Boolean(dr, "fVisible")
-            End With
+            If ID > 0 Then
+                With MenuInfo(ID)
+                    .ID = ID
+                    .Rank = Get_Integer(dr, "fRank")
+                    .Level = Get_Integer(dr, "fLevel")
+                    .Style = Get_Integer(dr, "fStyle")
+                    .Text = Get_Text(dr, "fText")
+                    .Name = Get_Text(dr, "fName")
+                    .ImageID = Get_Integer(dr, "fImageID")
+                    .Mode = Get_Text(dr, "fMode")
+                    .ToolTipText = Get_Text(dr, "fToolTipText")
+                    .Enabled = Get_Boolean(dr, "fEnabled")
+                    .Checked = Get_Boolean(dr, "fChecked")
+                    .ShortCutCode = Get_Integer(dr, "fShortCutCode")
+                    .ShortCutText = Get_Text(dr, "fShortCutText")
+                    .Visible = Get_Boolean(dr, "fVisible")
+                End With
+            End If
         Next
     End Sub
 

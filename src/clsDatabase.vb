@@ -18,7 +18,7 @@ Public Class clsDatabase
         AppLog.Add("...Validate_Database(" & DB_ID.ToString & ")...")
         AppLog.Add("......" & FilePath)
 
-        If Len(FilePath) < 1 OrElse Not IO.File.Exists(FilePath) Then Return 0
+        If Not IO.File.Exists(FilePath) Then Return 0
 
         Dim tmpDataSet As New DataSet("Validate")
         Try
@@ -41,28 +41,22 @@ Public Class clsDatabase
             Dim drs() As DataRow = tmpDataSet.Tables("tData_String").Select("fVarID = 3 AND fGroupID = 1 AND fArrayID = 0")
             If drs.Length < 1 Then Return -1
             Dim Value As String = Trim(CStr(drs(0).Item("fValue")))
-            If Not Integer.TryParse(Value, Version) Then Return -1
+            If Not IsNumeric(Value) Then Return -1
+            Version = CInt(Value)
+            If Version <> CDbl(Value) Then Return -1
         Catch ex As Exception
             AppLog.Add("...No version: " & ex.Message)
             Return -1
         End Try
 
         AppLog.Add("......Version: " & Version.ToString)
-        If Version < DB_Min_Version(DB_ID) OrElse Version > DB_Max_Version(DB_ID) Then Return -Math.Abs(Version)
+        If Version < DB_Min_Version(DB_ID) Or Version > DB_Max_Version(DB_ID) Then Return -Math.Abs(Version)
         Return Version
     End Function
 
 #End Region
 
 #Region "Start-up"
-
-    ''' <summary>
-    ''' The folder of the factory database files, the Data folder beside the program.
-    ''' </summary>
-    Friend Function Factory_Folder() As String
-        Dim Program_Folder As String = IO.Path.GetDirectoryName(GetType(clsDatabase).Assembly.Location)
-        Return My.Computer.FileSystem.CombinePath(Program_Folder, "Data")
-    End Function
 
     ''' <summary>
     ''' Prepares the databases at start-up. It sets Local_Folder to the per-user folder (or to
@@ -86,8 +80,10 @@ Public Class clsDatabase
 
             For DB_ID = 0 To 3
                 Dim Target As String = My.Computer.FileSystem.CombinePath(Local_Folder, DB_File_Name(DB_ID))
-                If DB_Reset_File(DB_ID) OrElse Validate_Database(DB_ID, Target) <= 0 Then
-                    Dim Source As String = My.Computer.FileSystem.CombinePath(Factory_Folder(), DB_File_Name(DB_ID))
+                Dim Install As Boolean = DB_Reset_File(DB_ID)
+                If Not Install Then Install = Validate_Database(DB_ID, Target) <= 0
+                If Install Then
+                    Dim Source As String = My.Computer.FileSystem.CombinePath(Program_Folder, "Data/" & DB_File_Name(DB_ID))
                     AppLog.Add("...Installing " & Source)
                     If Len(cFile_Action.Make_File_Copy(Source, Target, 1000)) < 1 Then
                         Throw New Exception("Can't copy " & Source & " to " & Target)

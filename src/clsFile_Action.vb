@@ -18,7 +18,7 @@ Public Class clsFile_Action
         Catch ex As Exception
             Folder = ""
         End Try
-        If Len(Folder) < 1 OrElse Not IO.Directory.Exists(Folder) Then
+        If Not IO.Directory.Exists(Folder) Then
             Folder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         End If
         Return Folder
@@ -78,7 +78,7 @@ Public Class clsFile_Action
                     Dialog.Filter = "Comma Separated Files (*.csv)|*.csv|Text Files (*.txt)|*.txt|All Files (*.*)|*.*"
                     Dialog.DefaultExt = "csv"
                 Case "Export_Chart", "Export_Site_Plan"
-                    Dialog.Title = If(Action = "Export_Chart", "Export Chart", "Export Site Plan")
+                    Dialog.Title = Replace(Action, "_", " ")
                     Dialog.Filter = "Bitmap Files (*.bmp)|*.bmp"
                     Dialog.DefaultExt = "bmp"
                 Case Else
@@ -124,7 +124,7 @@ Public Class clsFile_Action
                 IO.File.Copy(Source, Destination, True)
                 Return Destination
             Catch ex As Exception
-                If Watch.ElapsedMilliseconds >= Wait_ms OrElse Not IO.File.Exists(Source) Then
+                If Watch.ElapsedMilliseconds >= Wait_ms Or Not IO.File.Exists(Source) Then
                     AppLog.Add("...Make_File_Copy(" & Source & ", " & Destination & ") failed: " & ex.Message)
                     Return ""
                 End If
@@ -142,7 +142,7 @@ Public Class clsFile_Action
     End Function
 
     Friend Function Check_If_File_Exsist(ByVal FilePath As String) As Boolean
-        Return Len(FilePath) > 0 AndAlso IO.File.Exists(FilePath)
+        Return IO.File.Exists(FilePath)
     End Function
 
 #End Region

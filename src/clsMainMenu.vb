@@ -67,51 +67,7 @@ Friend Class clsMainMenu
         Dim Copy_Level As Integer = -1
 
         For X As Integer = 1 To Last
-
-            Dim Level As Integer = MenuInfo(X).Level
-            If Level > 0 AndAlso Parent(Level - 1) Is Nothing Then Continue For
-            If Level <= Copy_Level Then Copy_Level = -1
-            Mode_Allowed(X) = cActivation.ValidateModuleCode(MenuInfo(X).Mode)
-            Dim Shown As Boolean = MenuInfo(X).Visible And Mode_Allowed(X)
-
-            ' Style 1 is a separator, anything else an item (as for the toolbar).
-            If MenuInfo(X).Style = 1 Then
-                If Level = 0 Then Continue For
-                myMenuSeparators(X) = New ToolStripSeparator
-                myMenuSeparators(X).Name = MenuInfo(X).Name
-                myMenuSeparators(X).Tag = "" & X & "|" & Level & "|" & MenuInfo(X).Mode
-                myMenuSeparators(X).Visible = Shown
-                Parent(Level - 1).DropDownItems.Add(myMenuSeparators(X))
-                If Copy_Level >= 0 Then
-                    Dim sep As New ToolStripSeparator
-                    sep.Visible = Shown
-                    myContextMenuStrips(kData_Menu).Items.Add(sep)
-                End If
-                Continue For
-            End If
-
-            Dim Item As ToolStripMenuItem = New_Item(X)
-            Item.Visible = Shown
-            myMenuItems(X) = Item
-            If Level = 0 Then
-                MenuBar.Items.Add(Item)
-            Else
-                Parent(Level - 1).DropDownItems.Add(Item)
-            End If
-            Parent(Level) = Item
-            For k As Integer = Level + 1 To 9
-                Parent(k) = Nothing
-            Next
-
-            ' The entries under the Data menu are copied one for one into the tree's context menu;
-            ' a ToolStripItem can belong to one strip only.
-            If Copy_Level >= 0 And Level = Copy_Level + 1 Then
-                myContextItems(X) = New_Item(X)
-                myContextItems(X).Visible = Shown
-                myContextMenuStrips(kData_Menu).Items.Add(myContextItems(X))
-            End If
-            If X = kData_Menu Then Copy_Level = Level
-
+            Add_Entry(X, Parent, Copy_Level)
         Next X
 
         ' Added after the toolbars, and sent to the back, the menu bar docks above them.
@@ -119,6 +75,53 @@ Friend Class clsMainMenu
         MenuBar.SendToBack()
         frmMain.MainMenuStrip = MenuBar
 
+    End Sub
+
+    ' Adds entry X; an entry whose parent was skipped is skipped too.
+    Private Sub Add_Entry(ByVal X As Integer, ByVal Parent() As ToolStripMenuItem, ByRef Copy_Level As Integer)
+        Dim Level As Integer = MenuInfo(X).Level
+        If Level > 0 AndAlso Parent(Level - 1) Is Nothing Then Exit Sub
+        If Level <= Copy_Level Then Copy_Level = -1
+        Mode_Allowed(X) = cActivation.ValidateModuleCode(MenuInfo(X).Mode)
+        Dim Shown As Boolean = MenuInfo(X).Visible And Mode_Allowed(X)
+
+        ' Style 1 is a separator, anything else an item (as for the toolbar).
+        If MenuInfo(X).Style = 1 Then
+            If Level = 0 Then Exit Sub
+            myMenuSeparators(X) = New ToolStripSeparator
+            myMenuSeparators(X).Name = MenuInfo(X).Name
+            myMenuSeparators(X).Tag = "" & X & "|" & Level & "|" & MenuInfo(X).Mode
+            myMenuSeparators(X).Visible = Shown
+            Parent(Level - 1).DropDownItems.Add(myMenuSeparators(X))
+            If Copy_Level >= 0 Then
+                Dim sep As New ToolStripSeparator
+                sep.Visible = Shown
+                myContextMenuStrips(kData_Menu).Items.Add(sep)
+            End If
+            Exit Sub
+        End If
+
+        Dim Item As ToolStripMenuItem = New_Item(X)
+        Item.Visible = Shown
+        myMenuItems(X) = Item
+        If Level = 0 Then
+            MenuBar.Items.Add(Item)
+        Else
+            Parent(Level - 1).DropDownItems.Add(Item)
+        End If
+        Parent(Level) = Item
+        For k As Integer = Level + 1 To 9
+            Parent(k) = Nothing
+        Next
+
+        ' The entries under the Data menu are copied one for one into the tree's context menu;
+        ' a ToolStripItem can belong to one strip only.
+        If Copy_Level >= 0 And Level = Copy_Level + 1 Then
+            myContextItems(X) = New_Item(X)
+            myContextItems(X).Visible = Shown
+            myContextMenuStrips(kData_Menu).Items.Add(myContextItems(X))
+        End If
+        If X = kData_Menu Then Copy_Level = Level
     End Sub
 
     ''' <summary>
@@ -156,15 +159,17 @@ Friend Class clsMainMenu
     ''' </summary>
     Friend Sub Modify_Menu_Item(ByVal ID As Integer, Optional ByVal Text As String = "", Optional ByVal EnabledStatus As Boolean = True, Optional ByVal Visibility As Boolean = True, Optional ByVal Check As Boolean = False)
 
-        If myMenuItems Is Nothing OrElse ID < 1 OrElse ID > UBound(myMenuItems) Then Exit Sub
+        If myMenuItems Is Nothing Then Exit Sub
+        If ID < 1 Or ID > UBound(myMenuItems) Then Exit Sub
         If ID = Busy_ID Then Busy_Touched = True
 
         For Each Item As ToolStripMenuItem In New ToolStripMenuItem() {myMenuItems(ID), myContextItems(ID)}
-            If Item Is Nothing Then Continue For
-            If Len(Text) > 0 Then Item.Text = Text
-            Item.Enabled = EnabledStatus
-            Item.Visible = Visibility And Mode_Allowed(ID)
-            Item.Checked = Check
+            If Item IsNot Nothing Then
+                If Len(Text) > 0 Then Item.Text = Text
+                Item.Enabled = EnabledStatus
+                Item.Visible = Visibility And Mode_Allowed(ID)
+                Item.Checked = Check
+            End If
         Next
 
     End Sub
@@ -194,7 +199,7 @@ Friend Class clsMainMenu
     ''' </summary>
     Private Sub Menu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim Item As ToolStripMenuItem = CType(sender, ToolStripMenuItem)
-        If Item.HasDropDownItems OrElse Len(Item.Name) = 0 Then Exit Sub
+        If Item.HasDropDownItems Or Len(Item.Name) = 0 Then Exit Sub
         Dim ID As Integer = CInt(Split(CStr(Item.Tag), "|")(0))
         Dim Was_Busy As Integer = Busy_ID
         Busy_ID = ID
@@ -218,8 +223,7 @@ Friend Class clsMainMenu
         For X As Integer = 1 To UBound(myMenuItems)
             Dim Item As ToolStripItem = myMenuItems(X)
             If Item Is Nothing Then Item = myMenuSeparators(X)
-            If Item Is Nothing Then Continue For
-            X_String &= Item.Tag.ToString & ": " & Item.Name & ": " & Item.Text & vbNewLine
+            If Item IsNot Nothing Then X_String &= Item.Tag.ToString & ": " & Item.Name & ": " & Item.Text & vbNewLine
         Next
         MessageBox.Show(X_String, "Menu Info")
     End Sub

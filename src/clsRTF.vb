@@ -77,7 +77,7 @@ Friend Class clsRTF
     ''' sub- and superscripts smaller and shifted, all in ForeColor and clipped to r.
     ''' </summary>
     Friend Sub RenderTo(ByVal g As Graphics, ByVal r As Rectangle)
-        Dim Runs As List(Of strRun) = Parse_Runs(Raw_Rtf)
+        Dim Runs As ArrayList = Parse_Runs(Raw_Rtf)
         Dim fmt As New StringFormat(StringFormat.GenericTypographic)
         fmt.FormatFlags = fmt.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
 
@@ -95,7 +95,7 @@ Friend Class clsRTF
             If run.NewLine Then nLines += 1
         Next
         ' A trailing \par does not make a visible line.
-        If Runs.Count > 0 AndAlso Runs(Runs.Count - 1).NewLine Then nLines -= 1
+        If Runs.Count > 0 AndAlso CType(Runs(Runs.Count - 1), strRun).NewLine Then nLines -= 1
 
         Dim Top As Single = r.Y + 1
         If nLines * LineHeight < r.Height Then Top = r.Y + (r.Height - nLines * LineHeight) / 2
@@ -109,19 +109,19 @@ Friend Class clsRTF
                 If run.NewLine Then
                     X = r.X + 2
                     Y += LineHeight
-                    Continue For
+                ElseIf Len(run.Text) > 0 Then
+                    Dim Size As Single = BaseSize
+                    If run.Size > 0 Then Size = run.Size
+                    Dim dY As Single = 0
+                    If run.Shift <> 0 Then
+                        Size *= 0.7F
+                        If run.Shift < 0 Then dY = LineHeight * 0.35F Else dY = -LineHeight * 0.1F
+                    End If
+                    Using f As New Font(Me.Font.FontFamily, Size, run.Style)
+                        g.DrawString(run.Text, f, brush, X, Y + dY, fmt)
+                        X += g.MeasureString(run.Text, f, New PointF(X, Y), fmt).Width
+                    End Using
                 End If
-                If Len(run.Text) = 0 Then Continue For
-                Dim Size As Single = If(run.Size > 0, run.Size, BaseSize)
-                Dim dY As Single = 0
-                If run.Shift <> 0 Then
-                    Size *= 0.7F
-                    dY = If(run.Shift < 0, LineHeight * 0.35F, -LineHeight * 0.1F)
-                End If
-                Using f As New Font(Me.Font.FontFamily, Size, run.Style)
-                    g.DrawString(run.Text, f, brush, X, Y + dY, fmt)
-                    X += g.MeasureString(run.Text, f, New PointF(X, Y), fmt).Width
-                End Using
             Next
         End Using
         g.Clip = OldClip
@@ -132,37 +132,24 @@ Friend Class clsRTF
     ''' style tables, \* destinations) are skipped; \par and \line end a line; \'hh and \uN give
     ''' characters.
     ''' </summary>
-    Private Function Parse_Runs(ByVal RTF As String) As List(Of strRun)
-        Dim Runs As New List(Of strRun)
-        Dim Stack As New Stack(Of strState)
+    Private Function Parse_Runs(ByVal RTF As String) As ArrayList
+        Dim Runs As New ArrayList
+        Dim Stack As New Stack
         Dim State As New strState
         State.Style = FontStyle.Regular
         Dim Buffer As New System.Text.StringBuilder
         Dim i As Integer = 0
         Dim n As Integer = Len(RTF)
 
-        ' Closes the text gathered so far into a run with the current state.
-        Dim Flush = Sub()
-                        If Buffer.Length > 0 Then
-                            Dim run As New strRun
-                            run.Text = Buffer.ToString
-                            run.Size = State.Size
-                            run.Style = State.Style
-                            run.Shift = State.Shift
-                            Runs.Add(run)
-                            Buffer.Length = 0
-                        End If
-                    End Sub
-
         While i < n
             Dim c As Char = RTF(i)
             Select Case c
                 Case "{"c
-                    Flush()
+                    Flush(Buffer, State, Runs)
                     Stack.Push(State)
                     i += 1
                 Case "}"c
-                    Flush()
+                    Flush(Buffer, State, Runs)
                     If Stack.Count > 0 Then State = Stack.Pop()
                     i += 1
                 Case ControlChars.Cr, ControlChars.Lf
@@ -178,7 +165,7 @@ Friend Class clsRTF
                         End While
                         Dim Word As String = RTF.Substring(i, j - i)
                         Dim k As Integer = j
-                        If k < n AndAlso (RTF(k) = "-"c OrElse Char.IsDigit(RTF(k))) Then
+                        If k < n AndAlso (RTF(k) = "-"c Or Char.IsDigit(RTF(k))) Then
                             k += 1
                             While k < n AndAlso Char.IsDigit(RTF(k))
                                 k += 1
@@ -194,7 +181,7 @@ Friend Class clsRTF
                                 Case "fonttbl", "colortbl", "stylesheet", "info", "generator", "pict"
                                     State.Skip = True
                                 Case Else
-                                    Flush()
+                                    Flush(Buffer, State, Runs)
                                     Apply_Control(Word, HasParam, Param, State, Buffer, Runs)
                                     ' \uN is followed by one fallback character, skipped here.
                                     If Word = "u" AndAlso i < n AndAlso RTF(i) <> "\"c AndAlso RTF(i) <> "{"c AndAlso RTF(i) <> "}"c Then i += 1
@@ -222,14 +209,26 @@ Friend Class clsRTF
                     i += 1
             End Select
         End While
-        Flush()
+        Flush(Buffer, State, Runs)
         Return Runs
     End Function
+
+    ' Closes the text gathered so far into a run with the current state.
+    Private Sub Flush(ByVal Buffer As System.Text.StringBuilder, ByVal State As strState, ByVal Runs As ArrayList)
+        If Buffer.Length = 0 Then Exit Sub
+        Dim run As New strRun
+        run.Text = Buffer.ToString
+        run.Size = State.Size
+        run.Style = State.Style
+        run.Shift = State.Shift
+        Runs.Add(run)
+        Buffer.Length = 0
+    End Sub
 
     ''' <summary>
     ''' Applies one control word to the state, or adds the text or line break it stands for.
     ''' </summary>
-    Private Sub Apply_Control(ByVal Word As String, ByVal HasParam As Boolean, ByVal Param As Integer, ByRef State As strState, ByVal Buffer As System.Text.StringBuilder, ByVal Runs As List(Of strRun))
+    Private Sub Apply_Control(ByVal Word As String, ByVal HasParam As Boolean, ByVal Param As Integer, ByRef State As strState, ByVal Buffer As System.Text.StringBuilder, ByVal Runs As ArrayList)
         Dim IsOn As Boolean = Not (HasParam And Param = 0)
         Select Case Word
             Case "par", "line"
@@ -237,14 +236,18 @@ Friend Class clsRTF
                 run.NewLine = True
                 Runs.Add(run)
             Case "tab" : Buffer.Append("    ")
-            Case "u" : Buffer.Append(ChrW(If(Param < 0, Param + 65536, Param)))
+            Case "u"
+                If Param < 0 Then Param += 65536
+                Buffer.Append(ChrW(Param))
             Case "fs" : If HasParam Then State.Size = Param / 2.0F
             Case "plain"
                 State.Style = FontStyle.Regular
                 State.Shift = 0
-            Case "b" : State.Style = If(IsOn, State.Style Or FontStyle.Bold, State.Style And Not FontStyle.Bold)
-            Case "i" : State.Style = If(IsOn, State.Style Or FontStyle.Italic, State.Style And Not FontStyle.Italic)
-            Case "ul" : State.Style = If(IsOn, State.Style Or FontStyle.Underline, State.Style And Not FontStyle.Underline)
+            Case "b", "i", "ul"
+                Dim Flag As FontStyle = FontStyle.Bold
+                If Word = "i" Then Flag = FontStyle.Italic
+                If Word = "ul" Then Flag = FontStyle.Underline
+                If IsOn Then State.Style = State.Style Or Flag Else State.Style = State.Style And Not Flag
             Case "ulnone" : State.Style = State.Style And Not FontStyle.Underline
             Case "sub" : State.Shift = -1
             Case "super" : State.Shift = 1

@@ -158,7 +158,7 @@ Public Class clsUser_Defaults
                 dr.Item("fVarID") = VarID
                 dr.Item("fGroupID") = GroupID
                 dr.Item("fArrayID") = ArrayID
-                dr.Item("fName") = If(VariableInfo(tVarID).Name, "")
+                dr.Item("fName") = VariableInfo(tVarID).Name & ""
                 dr.Item("fValue") = Value
                 ds.Tables(TableName).Rows.Add(dr)
             End If
@@ -209,12 +209,12 @@ Public Class clsUser_Defaults
     ''' The recent projects, most recent first, without empty slots.
     ''' </summary>
     Friend Function Get_Recent_Projects() As String()
-        Dim List As New List(Of String)
+        Dim List As New ArrayList
         For i As Integer = 1 To Recent_Max
             Dim Path As String = Get_Data_From_tData(kRecent_Project, 1, i)
             If Len(Path) > 0 AndAlso Path <> "NULL" Then List.Add(Path)
         Next
-        Return List.ToArray
+        Return List.ToArray(GetType(String))
     End Function
 
     ''' <summary>
@@ -223,13 +223,14 @@ Public Class clsUser_Defaults
     ''' </summary>
     Friend Sub Add_Recent_Projects(ByVal FilePath As String)
         If Len(FilePath) < 1 Then Exit Sub
-        Dim List As New List(Of String)
+        Dim List As New ArrayList
         List.Add(FilePath)
         For Each Path As String In Get_Recent_Projects()
             If Not String.Equals(Path, FilePath, StringComparison.Ordinal) Then List.Add(Path)
         Next
         For i As Integer = 1 To Recent_Max
-            Set_Data_To_tData(If(i <= List.Count, List(i - 1), ""), kRecent_Project, 1, i)
+            If i > List.Count Then List.Add("")
+            Set_Data_To_tData(List(i - 1), kRecent_Project, 1, i)
         Next
     End Sub
 

@@ -39,10 +39,11 @@ Public Class frmRecent_Projects
     ''' question and any message of the open appear over the main window, not over this list.
     ''' </summary>
     Private Sub frmRecent_Projects_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        If Len(Pending_Path) = 0 Then Exit Sub
-        Dim Path As String = Pending_Path
-        Pending_Path = ""
-        frmMain.BeginInvoke(New MethodInvoker(Sub() cData_Action.New_Project(Path, False)))
+        If Len(Pending_Path) > 0 Then frmMain.BeginInvoke(New MethodInvoker(AddressOf Open_Pending))
+    End Sub
+
+    Private Sub Open_Pending()
+        cData_Action.New_Project(Pending_Path, False)
     End Sub
 
 End Class
