@@ -457,50 +457,45 @@ Public Class frmChart
             Case 7 : Rows = cUser_Results.Get_Results_Settl_Layer() : Cols = New Integer() {4, 5, 6}
             Case Else : Rows = cUser_Results.Get_Results_Settl_Time() : Cols = New Integer() {3, 4, 5, 6}
         End Select
-        If Results Is Nothing OrElse Rows Is Nothing Then Exit Sub
+        If Results Is Nothing Then Exit Sub
+        If Rows Is Nothing Then Exit Sub
 
         Dim nRows As Integer = 0
-        Integer.TryParse(Results(0, 0), nRows)
+        If IsNumeric(Results(0, 0)) Then nRows = CInt(Results(0, 0))
         ' The layer table ends with a "Total" row, which is not a layer
         If ChartID = 7 Then nRows = LayerLabel(0).Count
         nRows = Math.Min(nRows, Results.GetUpperBound(0))
 
         For S As Integer = 0 To Math.Min(N, Cols.Length) - 1
-            Dim XList As New List(Of Double)
-            Dim YList As New List(Of Double)
+            Dim X(-1) As Double
+            Dim Y(-1) As Double
+            Dim nPts As Integer = 0
             For i As Integer = 1 To nRows
+                Dim Use As Boolean = IsNumeric(Results(i, Cols(S)))
                 ' As in the output window, a depth ending in 9 (just above a load level) is left
                 ' out when a record follows it
                 If ChartID <> 8 AndAlso ChartID <> 7 AndAlso i < Rows.Length - 1 AndAlso i < nRows Then
-                    If CStr(Rows(i)).EndsWith("9") Then Continue For
+                    If CStr(Rows(i)).EndsWith("9") Then Use = False
                 End If
-                Dim V As Double
-                If Not Parse_Result(Results(i, Cols(S)), V) Then Continue For
-                Dim P As Double
-                If ChartID = 7 Then
-                    P = i
-                ElseIf Not Parse_Result(Results(i, 1), P) Then
-                    Continue For
-                End If
-                If ChartID >= 7 Then
-                    XList.Add(P) : YList.Add(V)
-                Else
-                    XList.Add(V) : YList.Add(P)
+                If ChartID <> 7 AndAlso Not IsNumeric(Results(i, 1)) Then Use = False
+                If Use Then
+                    Dim V As Double = CDbl(Results(i, Cols(S)))
+                    Dim P As Double = i
+                    If ChartID <> 7 Then P = CDbl(Results(i, 1))
+                    ReDim Preserve X(nPts), Y(nPts)
+                    If ChartID >= 7 Then
+                        X(nPts) = P : Y(nPts) = V
+                    Else
+                        X(nPts) = V : Y(nPts) = P
+                    End If
+                    nPts += 1
                 End If
             Next
-            Series(S).X.CopyDataIn(XList.ToArray())
-            Series(S).Y.CopyDataIn(YList.ToArray())
+            Series(S).X.CopyDataIn(X)
+            Series(S).Y.CopyDataIn(Y)
         Next
 
     End Sub
-
-    ''' <summary>
-    ''' Reads a formatted result cell (group separators allowed); False when it is empty.
-    ''' </summary>
-    Private Function Parse_Result(ByVal Text As String, ByRef Value As Double) As Boolean
-        If String.IsNullOrEmpty(Text) Then Return False
-        Return Double.TryParse(Text, Globalization.NumberStyles.Any, Globalization.CultureInfo.CurrentCulture, Value)
-    End Function
 
     ''' <summary>
     ''' Get user-set defaults from cVariable_Da_Base.
