@@ -185,6 +185,7 @@ Public Class cAdmin
         g2 = frmMain.CreateGraphics
         Dim DpiX As Single = g2.DpiX
         Dim DpiY As Single = g2.DpiY
+        g2.Dispose()
         ' Only the horizontal DPI sets the correction, e.g. 144 DPI gives 1.5; DpiY is logged but
         ' not used.
         DPI_Correction = DpiX / 96.0F

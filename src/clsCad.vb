@@ -279,17 +279,17 @@ Partial Public Class clsCad
 
         ' Reinitialize
         If Show_Origin = True Then
-            ' Starting at zero forces the box to contain the origin. The ±1000000 start is used
-            ' otherwise, so that the first point replaces both bounds.
+            ' Starting at zero forces the box to contain the origin. The ±1000000000 start (1000 km)
+            ' is used otherwise, so that the first point replaces both bounds.
             Min_X = 0
             Min_Y = 0
             Max_X = 0
             Max_Y = 0
         Else
-            Min_X = 1000000
-            Min_Y = 1000000
-            Max_X = -1000000
-            Max_Y = -1000000
+            Min_X = 1000000000
+            Min_Y = 1000000000
+            Max_X = -1000000000
+            Max_Y = -1000000000
         End If
 
         ' Start off using the Load as the reference. We will expand the size if the Excavation and Mesh extend further out
@@ -313,9 +313,8 @@ Partial Public Class clsCad
 
                     ' Depending on the load type
                     Select Case EntryType
-                        ' These type strings match those in Show_All_Loads; a type missing here
-                        ' (such as "Entire Site") calls nothing, and the scan below then reads
-                        ' whatever DrwgInfo already holds.
+                        ' These type strings match those in Show_All_Loads; "Entire Site" counts
+                        ' the site corners (901 to 904 of group 401) that Draw_Entire_Site_Load uses.
                         Case "Point" : cMath.Integrate_Point(EntryID, n, False)
                         Case "Line" : cMath.Integrate_Line(EntryID, n, False)
                         Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, n, "", False)
@@ -324,6 +323,10 @@ Partial Public Class clsCad
                         Case "Polygon" : cMath.Integrate_Polygon(EntryID, n, "", False, 4)
                         Case "Embankment - Symmetrical" : cMath.Integrate_Embankment_Full(EntryID, n, False)
                         Case "Embankment - Half" : cMath.Integrate_Embankment_Half(EntryID, n, False)
+                        Case "Entire Site"
+                            ReDim DrwgInfo(2) : DrwgInfo(0).nXY = 2
+                            DrwgInfo(1).X = cVariables.Get_Base_Variable(901, 401, 0, 1) * 1000 : DrwgInfo(1).Y = cVariables.Get_Base_Variable(902, 401, 0, 1) * 1000
+                            DrwgInfo(2).X = cVariables.Get_Base_Variable(903, 401, 0, 1) * 1000 : DrwgInfo(2).Y = cVariables.Get_Base_Variable(904, 401, 0, 1) * 1000
                     End Select
                     For i = 1 To DrwgInfo(0).nXY
                         If Min_X > DrwgInfo(i).X Then Min_X = DrwgInfo(i).X
@@ -336,7 +339,7 @@ Partial Public Class clsCad
         End If
 
         ' Excavations use a different variable (606) for their type than loads (607), and only
-        ' area shapes are handled, the same set that Show_All_Excavations draws.
+        ' area shapes and the entire site are handled, the same set that Show_All_Excavations draws.
         If Show_Excv = True Then
             For nRecord = 1 To TreeInfo(0).Count
                 EntryID = TreeInfo(nRecord).GroupID
@@ -353,6 +356,10 @@ Partial Public Class clsCad
                         Case "Triangle" : cMath.Integrate_Polygon(EntryID, nP, "", False, 3)
                         Case "Circle" : cMath.Integrate_Circle(EntryID, nP, "", False)
                         Case "Polygon" : cMath.Integrate_Polygon(EntryID, nP, "", False, 4)
+                        Case "Entire Site"
+                            ReDim DrwgInfo(2) : DrwgInfo(0).nXY = 2
+                            DrwgInfo(1).X = cVariables.Get_Base_Variable(901, 401, 0, 1) * 1000 : DrwgInfo(1).Y = cVariables.Get_Base_Variable(902, 401, 0, 1) * 1000
+                            DrwgInfo(2).X = cVariables.Get_Base_Variable(903, 401, 0, 1) * 1000 : DrwgInfo(2).Y = cVariables.Get_Base_Variable(904, 401, 0, 1) * 1000
                     End Select
                     For i = 1 To DrwgInfo(0).nXY
                         If Min_X > DrwgInfo(i).X Then Min_X = DrwgInfo(i).X
@@ -370,11 +377,11 @@ Partial Public Class clsCad
 
             Dim MeshX, MeshY As Integer
             ' Mesh values are multiplied by 1000 to match the units of the shape outlines; the
-            ' grid corners only count when the spacing is at least 30 in those units, the same
-            ' threshold Show_All_Mesh uses to draw a grid.
+            ' grid corners count when either spacing is at least 30 in those units, the same test
+            ' Show_All_Mesh uses to draw a grid.
             MeshX = cVariables.Get_Base_Variable(906, EntryID, 0, 1) * 1000
             MeshY = cVariables.Get_Base_Variable(907, EntryID, 0, 1) * 1000
-            If MeshX >= 30 Then
+            If MeshX >= 30 Or MeshY >= 30 Then
                 ' ReDim without Preserve discards the shape outline left in DrwgInfo, so the two
                 ' corners are the only points scanned here.
                 ReDim DrwgInfo(2)
@@ -386,7 +393,7 @@ Partial Public Class clsCad
                 Next i
             End If
 
-            If MeshY >= 30 Then
+            If MeshX >= 30 Or MeshY >= 30 Then
                 ' ReDim clears DrwgInfo again, but the X corners are already folded into Min_X and
                 ' Max_X, so only the Y corners are needed now.
                 ReDim DrwgInfo(2)
@@ -447,9 +454,9 @@ Partial Public Class clsCad
 
         ' Calculate the size of the drawing
         Drwg_Width = Max_X - Min_X
-        ' If nothing is shown and the origin is off, the bounds stay at their ±1000000 start;
-        ' after padding the width is (-995000) - 995000, which is negative, so the floor of 1000
-        ' applies and Ratio never becomes zero.
+        ' If nothing is shown and the origin is off, the bounds stay at their ±1000000000 start;
+        ' after padding the width is (-999995000) - 999995000, which is negative, so the floor
+        ' of 1000 applies and Ratio never becomes zero.
         Drwg_Height = Max_Y - Min_Y
         If Drwg_Width < 1000 Then Drwg_Width = 1000 ' Minimum width
         If Drwg_Height < 1000 Then Drwg_Height = 1000 ' Minimum length
@@ -508,9 +515,11 @@ Partial Public Class clsCad
 
                     ' Disabled items are still drawn, but in grey; the fill alpha of 50 keeps
                     ' overlapping shapes visible through each other.
+                    ' A new Pen and SolidBrush are created for each drawn item and assigned to
+                    ' the shared fields, which every Draw_ routine then uses; the last ones are
+                    ' disposed first.
+                    If myPen IsNot Nothing Then myPen.Dispose() : myBrush.Dispose()
                     If Exit_Code = "Disable" Then
-                        ' A new Pen and SolidBrush are created for each drawn item and assigned to
-                        ' the shared fields, which every Draw_ routine then uses.
                         myPen = New Pen(Color.FromArgb(255, 200, 200, 200), Pen_Thickness)
                         myBrush = New SolidBrush(Color.FromArgb(50, 200, 200, 200))
                     Else
@@ -594,6 +603,7 @@ Partial Public Class clsCad
                     Dim Exit_Code As String
                     Exit_Code = cVariables.Get_Base_Variable(605, EntryID, 0, 1)
 
+                    If myPen IsNot Nothing Then myPen.Dispose() : myBrush.Dispose()
                     If Exit_Code = "Disable" Then
                         myPen = New Pen(Color.FromArgb(255, 200, 200, 200), Pen_Thickness)
                         myBrush = New SolidBrush(Color.FromArgb(50, 200, 200, 200))
@@ -639,6 +649,8 @@ Partial Public Class clsCad
         ' Draw the Mesh
         EntryID = 401
         ' Draw the mesh pattern (Point pattern)
+        If myPen IsNot Nothing Then myPen.Dispose() : myBrush.Dispose()
+        If myFont IsNot Nothing Then myFont.Dispose()
         myPen = New Pen(Color.Red, Pen_Thickness)
         myBrush = New SolidBrush(Color.Red)
         myFont = New Font("Tahoma", 12.0!)
@@ -1102,6 +1114,7 @@ Partial Public Class clsCad
         XY(1).X = X : XY(1).Y = Y - myLength
         XY(2).X = X + mySpace : XY(2).Y = Y - myLength + mySpace
         g.DrawLines(myPen, XY)
+        myPen.Dispose()
     End Sub
 
     ' ************************************************************************************
@@ -1128,7 +1141,9 @@ Partial Public Class clsCad
         Dim X, Y As Integer
 
         ' The shared font and brush are replaced with black 18 point text, so any drawing after
-        ' this uses the new settings.
+        ' this uses the new settings. The old ones are disposed first.
+        If myFont IsNot Nothing Then myFont.Dispose()
+        If myBrush IsNot Nothing Then myBrush.Dispose()
         myFont = New Font("Tahoma", 18.0!)
         myBrush = New SolidBrush(Color.Black)
 
@@ -1154,6 +1169,7 @@ Partial Public Class clsCad
         Dim X, Y As Integer
 
         ' Initialisation
+        myFont.Dispose() : myBrush.Dispose()
         myFont = New Font("Tahoma", 12.0!)
         ' Coordinate text uses a smaller 12 point font than the names and sits 75 pixels higher,
         ' so it does not overlap a name at the same anchor.

@@ -121,8 +121,11 @@ Public Class clsData_Action
                 ' working file.
                 User_Data_File = cFile_Action.Get_Save_File_Name(Action, User_Data_File, myResult)
                 If Len(User_Data_File) > 0 Then Save_Project_File(User_Data_File)
+                ' A failed save leaves the changes marked unsaved, and the caller is told Cancel.
+                If Save_Marker Then myResult = System.Windows.Forms.DialogResult.Cancel
             Case "Save_Project"
                 If Len(User_Data_File) > 0 Then Save_Project_File(User_Data_File)
+                If Save_Marker Then myResult = System.Windows.Forms.DialogResult.Cancel
             ' Whole-project and single-topic XML exports share one writer, which picks the forms
             ' to include from the Action string.
             Case "Export_All"
@@ -366,6 +369,7 @@ Public Class clsData_Action
 
         Catch ex As Exception
             cStatusbar.End_Progress()
+            Save_Marker = True
 
             AppLog.Add("Error in Save_Project_File()...")
             AppLog.Add("..." & Now)

@@ -103,7 +103,7 @@ Public Class clsImport
                                     If Value_Group = "Units" _
                                         Then Data_Units = Value_Property
                                     If Value_Group = "Version" _
-                                        Then Data_Version = CDbl(Value_Property)
+                                        Then Data_Version = Val(Value_Property)
                                 Case "GROUPS"
                                     If Value_Group = "GroupID" _
                                         Then Data_Group_ID = CInt(Value_Property)
@@ -311,6 +311,7 @@ Public Class clsImport
             End Select
 
         Catch exp As Exception
+            FileClose(FileNum)
             AppLog.Add("...Error in Unisettle_3_3_All_Data()...")
             AppLog.Add("...Exception: " & exp.Message)
             Error_Message(1) = "Unknown error while attempting to import data.  "
@@ -981,7 +982,7 @@ Public Class clsImport
                                     If Value_Group = "Title" Then Data_Title = Value_Property
                                     If Value_Group = "Title" Then Read_Data_Title = True
                                     If Value_Group = "Units" Then Data_Units = Value_Property
-                                    If Value_Group = "Version" Then Data_Version = CDbl(Value_Property)
+                                    If Value_Group = "Version" Then Data_Version = Val(Value_Property)
                                 Case "GROUPS"
                                     If Value_Group = "GroupID" Then Data_Group_ID = CInt(Value_Property)
                                     If Value_Group = "Name" Then Data_X_Group = Value_Property

@@ -168,9 +168,9 @@ Public Class clsMesh_Action
     Friend Function Sort_MeshZ_By_Depth(ByVal ArrayID As Integer, ByVal GroupID As Integer) As Integer
         'Function sorts records based on depth.
         Dim Depth As Double = 0, Offset As Double = 0, SortID As Double
-        ' ArrayZ keeps the depths in original record order, so the rewrite loop reads from it
-        ' while overwriting the same table positions.
-        Dim ArrayZ As ArrayList, I As Integer, N As Integer
+        ' ArrayZ and ArraySoil keep the depths and soils in original record order, so the rewrite
+        ' loop reads from them while overwriting the same table positions.
+        Dim ArrayZ As ArrayList, ArraySoil As New ArrayList, I As Integer, N As Integer
         ' Record keeps its initial 0 when fewer than two records exist, so that case returns 0.
         Dim Record As Integer = Nothing
         '
@@ -192,6 +192,7 @@ Public Class clsMesh_Action
                 Depth = CLng(Offset * 1000) + I / 1000
                 List.Add(Depth)                     'First Crate Array with Coeff Meshes to Be Sorted.
                 ArrayZ.Add(Offset)
+                ArraySoil.Add(cVariables.Get_Base_Variable(925, GroupID, I, 1))
                 '
             Next
             '
@@ -206,6 +207,7 @@ Public Class clsMesh_Action
                 Record = CInt((Depth - SortID) * 1000)     ' dZ*1000 + i
                 '
                 cVariables.Set_Base_Variable(ArrayZ.Item(Record - 1), 924, GroupID, I, 1)
+                cVariables.Set_Base_Variable(ArraySoil.Item(Record - 1), 925, GroupID, I, 1)
                 '
                 If ArrayID = Record Then Sort_MeshZ_By_Depth = I
                 'if Original Record was moved, then find

@@ -108,6 +108,7 @@ Public Class clsUser_Data
             Next
 
         Catch ex As Exception
+            Initialize_Dataset = False
             MyApp.Crash = True
             AppLog.Add("")
             AppLog.Add("=================================================")

@@ -1021,11 +1021,9 @@ Public Class clsUser_Results
             Next i
             '
             For i = 1 To nDepth
-                ' Differences are taken on the unconverted text, and CInt rounds each value to a
-                ' whole number first. For example, 12.4 and 15.7 become 12 and 16, giving 4 rather
-                ' than 3.3.
-                Results(i, 6) = CStr(System.Math.Abs(CInt(Results(i, 4)) - CInt(Results(i, 2))))
-                Results(i, 7) = CStr(System.Math.Abs(CInt(Results(i, 5)) - CInt(Results(i, 3))))
+                ' Differences are taken on the unconverted text, before it is rounded for display.
+                Results(i, 6) = CStr(System.Math.Abs(CDbl(Results(i, 4)) - CDbl(Results(i, 2))))
+                Results(i, 7) = CStr(System.Math.Abs(CDbl(Results(i, 5)) - CDbl(Results(i, 3))))
             Next i
             '
             For i = 1 To nDepth

@@ -991,9 +991,9 @@ Public Class clsVariables
 
             ' "N" without a digit count takes NumberDecimalDigits from the current culture's
             ' number format, which is set here; since that format object is shared, later "N"
-            ' calls on this thread, such as in yValidate_Mesh_Spacing and yValidate_Janbu_j, use
-            ' the last precision set. "N" also adds group separators, so 1234.5 at precision 2
-            ' prints "1,234.50" in an English culture.
+            ' calls on this thread, such as in yValidate_Janbu_j, use the last precision set. "N"
+            ' also adds group separators, so 1234.5 at precision 2 prints "1,234.50" in an English
+            ' culture.
             Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalDigits = precision
 
             yFormat_Double = DoubleValue.ToString("N")
@@ -1075,8 +1075,7 @@ Public Class clsVariables
             Select Case Design_Units.Name
                 ' Values below the system's minimum are set to 0 rather than raised to the
                 ' minimum: in SI or an unknown system 0.02 becomes 0 while 0.03 is kept, and in
-                ' Customary US 0.05 becomes 0 while 0.1 is kept. The result is "N" text whose
-                ' decimal count is the last one set by yFormat_Double.
+                ' Customary US 0.05 becomes 0 while 0.1 is kept. The result is the plain number.
                 Case "SI"
 
                     'Depth spacing has to be larger than 0.03 not zero
@@ -1098,7 +1097,7 @@ Public Class clsVariables
 
             End Select
 
-            yValidate_Mesh_Spacing = Double_Value.ToString("N")
+            yValidate_Mesh_Spacing = Double_Value.ToString
 
         End If
 

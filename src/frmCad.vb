@@ -811,7 +811,11 @@ Public Class frmCad
         image = cCad.aDraw_Site_Plan(ImageX, ImageY)
 
         ' Save bitmap image
-        image.Save(Filepath, Imaging.ImageFormat.Bmp)
+        Try
+            image.Save(Filepath, Imaging.ImageFormat.Bmp)
+        Finally
+            image.Dispose()
+        End Try
         ' The sound plays only after Save returns, so it is skipped if saving throws.
         Play_Sound_File("Done")
 
@@ -911,6 +915,7 @@ Public Class frmCad
         ' DrawImage stretches the bitmap to PageBounds, which already holds the aspect-preserving
         ' size.
         g.DrawImage(image, PageBounds)
+        image.Dispose()
         ' The plan always fits on one page.
         e.HasMorePages = False
 

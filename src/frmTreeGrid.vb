@@ -378,8 +378,8 @@ Public Class frmTreeGrid
         Dim Node_Form_End As String = grid.Item(tRow2, "frmName")
         Dim Node_GroupID As Integer = grid.Item(tRow1, "GroupID")
 
-        'only select tRow1 if range if greater than one
-        If Node_Form_Start <> Node_Form_End Then grid.Select(e.NewRange.r1, e.NewRange.c1, e.NewRange.r1, e.NewRange.c1)
+        'only select tRow1 if range if greater than one; that selection runs this handler again
+        If Node_Form_Start <> Node_Form_End Then grid.Select(e.NewRange.r1, e.NewRange.c1, e.NewRange.r1, e.NewRange.c1) : Exit Sub
 
         ' Rows hidden by the module check, with Allow = False, change neither the menus nor the
         ' active form.

@@ -48,9 +48,9 @@ Module xInterface
                     ' Yes always goes through the Save As path, even for a project that already
                     ' has a file name.
                     Dim iDialog As DialogResult = cData_Action.Save_File("Save_Project_As")
-                    ' Only Cancel in that dialog stops the caller. Any other result, such as OK,
-                    ' keeps True, so a Yes followed by OK lets the exit or new-project step go
-                    ' ahead.
+                    ' Only Cancel in that dialog, or a save that failed, stops the caller. Any other
+                    ' result, such as OK, keeps True, so a Yes followed by OK lets the exit or
+                    ' new-project step go ahead.
                     Select Case iDialog
                         Case DialogResult.Cancel 'User clicked Cancel in the SaveAs dialog box
                             Ask_Save_Data_Question = False

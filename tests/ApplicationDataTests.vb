@@ -121,6 +121,11 @@ Public Class ApplicationDataTests
         Design_Units.Name = kUnits_SI
         cVariables.Set_Validated_Variable("0.50", "2", 702, 1100, 0, 1, Msg)
         Assert.Equal(1.0, Base_Value(702, 1100), 6)
+
+        ' A grid spacing keeps its decimals after a density (shown with none) was formatted.
+        cVariables.Get_Validated_Variable(207, 1100, 0, 1)
+        cVariables.Set_Validated_Variable("0.00", "0.5", 906, 401, 0, 1, Msg)
+        Assert.Equal(0.5, Base_Value(906, 401), 6)
     End Sub
 
 End Class

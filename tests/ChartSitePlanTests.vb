@@ -6,7 +6,7 @@ Imports System.Threading
 ' Tests of the chart and site plan windows (issue 8), run through the shared driver
 ' (ProgramDriver.vb). One project is built and analysed once for all these tests: one
 ' soil layer, a 10 m x 10 m load of 100 kPa centred on (0, 0) applied at month 1, and two mesh
-' points, one at the centre and one 20 m away.
+' points, one at the centre and one 10 m away.
 
 #Region "Fixture"
 
@@ -130,15 +130,20 @@ Public Class ChartSitePlanDriver
 
     ''' <summary>
     ''' The points (settlement; depth) the analysis stored for an XY point and result code, in
-    ''' display units, deepest last, as the chart should hold them.
+    ''' display units, deepest last, as the chart should hold them; with Less_XYID, the settlement
+    ''' is the difference between the two points' stored values.
     ''' </summary>
-    Private Function Stored_Points(ByVal XYID As Integer, ByVal CalcID As Integer) As String
+    Private Function Stored_Points(ByVal XYID As Integer, ByVal CalcID As Integer, Optional ByVal Less_XYID As Integer = 0) As String
         Return UI(Function()
                       Dim ds As DataSet = CType(GetType(clsUser_Results).GetField("ds", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(xDeclare.cUser_Results), DataSet)
                       Dim Method As String = xDeclare.cVariables.Get_Base_Variable(351, 0, 0, 1)
                       Dim Stored As New Dictionary(Of Integer, String)
                       For Each R As DataRow In ds.Tables("tResults").Select("fXYID = " & XYID & " AND fCalcID = " & CalcID & " AND fMethodID = " & Method)
                           Stored(CInt(R("fMeshZ"))) = CStr(R("fValue"))
+                      Next
+                      For Each R As DataRow In ds.Tables("tResults").Select("fXYID = " & Less_XYID & " AND fCalcID = " & CalcID & " AND fMethodID = " & Method)
+                          Dim Z As Integer = CInt(R("fMeshZ"))
+                          Stored(Z) = CStr(Math.Abs(If(Stored.ContainsKey(Z), CDbl(Stored(Z)), 0) - CDbl(R("fValue"))))
                       Next
                       ' Every depth of the mesh, as the output window lists them: a node just above a
                       ' load level (ending in 9) is not shown, and a depth without a stored value
@@ -195,11 +200,11 @@ Public Class ChartSitePlanDriver
         ' A 10 m layer, so the settlement profile has some depth.
         Set_Value("10", xDeclare.kLayer_Thickness, 1100)
 
-        ' Two mesh points: the load's centre and 20 m away; the regular grid off.
+        ' Two mesh points: the load's centre and 10 m away; the regular grid off.
         Set_Value("0", 906, 401) : Set_Value("0", 907, 401)
         Set_Value("2", 911, 401)
         Set_Value("0", 912, 401, 1) : Set_Value("0", 913, 401, 1) : Set_Value("Centre", 914, 401, 1) : Set_Value("Enable", 915, 401, 1)
-        Set_Value("20", 912, 401, 2) : Set_Value("0", 913, 401, 2) : Set_Value("Far", 914, 401, 2) : Set_Value("Enable", 915, 401, 2)
+        Set_Value("10", 912, 401, 2) : Set_Value("0", 913, 401, 2) : Set_Value("Far", 914, 401, 2) : Set_Value("Enable", 915, 401, 2)
 
         UI(Sub() xDeclare.Application_Mode = "PROFESSIONAL")
         Click_Menu("Analyze")
@@ -218,6 +223,7 @@ Public Class ChartSitePlanDriver
         Assert.NotEqual("", First)
         Assert.Equal(First, S(0).Split("|"c)(2))
         Assert.Equal(Second, S(1).Split("|"c)(2))
+        Assert.Equal(Stored_Points(2, 311, 1), S(2).Split("|"c)(2))
 
         ' Total settlement at each XY point in turn: the "Total" series holds that point's values.
         For XY As Integer = 1 To 2
@@ -302,6 +308,20 @@ Public Class ChartSitePlanDriver
             Dim Report As String = Check_Plan(B)
             Assert.True(Report = "", Report)
         End Using
+
+        ' 2 km from the hidden origin the plan is still the load's box padded by 5 m.
+        Set_Value("2000", 645, Load_Group, 1)
+        Try
+            File = Temp_File("far plan " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".bmp")
+            Expect("Export Site Plan", "file:" & File)
+            Click_Menu("Export_Site_Plan")
+            Using B As New Bitmap(File)
+                Dim Report As String = Check_Plan(B)
+                Assert.True(Report = "", Report)
+            End Using
+        Finally
+            Set_Value("0", 645, Load_Group, 1)
+        End Try
     End Sub
 
     Private Shared Function Count_Colours(ByVal B As Bitmap) As Integer

@@ -76,6 +76,7 @@ Public Class DataLayerTests
         Dim Good As String = New_Project_File("Good.prj")
         Assert.Equal(2, cDatabase.Validate_Database(2, Good))
         Assert.Equal(0, cDatabase.Validate_Database(2, Path.Combine(Fixture.Folder, "Missing.prj")))
+        Assert.False(New clsUser_Data().Initialize_Dataset(Path.Combine(Fixture.Folder, "Missing.prj")))
 
         Dim Junk As String = Path.Combine(Fixture.Folder, "Junk.prj")
         File.WriteAllText(Junk, "This is not a database.")

@@ -319,6 +319,16 @@ Public Class ShellDriver
         Dim Tree_Before As String() = Tree_Rows()
         Dim Groups As List(Of Integer) = Groups_Of("frmLayer")
 
+        ' A save that fails (no file can be made in /proc) stops the new project that asked for it.
+        Expect("Create new project?", "OK")
+        Expect("Some data have changed", "Yes")
+        Expect("Save", "file:/proc/Saved project.uns")
+        Expect("Error Saving", "OK")
+        Click_Menu("New_Project")
+        Clear_Rules()
+        Assert.Equal(String.Join(vbLf, Tree_Before), String.Join(vbLf, Tree_Rows()))
+        Assert.True(UI(Function() xDeclare.Save_Marker), "the failed save is taken as saved")
+
         Dim File As String = Temp_File("Saved project " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".uns")
         Expect("Save", "file:" & File)
         Click_Menu("Save_Project_As")
@@ -407,7 +417,22 @@ Public Class ShellDriver
         Expect("Import File", "file:" & File)
         Expect("into a new project?", "Yes")
         Expect("Some data have changed", "No")
-        Click_Menu("Import_File")
+        ' Read by a user with French regional settings: the program's start-up culture set-up
+        ' takes their decimal comma. What it changes is put back afterwards.
+        Dim Saved As Object() = UI(Function() New Object() {Thread.CurrentThread.CurrentCulture, xDeclare.User_Culture,
+                                                             xDeclare.Decimal_Separator, xDeclare.VariableInfo.Clone(), xDeclare.ListInfo.Clone()})
+        UI(Sub()
+               Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+               cAdmin.Set_Culture_And_Display()
+           End Sub)
+        Try
+            Click_Menu("Import_File")
+        Finally
+            UI(Sub()
+                   Thread.CurrentThread.CurrentCulture = Saved(0) : xDeclare.User_Culture = Saved(1) : xDeclare.Decimal_Separator = Saved(2)
+                   xDeclare.VariableInfo = Saved(3) : xDeclare.ListInfo = Saved(4)
+               End Sub)
+        End Try
         Assert.Equal(String.Join(vbLf, Tree_Before), String.Join(vbLf, Tree_Rows()))
         Dim New_Layer As Integer = Groups_Of("frmLayer")(0)
         Assert.Equal("Exported silt", Get_Value(xDeclare.kLayer_Name, New_Layer))
