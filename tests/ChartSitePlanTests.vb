@@ -300,29 +300,48 @@ Public Class ChartSitePlanDriver
 
         ' Site plan: the full drawing, whatever the viewer's zoom.
         Show_Only_Loads()
-        File = Temp_File("plan " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".bmp")
-        Expect("Export Site Plan", "file:" & File)
-        Click_Menu("Export_Site_Plan")
-        Assert.True(IO.File.Exists(File), "no site plan file; dialogs: " & Seen_Text())
-        Using B As New Bitmap(File)
-            Dim Report As String = Check_Plan(B)
-            Assert.True(Report = "", Report)
-        End Using
+        Dim Report As String = Export_Plan()
+        Assert.True(Report = "", Report)
 
         ' 2 km from the hidden origin the plan is still the load's box padded by 5 m.
         Set_Value("2000", 645, Load_Group, 1)
         Try
-            File = Temp_File("far plan " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".bmp")
-            Expect("Export Site Plan", "file:" & File)
-            Click_Menu("Export_Site_Plan")
-            Using B As New Bitmap(File)
-                Dim Report As String = Check_Plan(B)
-                Assert.True(Report = "", Report)
-            End Using
+            Report = Export_Plan()
+            Assert.True(Report = "", Report)
         Finally
             Set_Value("0", 645, Load_Group, 1)
         End Try
+
+        ' So is a load over the entire site, here the same -5..5 m box.
+        Dim Site As String() = UI(Function() New String() {xDeclare.cVariables.Get_Base_Variable(901, 401, 0, 1), xDeclare.cVariables.Get_Base_Variable(902, 401, 0, 1),
+                                                           xDeclare.cVariables.Get_Base_Variable(903, 401, 0, 1), xDeclare.cVariables.Get_Base_Variable(904, 401, 0, 1)})
+        Set_Value("Entire Site", 607, Load_Group)
+        For k As Integer = 0 To 3
+            Set_Value(If(k < 2, "-5", "5"), 901 + k, 401)
+        Next
+        Try
+            Report = Export_Plan()
+            Assert.True(Report = "", Report)
+        Finally
+            Set_Value("Rectangle", 607, Load_Group)
+            For k As Integer = 0 To 3
+                Set_Value(Site(k), 901 + k, 401)
+            Next
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' Exports the site plan as the user does and checks it with Check_Plan.
+    ''' </summary>
+    Private Function Export_Plan() As String
+        Dim File As String = Temp_File("plan " & Guid.NewGuid().ToString("N").Substring(0, 6) & ".bmp")
+        Expect("Export Site Plan", "file:" & File)
+        Click_Menu("Export_Site_Plan")
+        If Not IO.File.Exists(File) Then Return "no site plan file; dialogs: " & Seen_Text()
+        Using B As New Bitmap(File)
+            Return Check_Plan(B)
+        End Using
+    End Function
 
     Private Shared Function Count_Colours(ByVal B As Bitmap) As Integer
         Dim Seen As New HashSet(Of Integer)
