@@ -3,7 +3,7 @@ Imports System.Drawing
 Imports System.Reflection
 Imports System.Threading
 
-' Tests of the chart and site plan windows (issue 8), run through the shared driver
+' Tests of the chart and site plan windows, run through the shared driver
 ' (ProgramDriver.vb). One project is built and analysed once for all these tests: one
 ' soil layer, a 10 m x 10 m load of 100 kPa centred on (0, 0) applied at month 1, and two mesh
 ' points, one at the centre and one 10 m away.

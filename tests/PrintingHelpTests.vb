@@ -1,6 +1,6 @@
 Imports System.Threading
 
-' Printing, help and the desktop's other programs (issue 9), run through the menu actions as the
+' Printing, help and the desktop's other programs, run through the menu actions as the
 ' user runs them through the shared driver (ProgramDriver.vb). The desktop's stand-ins in
 ' stubs/Desktop come first on the PATH, with
 ' their windows off; they note each request in a log of their own. Printing is checked on the PDF

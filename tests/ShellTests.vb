@@ -5,7 +5,7 @@ Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports System.Threading
 
-' Tests of the start-up and the main window (issue 6), run through the shared driver
+' Tests of the start-up and the main window, run through the shared driver
 ' (ProgramDriver.vb) as a user would. The test of the window geometry at close runs the program as
 ' a process of its own, because Exit_Application ends the process.
 
