@@ -131,47 +131,47 @@ Public Class frmInput
         Me.MinimizeBox = False
 
         'Set Form's Position in pixels(Window state must be normal)
-        Dim Size_L As Integer = cVariables.Get_Base_Variable(50, FormID, 0, 0)
-        ' Size_L and Size_H become the width and height, Size_T and Size_W become the X and Y of
-        ' the location, and a Size_S of 2 maximizes the window.
-        Dim Size_H As Integer = cVariables.Get_Base_Variable(51, FormID, 0, 0)
-        Dim Size_T As Integer = cVariables.Get_Base_Variable(52, FormID, 0, 0)
-        Dim Size_W As Integer = cVariables.Get_Base_Variable(53, FormID, 0, 0)
-        Dim Size_S As Integer = cVariables.Get_Base_Variable(54, FormID, 0, 0)
+        Dim Form_Width As Integer = cVariables.Get_Base_Variable(50, FormID, 0, 0)
+        ' Form_Width and Form_Height become the width and height, Form_Left and Form_Top become the
+        ' X and Y of the location, and a Form_State of 2 maximizes the window.
+        Dim Form_Height As Integer = cVariables.Get_Base_Variable(51, FormID, 0, 0)
+        Dim Form_Left As Integer = cVariables.Get_Base_Variable(52, FormID, 0, 0)
+        Dim Form_Top As Integer = cVariables.Get_Base_Variable(53, FormID, 0, 0)
+        Dim Form_State As Integer = cVariables.Get_Base_Variable(54, FormID, 0, 0)
 
         'Validate
         Dim Errors_Found As Boolean = False
 
-        'Size_L > 50, Size_L < Screen Width
-        If Size_L < 50 Then Errors_Found = True
-        If Size_L > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
+        'Form_Width > 50, Form_Width < Screen Width
+        If Form_Width < 50 Then Errors_Found = True
+        If Form_Width > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
 
-        'Size_H > 50, Size_H < Screen Height
-        If Size_H < 50 Then Errors_Found = True
-        If Size_H > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
+        'Form_Height > 50, Form_Height < Screen Height
+        If Form_Height < 50 Then Errors_Found = True
+        If Form_Height > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
 
-        'Size_T > 0, Size_T < Screen Width
-        If Size_T < 0 Then Errors_Found = True
-        If Size_T > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
+        'Form_Left > 0, Form_Left < Screen Width
+        If Form_Left < 0 Then Errors_Found = True
+        If Form_Left > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
 
-        'Size_W > 0, Size_W < Screen Height
-        If Size_W < 0 Then Errors_Found = True
-        If Size_W > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
+        'Form_Top > 0, Form_Top < Screen Height
+        If Form_Top < 0 Then Errors_Found = True
+        If Form_Top > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
 
-        ' One bad bound discards all four size and position values, but not Size_S. The fallback
+        ' One bad bound discards all four size and position values, but not Form_State. The fallback
         ' staggers windows by form ID: FormID 3 gives a 400 x 450 window at X 210, Y 30.
         If Errors_Found Then
-            Size_L = 400 : Size_H = 450
-            Size_W = FormID * 10
-            Size_T = FormID * 20 + 150
+            Form_Width = 400 : Form_Height = 450
+            Form_Top = FormID * 10
+            Form_Left = FormID * 20 + 150
         End If
 
-        Me.Size = New System.Drawing.Size(Size_L, Size_H)
+        Me.Size = New System.Drawing.Size(Form_Width, Form_Height)
         Me.StartPosition = FormStartPosition.Manual
-        Me.Location = New System.Drawing.Point(Size_T, Size_W)
+        Me.Location = New System.Drawing.Point(Form_Left, Form_Top)
 
-        ' Only 2 maximizes; any other stored value opens the window in the normal state.
-        If Size_S = 2 Then
+        ' Only Maximized (2) maximizes; any other stored value opens the window in the normal state.
+        If Form_State = FormWindowState.Maximized Then
             Me.WindowState = FormWindowState.Maximized
         Else
             Me.WindowState = FormWindowState.Normal
