@@ -552,21 +552,21 @@ Public Class frmInput
         Dim New_Level As Boolean = False
 
         'Loop through all records
-        Dim c As Integer = Me.Tag
-        ' InputInfo(c, 0).Count gives the number of records for this form ID, stored from index 1.
+        Dim FormID As Integer = Me.Tag
+        ' InputInfo(FormID, 0).Count gives the number of records for this form ID, stored from index 1.
         ' Each visible record yields one row, or one row per array entry.
-        For j As Integer = 1 To InputInfo(c, 0).Count
+        For j As Integer = 1 To InputInfo(FormID, 0).Count
 
-            Level = InputInfo(c, j).Level
+            Level = InputInfo(FormID, j).Level
 
             'Update Grid
             grid.BeginUpdate()
 
             Dim VarID(4) As Integer
-            VarID(1) = InputInfo(c, j).VarID1
-            VarID(2) = InputInfo(c, j).VarID2
-            VarID(3) = InputInfo(c, j).VarID3
-            VarID(4) = InputInfo(c, j).VarID4
+            VarID(1) = InputInfo(FormID, j).VarID1
+            VarID(2) = InputInfo(FormID, j).VarID2
+            VarID(3) = InputInfo(FormID, j).VarID3
+            VarID(4) = InputInfo(FormID, j).VarID4
 
             'Get VarID from RevVarID, then Visibility
             Dim k As Integer = RevVarID(VarID(1))
@@ -579,7 +579,7 @@ Public Class frmInput
 
                 Dim ArrayID As String = ""
 
-                Dim ArrayRef As Integer = InputInfo(c, j).ArrayRef
+                Dim ArrayRef As Integer = InputInfo(FormID, j).ArrayRef
                 ' For array records, i counts entries 1, 2, 3 and so on, and the base variable at
                 ' ArrayRef gives the entry count max. i goes back to 0 only at the next visible
                 ' record without an array.
@@ -601,9 +601,8 @@ Public Class frmInput
                     i = 0
                     New_Level = False
                 End If
-                ' DS carries the entry number, 0 for non-array rows, into Get_Validated_Variable
+                ' i carries the entry number, 0 for non-array rows, into Get_Validated_Variable
                 ' so each row reads its own array element.
-                Dim DS As Integer = i
 
                 'Add new row for each record
                 grid.Rows.Add()
@@ -616,13 +615,13 @@ Public Class frmInput
                 grid(row_index, "ArrayRef") = ArrayRef
                 grid(row_index, "ArrayID") = ArrayID
 
-                Dim Val_Old As Integer = -1, Val_New As String = ""
+                Dim Old_VarID As Integer = -1, Val_New As String = ""
                 ' VarIDs go to columns 3 to 6 and values to columns 8 to 11. A VarID equal to the
                 ' one before it reuses the last value without reading it again.
                 For l As Integer = 1 To 4
                     grid(row_index, l + 2) = VarID(l)
-                    If VarID(l) <> Val_Old Then
-                        Val_New = cVariables.Get_Validated_Variable(VarID(l), GroupID, DS, DatasetID)
+                    If VarID(l) <> Old_VarID Then
+                        Val_New = cVariables.Get_Validated_Variable(VarID(l), GroupID, i, DatasetID)
 
                         If l = 1 Then
                             ' Only the first value is checked for "<". Such text is loaded into
@@ -637,7 +636,7 @@ Public Class frmInput
 
 
                         grid(row_index, l + 7) = Val_New
-                        Val_Old = VarID(l)
+                        Old_VarID = VarID(l)
                     Else
                         grid(row_index, l + 7) = Val_New
                     End If
