@@ -779,10 +779,9 @@ Public Class frmInput
         ' Margins takes left, right, top and bottom in that order, matching indexes 1 to 4.
         grid.PrintParameters.PrintDocument.DefaultPageSettings.Margins = New System.Drawing.Printing.Margins(Margins(1), Margins(2), Margins(3), Margins(4))
 
-        Dim fl As Int32 = 65
-        ' 65 is converted straight to PrintGridFlags, and Me.Text is passed as the print job's
-        ' name.
-        grid.PrintGrid(Me.Text, CType(fl, PrintGridFlags))
+        ' The grid is fitted to the page width with its last column extended, and Me.Text is
+        ' passed as the print job's name.
+        grid.PrintGrid(Me.Text, PrintGridFlags.FitToPageWidth Or PrintGridFlags.ExtendLastCol)
 
         '----======================-------
         grid.Rows(0).Visible = False
