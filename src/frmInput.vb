@@ -856,8 +856,7 @@ Public Class frmInput
         grid.FinishEditing()
 
         'Get Button Name
-        Dim Button_Pressed As New ToolStripButton
-        Button_Pressed = sender
+        Dim Button_Pressed As ToolStripButton = sender
 
         'Handle Action:
         Select Case Me.Name
@@ -995,7 +994,7 @@ Public Class frmInput
         Dim Col As Integer
         Dim Row As Integer
         Dim EditCol As Integer = 8
-        Dim Editable As Boolean = True
+        Dim Move_To_Editable As Boolean = True
         Dim k As Integer
 
         'Get Current Col, Row, VarID
@@ -1006,17 +1005,16 @@ Public Class frmInput
 
             Case 8 To 11
 
-                Dim VarID_1 As Integer = grid(Row, Col - 5)
-                k = RevVarID(VarID_1)
-                ' Editable here means the cell must be moved; it is cleared when the entered
-                ' cell's variable can be edited.
+                Dim VarID As Integer = grid(Row, Col - 5)
+                k = RevVarID(VarID)
+                ' Move_To_Editable is cleared when the entered cell's variable can be edited.
                 If VariableInfo(k).Editable Then
-                    Editable = False
+                    Move_To_Editable = False
                 End If
         End Select
 
 
-        If Editable Then
+        If Move_To_Editable Then
 
             'Get first editable column
             For Col = 8 To 11
@@ -1198,11 +1196,11 @@ Public Class frmInput
         ' Relies on grid_ValidateEdit having run for this same edit.
         If Skip_After_Edit = True Then Exit Sub
 
-        Dim Col_Index As Integer = CInt(e.Col)
-        Dim Row_Index As Integer = CInt(e.Row)
-        ' Me.Tag holds the FormID from Initialize_Form and is passed as Set_Group_ID to the
-        ' after-edit action.
-        Dim Set_Group_ID As Integer = CInt(Me.Tag)
+        Dim Col_Index As Integer = e.Col
+        Dim Row_Index As Integer = e.Row
+        ' Me.Tag holds the FormID from Initialize_Form and is passed as FormID to the after-edit
+        ' action.
+        Dim FormID As Integer = CInt(Me.Tag)
 
         Select Case Col_Index
 
@@ -1217,7 +1215,7 @@ Public Class frmInput
                 If Len(Array_Value) > 0 Then ArrayID = Integer.Parse(Array_Value, NumberStyles.AllowDecimalPoint, US_Culture)
 
                 'Call Criteria Action
-                cVariables.AfterEdit_Action(VarID, GroupID, ArrayID, Set_Group_ID)
+                cVariables.AfterEdit_Action(VarID, GroupID, ArrayID, FormID)
 
         End Select
 
@@ -1232,10 +1230,10 @@ Public Class frmInput
     Private Sub grid_CellButtonClick(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles grid.CellButtonClick
 
         'Get Row and Column Indexes
-        Dim Col_Index As Integer = CInt(e.Col)
-        Dim Row_Index As Integer = CInt(e.Row)
+        Dim Col_Index As Integer = e.Col
+        Dim Row_Index As Integer = e.Row
         Dim Source_Value As String = ""
-        Dim Image_Value As String = ""
+        Dim New_Value As String = ""
 
         Select Case Col_Index
             Case 8 To 11
@@ -1249,8 +1247,8 @@ Public Class frmInput
                 If Len(Array_Value) > 0 Then ArrayID = Integer.Parse(Array_Value, NumberStyles.AllowDecimalPoint, US_Culture)
 
                 Source_Value = grid(Row_Index, Col_Index)
-                Image_Value = cVariables.Get_Variable_By_Form(Source_Value, VarID, GroupID, ArrayID, DatasetID)
-                grid(Row_Index, Col_Index) = Image_Value
+                New_Value = cVariables.Get_Variable_By_Form(Source_Value, VarID, GroupID, ArrayID, DatasetID)
+                grid(Row_Index, Col_Index) = New_Value
 
                 cVariables.AfterEdit_Action(VarID, GroupID, ArrayID, 0)
 
@@ -1279,11 +1277,11 @@ Public Class frmInput
                 Txt += "VarID: " & CStr(VarID) & vbNewLine
                 Txt += "GroupID: " & CStr(GroupID) & vbNewLine
                 Txt += "ArrayRef: " & CStr(ArrayRef) & vbNewLine
-                Txt += "ArrayID: " & CStr(ArrayID) & vbNewLine
+                Txt += "ArrayID: " & ArrayID & vbNewLine
                 Txt += "Name: " & VariableInfo(k).Name & vbNewLine
                 Txt += "LabelID: " & CStr(VariableInfo(k).LabelID) & vbNewLine
                 Txt += "VarType: " & CStr(VariableInfo(k).VarType) & vbNewLine
-                Txt += "DefValue: " & CStr(VariableInfo(k).DefValue) & vbNewLine
+                Txt += "DefValue: " & VariableInfo(k).DefValue & vbNewLine
                 Txt += "UnitID: " & CStr(VariableInfo(k).UnitID) & vbNewLine
                 Txt += "ListID: " & CStr(VariableInfo(k).ListID) & vbNewLine
                 Txt += "Style: " & CStr(VariableInfo(k).Style) & vbNewLine
