@@ -39,8 +39,8 @@ Public Class frmTreeGrid
         Me.MdiParent = frmMain
         Me.ControlBox = False
         Me.Dock = DockStyle.Left
-        Dim ValueArray() As String
-        Dim ParamStr As String
+        Dim Col_Names() As String
+        Dim Headers As String
         Dim CurrentWidth As Integer
         Dim Counter As Integer
 
@@ -74,8 +74,8 @@ Public Class frmTreeGrid
             .Rows.Fixed = 0 'fix these three lines or row initialization will fail!
             .Rows.Count = 0
             .Cols.Fixed = 0
-            ' Must equal the number of names split from ParamStr below; the naming loop indexes
-            ' ValueArray by column. Adding a column means changing both this count and the string.
+            ' Must equal the number of names split from Headers below; the naming loop indexes
+            ' Col_Names by column. Adding a column means changing both this count and the string.
             .Cols.Count = 10
             ' Index 9 is the Text column. Select_Node also uses the literal 9 to re-enter this
             ' column, so the two values must stay equal.
@@ -105,7 +105,7 @@ Public Class frmTreeGrid
         End With
 
         'set the column label information
-        ParamStr = "frmName" _
+        Headers = "frmName" _
                & "|" & "Level" _
                & "|" & "GroupID" _
                & "|" & "Mode" _
@@ -117,9 +117,9 @@ Public Class frmTreeGrid
                & "|" & "Text"
         ' Splitting the string gives ten names, which are assigned to columns 0 to 9 in order.
         ' Every later lookup such as grid.Item(row, "GroupID") depends on these names.
-        ValueArray = ParamStr.Split("|")
+        Col_Names = Headers.Split("|")
         For Counter = 0 To grid.Cols.Count - 1
-            grid.Cols(Counter).Name = ValueArray(Counter)
+            grid.Cols(Counter).Name = Col_Names(Counter)
         Next
         ' The hidden columns still hold the values; only the Text column is shown to the user.
         grid.Cols("frmName").Visible = False
@@ -598,7 +598,6 @@ Public Class frmTreeGrid
     Friend Sub Goto_Previous_Next_Node(ByVal Direction As String)
         Dim Node_Row As Integer
         Dim nRow As Integer = grid.Rows.Count
-        Dim CurrentRow As Integer = grid.Row
         Node_Row = grid.Row
 
         Do
@@ -641,19 +640,19 @@ Public Class frmTreeGrid
     ''' </summary>
     Friend Sub Move_Up_Down_Node(ByVal Direction As String)
         Dim TempFormName As String
-        Dim TempID As Integer = grid.Row
+        Dim Node_Row As Integer = grid.Row
 
         Select Case Direction
             Case "Move_Up"
-                grid.Rows(TempID).Node.Move(NodeMoveEnum.Up)
+                grid.Rows(Node_Row).Node.Move(NodeMoveEnum.Up)
             Case "Move_Dn"
-                grid.Rows(TempID).Node.Move(NodeMoveEnum.Down)
+                grid.Rows(Node_Row).Node.Move(NodeMoveEnum.Down)
         End Select
 
         ' The name is read at the original row index after the move. Since only layer order
         ' changes values derived from other nodes, only a layer move triggers a new depth
         ' calculation.
-        TempFormName = grid.Item(TempID, "frmName")
+        TempFormName = grid.Item(Node_Row, "frmName")
         Select Case TempFormName
             Case "frmLayer"
                 Update_LayerInfo_Array()
@@ -831,7 +830,7 @@ Public Class frmTreeGrid
         Dim Counter As Integer
         Dim TempForm As String
         Dim TempGroupID As Integer
-        Dim TempThickness As String
+        Dim TempLayerName As String
         For Counter = 0 To grid.Rows.Count - 1
             TempForm = grid.Item(Counter, "frmName")
             If TempForm = "frmLayer" Then
@@ -840,7 +839,7 @@ Public Class frmTreeGrid
                 If nLayer > 25 Then nLayer = 25
                 TempGroupID = grid.Item(Counter, "GroupID")
                 LayerInfo(nLayer).Text = grid.Item(Counter, "Text")
-                TempThickness = cVariables.Get_Base_Variable(201, TempGroupID, 0, 1)
+                TempLayerName = cVariables.Get_Base_Variable(201, TempGroupID, 0, 1)
                 LayerInfo(nLayer).GroupID = TempGroupID
                 LayerInfo(nLayer).Thickness = cVariables.Get_Base_Variable(203, TempGroupID, 0, 1)
                 LayerInfo(nLayer).Depth_Top = LayerInfo(nLayer - 1).Depth_Bot
