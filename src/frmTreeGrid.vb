@@ -77,8 +77,8 @@ Public Class frmTreeGrid
             ' Must equal the number of names split from Headers below; the naming loop indexes
             ' Col_Names by column. Adding a column means changing both this count and the string.
             .Cols.Count = 10
-            ' Index 9 is the Text column. Select_Node also uses the literal 9 to re-enter this
-            ' column, so the two values must stay equal.
+            ' Index 9 is the Text column. Select_Node also re-enters this column through
+            ' Tree.Column.
             .Tree.Column = 9 'column where node appear is last one ("Text") and indent one level to end at frmName
             .Tree.Style = TreeStyleFlags.Simple
             .Tree.Indent = 15
@@ -786,7 +786,7 @@ Public Class frmTreeGrid
         'forces the first node select to register properly
         If GroupID = 0 Then
             grid.Col = 0
-            grid.Col = 9
+            grid.Col = grid.Tree.Column
         End If
 
     End Sub
