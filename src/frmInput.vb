@@ -131,47 +131,47 @@ Public Class frmInput
         Me.MinimizeBox = False
 
         'Set Form's Position in pixels(Window state must be normal)
-        Dim Size_L As Integer = cVariables.Get_Base_Variable(50, FormID, 0, 0)
-        ' Size_L and Size_H become the width and height, Size_T and Size_W become the X and Y of
-        ' the location, and a Size_S of 2 maximizes the window.
-        Dim Size_H As Integer = cVariables.Get_Base_Variable(51, FormID, 0, 0)
-        Dim Size_T As Integer = cVariables.Get_Base_Variable(52, FormID, 0, 0)
-        Dim Size_W As Integer = cVariables.Get_Base_Variable(53, FormID, 0, 0)
-        Dim Size_S As Integer = cVariables.Get_Base_Variable(54, FormID, 0, 0)
+        Dim Form_Width As Integer = cVariables.Get_Base_Variable(50, FormID, 0, 0)
+        ' Form_Width and Form_Height become the width and height, Form_Left and Form_Top become the
+        ' X and Y of the location, and a Form_State of 2 maximizes the window.
+        Dim Form_Height As Integer = cVariables.Get_Base_Variable(51, FormID, 0, 0)
+        Dim Form_Left As Integer = cVariables.Get_Base_Variable(52, FormID, 0, 0)
+        Dim Form_Top As Integer = cVariables.Get_Base_Variable(53, FormID, 0, 0)
+        Dim Form_State As Integer = cVariables.Get_Base_Variable(54, FormID, 0, 0)
 
         'Validate
         Dim Errors_Found As Boolean = False
 
-        'Size_L > 50, Size_L < Screen Width
-        If Size_L < 50 Then Errors_Found = True
-        If Size_L > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
+        'Form_Width > 50, Form_Width < Screen Width
+        If Form_Width < 50 Then Errors_Found = True
+        If Form_Width > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
 
-        'Size_H > 50, Size_H < Screen Height
-        If Size_H < 50 Then Errors_Found = True
-        If Size_H > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
+        'Form_Height > 50, Form_Height < Screen Height
+        If Form_Height < 50 Then Errors_Found = True
+        If Form_Height > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
 
-        'Size_T > 0, Size_T < Screen Width
-        If Size_T < 0 Then Errors_Found = True
-        If Size_T > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
+        'Form_Left > 0, Form_Left < Screen Width
+        If Form_Left < 0 Then Errors_Found = True
+        If Form_Left > My.Computer.Screen.WorkingArea.Width Then Errors_Found = True
 
-        'Size_W > 0, Size_W < Screen Height
-        If Size_W < 0 Then Errors_Found = True
-        If Size_W > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
+        'Form_Top > 0, Form_Top < Screen Height
+        If Form_Top < 0 Then Errors_Found = True
+        If Form_Top > My.Computer.Screen.WorkingArea.Height Then Errors_Found = True
 
-        ' One bad bound discards all four size and position values, but not Size_S. The fallback
+        ' One bad bound discards all four size and position values, but not Form_State. The fallback
         ' staggers windows by form ID: FormID 3 gives a 400 x 450 window at X 210, Y 30.
         If Errors_Found Then
-            Size_L = 400 : Size_H = 450
-            Size_W = FormID * 10
-            Size_T = FormID * 20 + 150
+            Form_Width = 400 : Form_Height = 450
+            Form_Top = FormID * 10
+            Form_Left = FormID * 20 + 150
         End If
 
-        Me.Size = New System.Drawing.Size(Size_L, Size_H)
+        Me.Size = New System.Drawing.Size(Form_Width, Form_Height)
         Me.StartPosition = FormStartPosition.Manual
-        Me.Location = New System.Drawing.Point(Size_T, Size_W)
+        Me.Location = New System.Drawing.Point(Form_Left, Form_Top)
 
-        ' Only 2 maximizes; any other stored value opens the window in the normal state.
-        If Size_S = 2 Then
+        ' Only Maximized (2) maximizes; any other stored value opens the window in the normal state.
+        If Form_State = FormWindowState.Maximized Then
             Me.WindowState = FormWindowState.Maximized
         Else
             Me.WindowState = FormWindowState.Normal
@@ -552,21 +552,21 @@ Public Class frmInput
         Dim New_Level As Boolean = False
 
         'Loop through all records
-        Dim c As Integer = Me.Tag
-        ' InputInfo(c, 0).Count gives the number of records for this form ID, stored from index 1.
+        Dim FormID As Integer = Me.Tag
+        ' InputInfo(FormID, 0).Count gives the number of records for this form ID, stored from index 1.
         ' Each visible record yields one row, or one row per array entry.
-        For j As Integer = 1 To InputInfo(c, 0).Count
+        For j As Integer = 1 To InputInfo(FormID, 0).Count
 
-            Level = InputInfo(c, j).Level
+            Level = InputInfo(FormID, j).Level
 
             'Update Grid
             grid.BeginUpdate()
 
             Dim VarID(4) As Integer
-            VarID(1) = InputInfo(c, j).VarID1
-            VarID(2) = InputInfo(c, j).VarID2
-            VarID(3) = InputInfo(c, j).VarID3
-            VarID(4) = InputInfo(c, j).VarID4
+            VarID(1) = InputInfo(FormID, j).VarID1
+            VarID(2) = InputInfo(FormID, j).VarID2
+            VarID(3) = InputInfo(FormID, j).VarID3
+            VarID(4) = InputInfo(FormID, j).VarID4
 
             'Get VarID from RevVarID, then Visibility
             Dim k As Integer = RevVarID(VarID(1))
@@ -579,7 +579,7 @@ Public Class frmInput
 
                 Dim ArrayID As String = ""
 
-                Dim ArrayRef As Integer = InputInfo(c, j).ArrayRef
+                Dim ArrayRef As Integer = InputInfo(FormID, j).ArrayRef
                 ' For array records, i counts entries 1, 2, 3 and so on, and the base variable at
                 ' ArrayRef gives the entry count max. i goes back to 0 only at the next visible
                 ' record without an array.
@@ -601,9 +601,8 @@ Public Class frmInput
                     i = 0
                     New_Level = False
                 End If
-                ' DS carries the entry number, 0 for non-array rows, into Get_Validated_Variable
+                ' i carries the entry number, 0 for non-array rows, into Get_Validated_Variable
                 ' so each row reads its own array element.
-                Dim DS As Integer = i
 
                 'Add new row for each record
                 grid.Rows.Add()
@@ -616,13 +615,13 @@ Public Class frmInput
                 grid(row_index, "ArrayRef") = ArrayRef
                 grid(row_index, "ArrayID") = ArrayID
 
-                Dim Val_Old As Integer = -1, Val_New As String = ""
+                Dim Old_VarID As Integer = -1, Val_New As String = ""
                 ' VarIDs go to columns 3 to 6 and values to columns 8 to 11. A VarID equal to the
                 ' one before it reuses the last value without reading it again.
                 For l As Integer = 1 To 4
                     grid(row_index, l + 2) = VarID(l)
-                    If VarID(l) <> Val_Old Then
-                        Val_New = cVariables.Get_Validated_Variable(VarID(l), GroupID, DS, DatasetID)
+                    If VarID(l) <> Old_VarID Then
+                        Val_New = cVariables.Get_Validated_Variable(VarID(l), GroupID, i, DatasetID)
 
                         If l = 1 Then
                             ' Only the first value is checked for "<". Such text is loaded into
@@ -637,7 +636,7 @@ Public Class frmInput
 
 
                         grid(row_index, l + 7) = Val_New
-                        Val_Old = VarID(l)
+                        Old_VarID = VarID(l)
                     Else
                         grid(row_index, l + 7) = Val_New
                     End If
@@ -780,10 +779,9 @@ Public Class frmInput
         ' Margins takes left, right, top and bottom in that order, matching indexes 1 to 4.
         grid.PrintParameters.PrintDocument.DefaultPageSettings.Margins = New System.Drawing.Printing.Margins(Margins(1), Margins(2), Margins(3), Margins(4))
 
-        Dim fl As Int32 = 65
-        ' 65 is converted straight to PrintGridFlags, and Me.Text is passed as the print job's
-        ' name.
-        grid.PrintGrid(Me.Text, CType(fl, PrintGridFlags))
+        ' The grid is fitted to the page width with its last column extended, and Me.Text is
+        ' passed as the print job's name.
+        grid.PrintGrid(Me.Text, PrintGridFlags.FitToPageWidth Or PrintGridFlags.ExtendLastCol)
 
         '----======================-------
         grid.Rows(0).Visible = False
@@ -858,8 +856,7 @@ Public Class frmInput
         grid.FinishEditing()
 
         'Get Button Name
-        Dim Button_Pressed As New ToolStripButton
-        Button_Pressed = sender
+        Dim Button_Pressed As ToolStripButton = sender
 
         'Handle Action:
         Select Case Me.Name
@@ -997,7 +994,7 @@ Public Class frmInput
         Dim Col As Integer
         Dim Row As Integer
         Dim EditCol As Integer = 8
-        Dim Editable As Boolean = True
+        Dim Move_To_Editable As Boolean = True
         Dim k As Integer
 
         'Get Current Col, Row, VarID
@@ -1008,17 +1005,16 @@ Public Class frmInput
 
             Case 8 To 11
 
-                Dim VarID_1 As Integer = grid(Row, Col - 5)
-                k = RevVarID(VarID_1)
-                ' Editable here means the cell must be moved; it is cleared when the entered
-                ' cell's variable can be edited.
+                Dim VarID As Integer = grid(Row, Col - 5)
+                k = RevVarID(VarID)
+                ' Move_To_Editable is cleared when the entered cell's variable can be edited.
                 If VariableInfo(k).Editable Then
-                    Editable = False
+                    Move_To_Editable = False
                 End If
         End Select
 
 
-        If Editable Then
+        If Move_To_Editable Then
 
             'Get first editable column
             For Col = 8 To 11
@@ -1200,11 +1196,11 @@ Public Class frmInput
         ' Relies on grid_ValidateEdit having run for this same edit.
         If Skip_After_Edit = True Then Exit Sub
 
-        Dim Col_Index As Integer = CInt(e.Col)
-        Dim Row_Index As Integer = CInt(e.Row)
-        ' Me.Tag holds the FormID from Initialize_Form and is passed as Set_Group_ID to the
-        ' after-edit action.
-        Dim Set_Group_ID As Integer = CInt(Me.Tag)
+        Dim Col_Index As Integer = e.Col
+        Dim Row_Index As Integer = e.Row
+        ' Me.Tag holds the FormID from Initialize_Form and is passed as FormID to the after-edit
+        ' action.
+        Dim FormID As Integer = CInt(Me.Tag)
 
         Select Case Col_Index
 
@@ -1219,7 +1215,7 @@ Public Class frmInput
                 If Len(Array_Value) > 0 Then ArrayID = Integer.Parse(Array_Value, NumberStyles.AllowDecimalPoint, US_Culture)
 
                 'Call Criteria Action
-                cVariables.AfterEdit_Action(VarID, GroupID, ArrayID, Set_Group_ID)
+                cVariables.AfterEdit_Action(VarID, GroupID, ArrayID, FormID)
 
         End Select
 
@@ -1234,10 +1230,10 @@ Public Class frmInput
     Private Sub grid_CellButtonClick(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles grid.CellButtonClick
 
         'Get Row and Column Indexes
-        Dim Col_Index As Integer = CInt(e.Col)
-        Dim Row_Index As Integer = CInt(e.Row)
+        Dim Col_Index As Integer = e.Col
+        Dim Row_Index As Integer = e.Row
         Dim Source_Value As String = ""
-        Dim Image_Value As String = ""
+        Dim New_Value As String = ""
 
         Select Case Col_Index
             Case 8 To 11
@@ -1251,8 +1247,8 @@ Public Class frmInput
                 If Len(Array_Value) > 0 Then ArrayID = Integer.Parse(Array_Value, NumberStyles.AllowDecimalPoint, US_Culture)
 
                 Source_Value = grid(Row_Index, Col_Index)
-                Image_Value = cVariables.Get_Variable_By_Form(Source_Value, VarID, GroupID, ArrayID, DatasetID)
-                grid(Row_Index, Col_Index) = Image_Value
+                New_Value = cVariables.Get_Variable_By_Form(Source_Value, VarID, GroupID, ArrayID, DatasetID)
+                grid(Row_Index, Col_Index) = New_Value
 
                 cVariables.AfterEdit_Action(VarID, GroupID, ArrayID, 0)
 
@@ -1281,11 +1277,11 @@ Public Class frmInput
                 Txt += "VarID: " & CStr(VarID) & vbNewLine
                 Txt += "GroupID: " & CStr(GroupID) & vbNewLine
                 Txt += "ArrayRef: " & CStr(ArrayRef) & vbNewLine
-                Txt += "ArrayID: " & CStr(ArrayID) & vbNewLine
+                Txt += "ArrayID: " & ArrayID & vbNewLine
                 Txt += "Name: " & VariableInfo(k).Name & vbNewLine
                 Txt += "LabelID: " & CStr(VariableInfo(k).LabelID) & vbNewLine
                 Txt += "VarType: " & CStr(VariableInfo(k).VarType) & vbNewLine
-                Txt += "DefValue: " & CStr(VariableInfo(k).DefValue) & vbNewLine
+                Txt += "DefValue: " & VariableInfo(k).DefValue & vbNewLine
                 Txt += "UnitID: " & CStr(VariableInfo(k).UnitID) & vbNewLine
                 Txt += "ListID: " & CStr(VariableInfo(k).ListID) & vbNewLine
                 Txt += "Style: " & CStr(VariableInfo(k).Style) & vbNewLine
