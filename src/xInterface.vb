@@ -33,8 +33,7 @@ Module xInterface
         Dim Answer As MsgBoxResult
         If Save_Marker Then
             'Ask user wheter to save, cancel or discard data
-            Dim s1 As String = cVariables.Get_Base_Variable(101, 100, 0, 1)
-            msg = "Some data have changed.  Do you want to save Project: " & s1 & "?"
+            msg = "Some data have changed.  Do you want to save Project: " & cVariables.Get_Base_Variable(kProj_Name, kGroup_Info, 0, 1) & "?"
 
 
             Answer = MsgBox(msg, MsgBoxStyle.Question + MsgBoxStyle.YesNoCancel, Title)
@@ -306,31 +305,30 @@ Module xInterface
     Private Sub Update_User_Defaults()
         'Update User Defaults DataTable
 
-        Dim sPath As String = ""
         For Each oform As Form In All_Forms
             ' Each form's Tag must hold its integer ID, because it is converted implicitly and
-            ' used as the key for variables 50–54.
+            ' used as the key for variables kForm_Width to kForm_State.
             Dim Form_ID As Integer = oform.Tag
             'Determine whether settings need to be saved
 
-            Dim ss1 As String = oform.Width
-            Dim ss2 As String = oform.Height
-            Dim ss3 As String = oform.Left
-            Dim ss4 As String = oform.Top
-            Dim ss5 As String = CStr(oform.WindowState)
+            Dim sFormWidth As String = oform.Width
+            Dim sFormHeight As String = oform.Height
+            Dim sFormLeft As String = oform.Left
+            Dim sFormTop As String = oform.Top
+            Dim sFormState As String = CStr(oform.WindowState)
 
             ' Size and position are kept only for a normal window, so a maximised or minimised
             ' form keeps its last restored geometry. For example, a maximised form writes only
-            ' CStr(WindowState), which is "2", under code 54.
+            ' CStr(WindowState), which is "2", under kForm_State.
             If oform.WindowState = FormWindowState.Normal Then
                 'Update User Defaults variable, delayed until application exit
-                cVariables.Set_Base_Variable(ss1, 50, Form_ID, 0, 0)
-                cVariables.Set_Base_Variable(ss2, 51, Form_ID, 0, 0)
-                cVariables.Set_Base_Variable(ss3, 52, Form_ID, 0, 0)
-                cVariables.Set_Base_Variable(ss4, 53, Form_ID, 0, 0)
+                cVariables.Set_Base_Variable(sFormWidth, kForm_Width, Form_ID, 0, 0)
+                cVariables.Set_Base_Variable(sFormHeight, kForm_Height, Form_ID, 0, 0)
+                cVariables.Set_Base_Variable(sFormLeft, kForm_Left, Form_ID, 0, 0)
+                cVariables.Set_Base_Variable(sFormTop, kForm_Top, Form_ID, 0, 0)
             End If
 
-            cVariables.Set_Base_Variable(ss5, 54, Form_ID, 0, 0)
+            cVariables.Set_Base_Variable(sFormState, kForm_State, Form_ID, 0, 0)
         Next
 
         cUser_Defaults.Update_Disconnected_Dataset()
@@ -346,7 +344,7 @@ Module xInterface
         If Answer <> MsgBoxResult.Yes Then Return
 
         'Command button to clear all Recent_Projects
-        cVariables.Set_Base_Variable("1000", 3, 1, 0, 0)
+        cVariables.Set_Base_Variable("1000", kDB_Version, 1, 0, 0)
 
         ' This step changes only a stored variable and does not update the forms that are open, so
         ' the reset takes effect on the next start.
@@ -399,15 +397,15 @@ Module xInterface
         Record_Activation_Info()
 
         'Update statuse bar with activation info
-        Dim s1 As String = cMain.Get_Licence_Info("Mode") & " "
+        Dim Status_Text As String = cMain.Get_Licence_Info("Mode") & " "
         ' The status text is the licence mode, a space and the four-part assembly version, for
         ' example "DEMO Major.Minor.Build.Revision".
-        s1 &= My.Application.Info.Version.Major & "."
-        s1 &= My.Application.Info.Version.Minor & "."
-        s1 &= My.Application.Info.Version.Build & "."
-        s1 &= My.Application.Info.Version.Revision
+        Status_Text &= My.Application.Info.Version.Major & "."
+        Status_Text &= My.Application.Info.Version.Minor & "."
+        Status_Text &= My.Application.Info.Version.Build & "."
+        Status_Text &= My.Application.Info.Version.Revision
 
-        cStatusbar.Set_Statusbar_Label(3, s1, True)
+        cStatusbar.Set_Statusbar_Label(3, Status_Text, True)
     End Sub
 
     Friend Sub Machine_Activation()
