@@ -66,32 +66,30 @@ Public Class clsSettlement
 		Method = 0
 
 		Interpolate = False
-		InterpolationType = cVariables.Get_Base_Variable(206, GroupID, 0, 1)
+		InterpolationType = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
 		If InterpolationType = "Interpolate between top and bottom" Then Interpolate = True
 
-		Top_Depth = cVariables.Get_Base_Variable(204, GroupID, 0, 1)
-		Bot_Depth = cVariables.Get_Base_Variable(205, GroupID, 0, 1)
-		Thickness = cVariables.Get_Base_Variable(203, GroupID, 0, 1)
+		Top_Depth = cVariables.Get_Base_Variable(kLayer_Depth_top, GroupID, 0, 1)
+		Bot_Depth = cVariables.Get_Base_Variable(kLayer_Depth_bot, GroupID, 0, 1)
+		Thickness = cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1)
 
-		CalcMethod = cVariables.Get_Base_Variable(701, GroupID, 0, 1)
+		CalcMethod = cVariables.Get_Base_Variable(kLayer_Method, GroupID, 0, 1)
 		If CalcMethod = "Janbu j and modulus number" Then
 			Method = kJanbu
 		ElseIf CalcMethod = "Conventional E, e0, Cc, Cr" Then
 			Method = kConv_Non_Linear
-			If cVariables.Get_Base_Variable(703, GroupID, 0, 1) = "Linear" Then Method = kConv_Linear
+			If cVariables.Get_Base_Variable(kLayer_Response, GroupID, 0, 1) = "Linear" Then Method = kConv_Linear
 		End If
 
 		If Method = kJanbu Then
-			Dim jjjj As String
-			jjjj = cVariables.Get_Base_Variable(702, GroupID, 0, 1)
 			' The j exponent is read as text and converted, so a non-numeric entry throws here.
-			jj = CDbl(jjjj)
+			jj = CDbl(cVariables.Get_Base_Variable(kLayer_Janbu_j, GroupID, 0, 1))
 		End If
 
 		If Method = kJanbu Then
-			Top_mi = cVariables.Get_Base_Variable(709, GroupID, 0, 1)
+			Top_mi = cVariables.Get_Base_Variable(kLayer_mi_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_mi = cVariables.Get_Base_Variable(710, GroupID, 0, 1)
+				Bot_mi = cVariables.Get_Base_Variable(kLayer_mi_bot, GroupID, 0, 1)
 				' Slope per unit depth, for example Top_mi 20 and Bot_mi 40 over Thickness 10
 				' gives 2, so at 2.5 below the top the modulus number is 25.
 				Slope_mi = (Bot_mi - Top_mi) / Thickness
@@ -102,9 +100,9 @@ Public Class clsSettlement
 		End If
 
 		If Method = kJanbu Then
-			Top_mir = cVariables.Get_Base_Variable(740, GroupID, 0, 1)
+			Top_mir = cVariables.Get_Base_Variable(kLayer_mir_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_mir = cVariables.Get_Base_Variable(741, GroupID, 0, 1)
+				Bot_mir = cVariables.Get_Base_Variable(kLayer_mir_bot, GroupID, 0, 1)
 				Slope_mir = (Bot_mir - Top_mir) / Thickness
 			Else
 				Bot_mir = Top_mir
@@ -113,9 +111,9 @@ Public Class clsSettlement
 		End If
 
 		If Method = kJanbu Then
-			Top_mc = cVariables.Get_Base_Variable(711, GroupID, 0, 1)
+			Top_mc = cVariables.Get_Base_Variable(kLayer_mc_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_mc = cVariables.Get_Base_Variable(712, GroupID, 0, 1)
+				Bot_mc = cVariables.Get_Base_Variable(kLayer_mc_bot, GroupID, 0, 1)
 				Slope_mc = (Bot_mc - Top_mc) / Thickness
 			Else
 				Bot_mc = Top_mc
@@ -124,9 +122,9 @@ Public Class clsSettlement
 		End If
 
 		If Method = kJanbu Then
-			Top_mr = cVariables.Get_Base_Variable(713, GroupID, 0, 1)
+			Top_mr = cVariables.Get_Base_Variable(kLayer_mr_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_mr = cVariables.Get_Base_Variable(714, GroupID, 0, 1)
+				Bot_mr = cVariables.Get_Base_Variable(kLayer_mr_bot, GroupID, 0, 1)
 				Slope_mr = (Bot_mr - Top_mr) / Thickness
 			Else
 				Bot_mr = Top_mr
@@ -135,9 +133,9 @@ Public Class clsSettlement
 		End If
 
 		If Method <> kJanbu Then
-			Top_Ei = cVariables.Get_Base_Variable(715, GroupID, 0, 1)
+			Top_Ei = cVariables.Get_Base_Variable(kLayer_Ei_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_Ei = cVariables.Get_Base_Variable(716, GroupID, 0, 1)
+				Bot_Ei = cVariables.Get_Base_Variable(kLayer_Ei_bot, GroupID, 0, 1)
 				Slope_Ei = (Bot_Ei - Top_Ei) / Thickness
 			Else
 				Bot_Ei = Top_Ei
@@ -147,9 +145,9 @@ Public Class clsSettlement
 
 		If Method <> kJanbu Then
 
-			Top_Eir = cVariables.Get_Base_Variable(742, GroupID, 0, 1)
+			Top_Eir = cVariables.Get_Base_Variable(kLayer_Eir_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_Eir = cVariables.Get_Base_Variable(743, GroupID, 0, 1)
+				Bot_Eir = cVariables.Get_Base_Variable(kLayer_Eir_bot, GroupID, 0, 1)
 				Slope_Eir = (Bot_Eir - Top_Eir) / Thickness
 			Else
 				Bot_Eir = Top_Eir
@@ -158,9 +156,9 @@ Public Class clsSettlement
 		End If
 
 		If Method = kConv_Linear Then
-			Top_Ec = cVariables.Get_Base_Variable(717, GroupID, 0, 1)
+			Top_Ec = cVariables.Get_Base_Variable(kLayer_Ec_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_Ec = cVariables.Get_Base_Variable(718, GroupID, 0, 1)
+				Bot_Ec = cVariables.Get_Base_Variable(kLayer_Ec_bot, GroupID, 0, 1)
 				Slope_Ec = (Bot_Ec - Top_Ec) / Thickness
 			Else
 				Bot_Ec = Top_Ec
@@ -169,9 +167,9 @@ Public Class clsSettlement
 		End If
 
 		If Method = kConv_Linear Then
-			Top_Er = cVariables.Get_Base_Variable(719, GroupID, 0, 1)
+			Top_Er = cVariables.Get_Base_Variable(kLayer_Er_top, GroupID, 0, 1)
 			If Interpolate Then
-				Bot_Er = cVariables.Get_Base_Variable(720, GroupID, 0, 1)
+				Bot_Er = cVariables.Get_Base_Variable(kLayer_Er_bot, GroupID, 0, 1)
 				Slope_Er = (Bot_Er - Top_Er) / Thickness
 			Else
 				Bot_Er = Top_Er
@@ -179,9 +177,9 @@ Public Class clsSettlement
 			End If
 		End If
 
-		Top_e0 = cVariables.Get_Base_Variable(209, GroupID, 0, 1)
+		Top_e0 = cVariables.Get_Base_Variable(kLayer_e0_top, GroupID, 0, 1)
 		If Interpolate Then
-			Bot_e0 = cVariables.Get_Base_Variable(210, GroupID, 0, 1)
+			Bot_e0 = cVariables.Get_Base_Variable(kLayer_e0_bot, GroupID, 0, 1)
 			Slope_e0 = (Bot_e0 - Top_e0) / Thickness
 		Else
 			Bot_e0 = Top_e0
@@ -191,8 +189,8 @@ Public Class clsSettlement
 		' Cc is read at both ends, but what gets interpolated is CR = Cc/(1+e0), so each end uses
 		' its own e0. Example: Cc 0.3 and e0 0.5 give CR 0.2. This requires e0 to be loaded first.
 		If Method = kConv_Non_Linear Then
-			Top_Cc = cVariables.Get_Base_Variable(723, GroupID, 0, 1)
-			Bot_Cc = cVariables.Get_Base_Variable(724, GroupID, 0, 1)
+			Top_Cc = cVariables.Get_Base_Variable(kLayer_Index_Cc_top, GroupID, 0, 1)
+			Bot_Cc = cVariables.Get_Base_Variable(kLayer_Index_Cc_bot, GroupID, 0, 1)
 			If Interpolate Then
 				Top_CR = Top_Cc / (1 + Top_e0)
 				Bot_CR = Bot_Cc / (1 + Bot_e0)
@@ -208,8 +206,8 @@ Public Class clsSettlement
 		End If
 
 		If Method = kConv_Non_Linear Then
-			Top_Ccr = cVariables.Get_Base_Variable(725, GroupID, 0, 1)
-			Bot_Ccr = cVariables.Get_Base_Variable(726, GroupID, 0, 1)
+			Top_Ccr = cVariables.Get_Base_Variable(kLayer_Index_Ccr_top, GroupID, 0, 1)
+			Bot_Ccr = cVariables.Get_Base_Variable(kLayer_Index_Ccr_bot, GroupID, 0, 1)
 			If Interpolate Then
 				Top_RR = Top_Ccr / (1 + Top_e0)
 				Bot_RR = Bot_Ccr / (1 + Bot_e0)
@@ -222,10 +220,10 @@ Public Class clsSettlement
 			End If
 		End If
 
-		Cx = cVariables.Get_Base_Variable(754, GroupID, 0, 1)
-		Tx1 = cVariables.Get_Base_Variable(755, GroupID, 0, 1)
-		Tx90 = cVariables.Get_Base_Variable(757, GroupID, 0, 1)
-		Txr = cVariables.Get_Base_Variable(758, GroupID, 0, 1)
+		Cx = cVariables.Get_Base_Variable(kLayer_Cx, GroupID, 0, 1)
+		Tx1 = cVariables.Get_Base_Variable(kLayer_tx1, GroupID, 0, 1)
+		Tx90 = cVariables.Get_Base_Variable(kLayer_tx90, GroupID, 0, 1)
+		Txr = cVariables.Get_Base_Variable(kLayer_txr, GroupID, 0, 1)
 
 		' Clamping keeps Tx90 and Txr positive so the secondary log ratio has a positive divisor.
 		' T_Alpha is the elapsed span from Tx1 to Txr.
@@ -291,7 +289,7 @@ Public Class clsSettlement
 
 		' Secondary strain is added only when Time equals this exact value; any other Time leaves
 		' slot 3 at 0.
-		If Time = 3650001 Then
+		If Time = kTime_Final Then
 			rVal(3) = Calc_Strain_Secondary_ss(Depth_m)
 		End If
 
@@ -508,18 +506,16 @@ Public Class clsSettlement
 		Dim LayerName As String
 
 		Dim rString As String = ""
-		Dim rString0 As String = ""
 
 		LayerName = ""
 
 		' Loads directly rather than through the cache, which also updates Last_GroupID for later
 		' Calc_All_Settlements calls.
 		Get_Layers_Parameters(GroupID)
-		If Thickness <= 0 Then Return rString0
-		LayerName = "'" & cVariables.Get_Base_Variable(201, GroupID, 0, 1) & "'"
+		If Thickness <= 0 Then Return ""
+		LayerName = "'" & cVariables.Get_Base_Variable(kLayer_Name, GroupID, 0, 1) & "'"
 
-		ErrString = ""
-		ErrString = ErrString & "Invalid compressibility parameters in layer " & LayerName & ".  "
+		ErrString = "Invalid compressibility parameters in layer " & LayerName & ".  "
 
 		If Method = kJanbu Then
 			' Top and bottom pairs are checked separately, so an interpolated layer must satisfy
@@ -565,9 +561,7 @@ Public Class clsSettlement
 			End If
 		End If
 
-		rString0 = rString
-
-		Validate_Settlement_Parameters = rString0
+		Validate_Settlement_Parameters = rString
 
 	End Function
 
