@@ -8,7 +8,7 @@ Public Class clsMesh_Action
     '
     Friend Sub Add_New_Record_MeshXY(ByVal ArrayID As Integer, ByVal Where As String, ByVal GroupID As Integer)
         'Routine to Add New Record to the Mesh XY Method
-        Dim SoilID As Integer
+        Dim Rec As Integer
         ' Inserts a blank record at ArrayID or just after it. Later records shift down one place
         ' and the count rises by one.
         Dim i As Integer, Last As Integer
@@ -19,7 +19,7 @@ Public Class clsMesh_Action
         Dim newX As Double = 0, newY As Double = 0
         Dim newSoil As String = "", newStatus As String = "Enable"
         '
-        Last = cVariables.Get_Base_Variable(911, GroupID, 0, 1) 'Get Last Record Position
+        Last = cVariables.Get_Base_Variable(kMesh_XY_Array_Count, GroupID, 0, 1) 'Get Last Record Position
         '
         i = ArrayID
         ' Only the exact, case-sensitive "Below" inserts after ArrayID; any other value inserts
@@ -27,34 +27,34 @@ Public Class clsMesh_Action
         ' and the blank goes in at 3.
         If Where = "Below" Then i = i + 1 '
         '
-        For SoilID = Last To i Step -1      'Make Room For The New One
+        For Rec = Last To i Step -1      'Make Room For The New One
             '
-            tmpX = cVariables.Get_Base_Variable(912, GroupID, SoilID, 1)       'Get Data
-            tmpY = cVariables.Get_Base_Variable(913, GroupID, SoilID, 1)
-            tmpSoil = cVariables.Get_Base_Variable(914, GroupID, SoilID, 1)
-            tmpStatus = cVariables.Get_Base_Variable(915, GroupID, SoilID, 1)
+            tmpX = cVariables.Get_Base_Variable(kMesh_X, GroupID, Rec, 1)       'Get Data
+            tmpY = cVariables.Get_Base_Variable(kMesh_Y, GroupID, Rec, 1)
+            tmpSoil = cVariables.Get_Base_Variable(kMesh_XY_Name, GroupID, Rec, 1)
+            tmpStatus = cVariables.Get_Base_Variable(kMesh_XY_State, GroupID, Rec, 1)
             '
-            cVariables.Set_Base_Variable(tmpX, 912, GroupID, SoilID + 1, 1)    'Write Data
-            cVariables.Set_Base_Variable(tmpY, 913, GroupID, SoilID + 1, 1)
-            cVariables.Set_Base_Variable(tmpSoil, 914, GroupID, SoilID + 1, 1)
-            cVariables.Set_Base_Variable(tmpStatus, 915, GroupID, SoilID + 1, 1)
+            cVariables.Set_Base_Variable(tmpX, kMesh_X, GroupID, Rec + 1, 1)    'Write Data
+            cVariables.Set_Base_Variable(tmpY, kMesh_Y, GroupID, Rec + 1, 1)
+            cVariables.Set_Base_Variable(tmpSoil, kMesh_XY_Name, GroupID, Rec + 1, 1)
+            cVariables.Set_Base_Variable(tmpStatus, kMesh_XY_State, GroupID, Rec + 1, 1)
             '
         Next
         '
         'Write Default Values
 
-        cVariables.Set_Base_Variable(newX, 912, GroupID, i, 1)                 'This Will Cause the New Record to Be INSERTED at element "i"
-        cVariables.Set_Base_Variable(newY, 913, GroupID, i, 1)                 'So any Value can be written at this time
-        cVariables.Set_Base_Variable(newSoil, 914, GroupID, i, 1)
-        cVariables.Set_Base_Variable(newStatus, 915, GroupID, i, 1)
+        cVariables.Set_Base_Variable(newX, kMesh_X, GroupID, i, 1)                 'This Will Cause the New Record to Be INSERTED at element "i"
+        cVariables.Set_Base_Variable(newY, kMesh_Y, GroupID, i, 1)                 'So any Value can be written at this time
+        cVariables.Set_Base_Variable(newSoil, kMesh_XY_Name, GroupID, i, 1)
+        cVariables.Set_Base_Variable(newStatus, kMesh_XY_State, GroupID, i, 1)
         '
-        cVariables.Set_Base_Variable(Last + 1, 911, GroupID, 0, 1)                'Increase Record Size Counter
+        cVariables.Set_Base_Variable(Last + 1, kMesh_XY_Array_Count, GroupID, 0, 1)                'Increase Record Size Counter
         '
     End Sub
     '
     Friend Sub Add_New_Record_MeshZ(ByVal ArrayID As Integer, ByVal Where As String, ByVal GroupID As Integer)
         'Routine to Add New Record to the Mesh Z Method
-        Dim SoilID As Integer
+        Dim Rec As Integer
         ' Performs the same insertion on the Z table, shifting only depth and soil; the new record
         ' has depth 0 and no soil name.
         Dim i As Integer, Last As Integer
@@ -63,25 +63,25 @@ Public Class clsMesh_Action
         Dim newZ As Double = 0
         Dim newSoil As String = ""
         '
-        Last = cVariables.Get_Base_Variable(923, GroupID, 0, 1) 'Get Last Record Position
+        Last = cVariables.Get_Base_Variable(kMesh_Z_Array_Count, GroupID, 0, 1) 'Get Last Record Position
         '
         i = ArrayID
         If Where = "Below" Then i = i + 1 '
         '
-        For SoilID = Last To i Step -1      'Make Room For The New One
+        For Rec = Last To i Step -1      'Make Room For The New One
             '
-            tmpZ = cVariables.Get_Base_Variable(924, GroupID, SoilID, 1)       'Get Data
-            tmpSoil = cVariables.Get_Base_Variable(925, GroupID, SoilID, 1)
+            tmpZ = cVariables.Get_Base_Variable(kMesh_Z, GroupID, Rec, 1)       'Get Data
+            tmpSoil = cVariables.Get_Base_Variable(kMesh_Z_Name, GroupID, Rec, 1)
             '
-            cVariables.Set_Base_Variable(tmpZ, 924, GroupID, SoilID + 1, 1)    'Write Data
-            cVariables.Set_Base_Variable(tmpSoil, 925, GroupID, SoilID + 1, 1)
+            cVariables.Set_Base_Variable(tmpZ, kMesh_Z, GroupID, Rec + 1, 1)    'Write Data
+            cVariables.Set_Base_Variable(tmpSoil, kMesh_Z_Name, GroupID, Rec + 1, 1)
             '
         Next
         '
-        cVariables.Set_Base_Variable(newZ, 924, GroupID, i, 1)                 'This Will Cause the New Record to Be INSERTED at element "i"
-        cVariables.Set_Base_Variable(newSoil, 925, GroupID, i, 1)              'So any Value can be written at this time
+        cVariables.Set_Base_Variable(newZ, kMesh_Z, GroupID, i, 1)                 'This Will Cause the New Record to Be INSERTED at element "i"
+        cVariables.Set_Base_Variable(newSoil, kMesh_Z_Name, GroupID, i, 1)              'So any Value can be written at this time
         '
-        cVariables.Set_Base_Variable(Last + 1, 923, GroupID, 0, 1)                'Increase Record Size Counter
+        cVariables.Set_Base_Variable(Last + 1, kMesh_Z_Array_Count, GroupID, 0, 1)                'Increase Record Size Counter
         '
     End Sub
     '
@@ -97,31 +97,31 @@ Public Class clsMesh_Action
         Dim tmpX As Double = 0, tmpY As Double = 0
         Dim tmpSoil As String = "", tmpStatus As String = "Enable"
         '
-        Last = cVariables.Get_Base_Variable(911, GroupID, 0, 1) 'Get Last Record Position
+        Last = cVariables.Get_Base_Variable(kMesh_XY_Array_Count, GroupID, 0, 1) 'Get Last Record Position
         ' A table holding exactly one record is left unchanged and 0 is returned, so deletion
         ' never empties the table.
         If Last = 1 Then Exit Function
         'If Other Data Is Available, And We Are Deleting A Record
         For i = ArrayID To Last - 1         'Move Data Up By One Position
             '                               'Overwrite Data In Element "i" With Data in Element "i+1"
-            tmpX = cVariables.Get_Base_Variable(912, GroupID, i + 1, 1)
-            tmpY = cVariables.Get_Base_Variable(913, GroupID, i + 1, 1)
-            tmpSoil = cVariables.Get_Base_Variable(914, GroupID, i + 1, 1)
-            tmpStatus = cVariables.Get_Base_Variable(915, GroupID, i + 1, 1)
+            tmpX = cVariables.Get_Base_Variable(kMesh_X, GroupID, i + 1, 1)
+            tmpY = cVariables.Get_Base_Variable(kMesh_Y, GroupID, i + 1, 1)
+            tmpSoil = cVariables.Get_Base_Variable(kMesh_XY_Name, GroupID, i + 1, 1)
+            tmpStatus = cVariables.Get_Base_Variable(kMesh_XY_State, GroupID, i + 1, 1)
             '
-            cVariables.Set_Base_Variable(tmpX, 912, GroupID, i, 1)
-            cVariables.Set_Base_Variable(tmpY, 913, GroupID, i, 1)
-            cVariables.Set_Base_Variable(tmpSoil, 914, GroupID, i, 1)
-            cVariables.Set_Base_Variable(tmpStatus, 915, GroupID, i, 1)
+            cVariables.Set_Base_Variable(tmpX, kMesh_X, GroupID, i, 1)
+            cVariables.Set_Base_Variable(tmpY, kMesh_Y, GroupID, i, 1)
+            cVariables.Set_Base_Variable(tmpSoil, kMesh_XY_Name, GroupID, i, 1)
+            cVariables.Set_Base_Variable(tmpStatus, kMesh_XY_State, GroupID, i, 1)
             '
         Next
         'Delete The Last Record - Set To Default Value
-        cVariables.Set_Base_Variable(0, 912, GroupID, Last, 1)
-        cVariables.Set_Base_Variable(0, 913, GroupID, Last, 1)
-        cVariables.Set_Base_Variable("", 914, GroupID, Last, 1)
-        cVariables.Set_Base_Variable("Enable", 915, GroupID, Last, 1)
+        cVariables.Set_Base_Variable(0, kMesh_X, GroupID, Last, 1)
+        cVariables.Set_Base_Variable(0, kMesh_Y, GroupID, Last, 1)
+        cVariables.Set_Base_Variable("", kMesh_XY_Name, GroupID, Last, 1)
+        cVariables.Set_Base_Variable("Enable", kMesh_XY_State, GroupID, Last, 1)
         '
-        cVariables.Set_Base_Variable(Last - 1, 911, GroupID, 0, 1)    'Reduce Record Size Counter
+        cVariables.Set_Base_Variable(Last - 1, kMesh_XY_Array_Count, GroupID, 0, 1)    'Reduce Record Size Counter
         '
         Delete_Record_MeshXY = ArrayID
         ' ArrayID is clamped to the new count, so deleting the final record points at the one
@@ -142,23 +142,23 @@ Public Class clsMesh_Action
         Dim tmpZ As Double = 0
         Dim tmpSoil As String = ""
         '
-        Last = cVariables.Get_Base_Variable(923, GroupID, 0, 1) 'Get Last Record Position
+        Last = cVariables.Get_Base_Variable(kMesh_Z_Array_Count, GroupID, 0, 1) 'Get Last Record Position
         If Last = 1 Then Exit Function
         'If Other Data Is Available, And We Are Deleting A Record
         For i = ArrayID To Last - 1         'Move Data Up By One Position
             '                               'Overwrite Data In Element "i" With Data in Element "i+1"
-            tmpZ = cVariables.Get_Base_Variable(924, GroupID, i + 1, 1)
-            tmpSoil = cVariables.Get_Base_Variable(925, GroupID, i + 1, 1)
+            tmpZ = cVariables.Get_Base_Variable(kMesh_Z, GroupID, i + 1, 1)
+            tmpSoil = cVariables.Get_Base_Variable(kMesh_Z_Name, GroupID, i + 1, 1)
             '
-            cVariables.Set_Base_Variable(tmpZ, 924, GroupID, i, 1)
-            cVariables.Set_Base_Variable(tmpSoil, 925, GroupID, i, 1)
+            cVariables.Set_Base_Variable(tmpZ, kMesh_Z, GroupID, i, 1)
+            cVariables.Set_Base_Variable(tmpSoil, kMesh_Z_Name, GroupID, i, 1)
             '
         Next
         'Delete The Last Record - Set To Default Value
-        cVariables.Set_Base_Variable(0, 924, GroupID, Last, 1)
-        cVariables.Set_Base_Variable("", 925, GroupID, Last, 1)
+        cVariables.Set_Base_Variable(0, kMesh_Z, GroupID, Last, 1)
+        cVariables.Set_Base_Variable("", kMesh_Z_Name, GroupID, Last, 1)
         '
-        cVariables.Set_Base_Variable(Last - 1, 923, GroupID, 0, 1)    'Reduce Record Size Counter
+        cVariables.Set_Base_Variable(Last - 1, kMesh_Z_Array_Count, GroupID, 0, 1)    'Reduce Record Size Counter
         '
         Delete_Record_MeshZ = ArrayID
         If Delete_Record_MeshZ > Last - 1 Then Delete_Record_MeshZ = Last - 1
@@ -167,14 +167,14 @@ Public Class clsMesh_Action
     '
     Friend Function Sort_MeshZ_By_Depth(ByVal ArrayID As Integer, ByVal GroupID As Integer) As Integer
         'Function sorts records based on depth.
-        Dim Depth As Double = 0, Offset As Double = 0, SortID As Double
+        Dim Key As Double = 0, Depth As Double = 0, SortID As Double
         ' ArrayZ and ArraySoil keep the depths and soils in original record order, so the rewrite
         ' loop reads from them while overwriting the same table positions.
         Dim ArrayZ As ArrayList, ArraySoil As New ArrayList, I As Integer, N As Integer
         ' Record keeps its initial 0 when fewer than two records exist, so that case returns 0.
         Dim Record As Integer = Nothing
         '
-        N = cVariables.Get_Base_Variable(923, GroupID, 0, 1)    '
+        N = cVariables.Get_Base_Variable(kMesh_Z_Array_Count, GroupID, 0, 1)    '
         '
         If N >= 2 Then              'If Sort Is Required
             '
@@ -184,15 +184,15 @@ Public Class clsMesh_Action
             '
             For I = 1 To N
                 '
-                Offset = cVariables.Get_Base_Variable(924, GroupID, I, 1)
+                Depth = cVariables.Get_Base_Variable(kMesh_Z, GroupID, I, 1)
                 ' Each key holds the depth scaled by 1000 and rounded by CLng, with the record
                 ' number as a fraction. Example: depth 2.5 in record 3 gives 2500 + 0.003 =
                 ' 2500.003. Equal rounded depths sort by record number, and that number can be
                 ' recovered only while it stays below 1000.
-                Depth = CLng(Offset * 1000) + I / 1000
-                List.Add(Depth)                     'First Crate Array with Coeff Meshes to Be Sorted.
-                ArrayZ.Add(Offset)
-                ArraySoil.Add(cVariables.Get_Base_Variable(925, GroupID, I, 1))
+                Key = CLng(Depth * 1000) + I / 1000
+                List.Add(Key)                     'First Crate Array with Coeff Meshes to Be Sorted.
+                ArrayZ.Add(Depth)
+                ArraySoil.Add(cVariables.Get_Base_Variable(kMesh_Z_Name, GroupID, I, 1))
                 '
             Next
             '
@@ -201,13 +201,13 @@ Public Class clsMesh_Action
             For I = 1 To N
                 'DO Sorting First
                 '
-                Depth = List.Item(I - 1)
+                Key = List.Item(I - 1)
                 '
-                SortID = Math.Truncate(Depth)              'Decomposing the Stored Number
-                Record = CInt((Depth - SortID) * 1000)     ' dZ*1000 + i
+                SortID = Math.Truncate(Key)              'Decomposing the Stored Number
+                Record = CInt((Key - SortID) * 1000)     ' dZ*1000 + i
                 '
-                cVariables.Set_Base_Variable(ArrayZ.Item(Record - 1), 924, GroupID, I, 1)
-                cVariables.Set_Base_Variable(ArraySoil.Item(Record - 1), 925, GroupID, I, 1)
+                cVariables.Set_Base_Variable(ArrayZ.Item(Record - 1), kMesh_Z, GroupID, I, 1)
+                cVariables.Set_Base_Variable(ArraySoil.Item(Record - 1), kMesh_Z_Name, GroupID, I, 1)
                 '
                 If ArrayID = Record Then Sort_MeshZ_By_Depth = I
                 'if Original Record was moved, then find
