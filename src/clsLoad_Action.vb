@@ -11,26 +11,28 @@ Public Class clsLoad_Action
     'Vertex rows per shape, same order
     Private ReadOnly Vertices() As Integer = {1, 2, 1, 3, 1, 4, 2, 2, 0}
     'Variables that belong to one shape or another
-    Private ReadOnly Shape_Vars() As Integer = {616, 617, 618, 624, 625, 626, 627, 628, 629, 631, 632, 633, 634, 635, _
-                                                641, 642, 643, 644, 645, 646, 647, 648}
+    Private ReadOnly Shape_Vars() As Integer = {kLoad_dX_Steps, kLoad_dY_Steps, kLoad_dL_Steps, kLoad_W, kLoad_Bb, kLoad_Bt, kLoad_L, _
+                                                kLoad_Bh, kLoad_Radius, kLoad_P, kLoad_Ppr, kLoad_Plr, kLoad_Density, kLoad_Pprcst, _
+                                                kLoad_Point_X, kLoad_Point_Y, kLoad_Line_X, kLoad_Line_Y, kLoad_Surface_X, kLoad_Surface_Y, _
+                                                kLoad_Embk_X, kLoad_Embk_Y}
 
     Friend Function Set_Visibility(ByVal FormID As Integer, ByVal GroupID As Integer) As Integer
         'Shows the rows of the chosen shape, sets the vertex row count 640 and returns the index
         'of the shape picture
-        Dim Shape_Var As Integer = 607
-        If FormID = 9 Then Shape_Var = 606
+        Dim Shape_Var As Integer = kLoad_Shape
+        If FormID = kfrmExcv Then Shape_Var = kExcv_Shape
         Dim Shape As String = cVariables.Get_Base_Variable(Shape_Var, GroupID, 0, 1)
         Dim ID As Integer = Array.IndexOf(Shapes, Shape)
         Dim Show() As Integer
         '
         Select Case Shape
-            Case "Point" : Show = {641, 642, 631}
-            Case "Line" : Show = {643, 644, 633, 618}
-            Case "Rectangle" : Show = {645, 646, 632, 624, 627}
-            Case "Triangle", "Polygon" : Show = {645, 646, 632, 616, 617}
-            Case "Circle" : Show = {645, 646, 632, 629, 617}
-            Case "Embankment - Symmetrical", "Embankment - Half" : Show = {647, 648, 625, 626, 628, 634, 616, 617, 618}
-            Case "Entire Site" : Show = {635}
+            Case "Point" : Show = {kLoad_Point_X, kLoad_Point_Y, kLoad_P}
+            Case "Line" : Show = {kLoad_Line_X, kLoad_Line_Y, kLoad_Plr, kLoad_dL_Steps}
+            Case "Rectangle" : Show = {kLoad_Surface_X, kLoad_Surface_Y, kLoad_Ppr, kLoad_W, kLoad_L}
+            Case "Triangle", "Polygon" : Show = {kLoad_Surface_X, kLoad_Surface_Y, kLoad_Ppr, kLoad_dX_Steps, kLoad_dY_Steps}
+            Case "Circle" : Show = {kLoad_Surface_X, kLoad_Surface_Y, kLoad_Ppr, kLoad_Radius, kLoad_dY_Steps}
+            Case "Embankment - Symmetrical", "Embankment - Half" : Show = {kLoad_Embk_X, kLoad_Embk_Y, kLoad_Bb, kLoad_Bt, kLoad_Bh, kLoad_Density, kLoad_dX_Steps, kLoad_dY_Steps, kLoad_dL_Steps}
+            Case "Entire Site" : Show = {kLoad_Pprcst}
             Case Else : Show = New Integer() {}
         End Select
         '
@@ -39,14 +41,14 @@ Public Class clsLoad_Action
             If Array.IndexOf(Show, VarID) < 0 Then Hide.Add(VarID)
         Next
         'Excavations remove the soil above their level: they carry no pressure of their own
-        If FormID = 9 Then Hide.AddRange(New Integer() {631, 632, 633, 634, 635})
+        If FormID = kfrmExcv Then Hide.AddRange(New Integer() {kLoad_P, kLoad_Ppr, kLoad_Plr, kLoad_Density, kLoad_Pprcst})
         clsPore_Action.Show_Rows(FormID, Hide)
         '
         'Number of vertex rows the form builds for the array variables
         Dim Count As Integer = 0
         If ID >= 0 Then Count = Vertices(ID)
-        If cVariables.Get_Base_Variable(640, GroupID, 0, 1) <> CStr(Count) Then
-            cVariables.Set_Base_Variable(Count, 640, GroupID, 0, 1)
+        If cVariables.Get_Base_Variable(kLoad_XY_Array_Count, GroupID, 0, 1) <> CStr(Count) Then
+            cVariables.Set_Base_Variable(Count, kLoad_XY_Array_Count, GroupID, 0, 1)
         End If
         '
         Return Math.Max(ID, 0)
@@ -56,12 +58,12 @@ Public Class clsLoad_Action
         'Keeps the pressure of polygon corner 4 on the plane through corners 1-3, so the pressure
         'over the polygon stays linear. Returns 4 when 632(4) was rewritten, otherwise 0.
         Update_Polygon_4th_Corner = 0
-        If cVariables.Get_Base_Variable(607, GroupID, 0, 1) <> "Polygon" Then Exit Function
+        If cVariables.Get_Base_Variable(kLoad_Shape, GroupID, 0, 1) <> "Polygon" Then Exit Function
         '
         Dim X(4), Y(4), P(4) As Double
         Dim k As Integer
         For k = 1 To 4
-            X(k) = clsMath.Num(645, GroupID, k) : Y(k) = clsMath.Num(646, GroupID, k) : P(k) = clsMath.Num(632, GroupID, k)
+            X(k) = clsMath.Num(kLoad_Surface_X, GroupID, k) : Y(k) = clsMath.Num(kLoad_Surface_Y, GroupID, k) : P(k) = clsMath.Num(kLoad_Ppr, GroupID, k)
         Next
         '
         Dim det As Double = (X(2) - X(1)) * (Y(3) - Y(1)) - (X(3) - X(1)) * (Y(2) - Y(1))
@@ -69,7 +71,7 @@ Public Class clsLoad_Action
         Dim a As Double = ((P(2) - P(1)) * (Y(3) - Y(1)) - (P(3) - P(1)) * (Y(2) - Y(1))) / det
         Dim b As Double = ((X(2) - X(1)) * (P(3) - P(1)) - (X(3) - X(1)) * (P(2) - P(1))) / det
         '
-        cVariables.Set_Base_Variable(P(1) + a * (X(4) - X(1)) + b * (Y(4) - Y(1)), 632, GroupID, 4, 1)
+        cVariables.Set_Base_Variable(P(1) + a * (X(4) - X(1)) + b * (Y(4) - Y(1)), kLoad_Ppr, GroupID, 4, 1)
         Update_Polygon_4th_Corner = 4
     End Function
 
