@@ -184,11 +184,12 @@ Friend Class clsMainMenu
 
     ''' <summary>
     ''' The results menus stay visible but are disabled and unchecked, as Disable_All_Results_Buttons
-    ''' does for the buttons; so are the results exports (20, 21, 22), which the results windows
-    ''' enable again.
+    ''' does for the buttons; so are the results exports (mnuExport_All_Results, mnuExport_Results,
+    ''' mnuExport_Chart), which the results windows enable again.
     ''' </summary>
     Friend Sub Disable_All_Results_Menus()
-        For Each ID As Integer In New Integer() {20, 21, 22, 51, 52, 53, 55, 56, 57, 58, 59, 61}
+        For Each ID As Integer In New Integer() {mnuExport_All_Results, mnuExport_Results, mnuExport_Chart, mnuStress_Eff, mnuStress_Total, mnuStress_Comp, _
+                                                 mnuSettl_Total, mnuSettl_Diff, mnuSettl_Comp, mnuSettl_Layer, mnuSettl_Time, mnuChart_Results}
             Modify_Menu_Item(ID, "", False, True, False)
         Next
     End Sub
