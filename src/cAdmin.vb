@@ -106,7 +106,7 @@ Public Class cAdmin
         ' change its NumberFormat.
         System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo(xDeclare.User_Culture)
         AppLog.Add("...Culture: " & xDeclare.User_Culture)
-        xDeclare.Numerical_Format = xDeclare.cVariables.Get_Base_Variable(56, 1, 0, 0)
+        xDeclare.Numerical_Format = xDeclare.cVariables.Get_Base_Variable(kNum_Format, 1, 0, 0)
         AppLog.Add("...Numerical Format: " & xDeclare.Numerical_Format)
         Dim DecimalSeparator As String
         Dim GroupSeparator As String = ""
@@ -157,12 +157,10 @@ Public Class cAdmin
                 ' lists are left unchanged.
                 Select Case j
                     Case 5
-                        Dim k As String = xDeclare.ListInfo(j).List
                         xDeclare.ListInfo(j).List = xDeclare.ListInfo(j).List.Replace("0.0", "0,0")
                         xDeclare.ListInfo(j).List = xDeclare.ListInfo(j).List.Replace("0.5", "0,5")
                         xDeclare.ListInfo(j).List = xDeclare.ListInfo(j).List.Replace("1.0", "1,0")
                     Case 9, 13
-                        Dim k As String = xDeclare.ListInfo(j).List
                         xDeclare.ListInfo(j).List = xDeclare.ListInfo(j).List.Replace("1.0", "1,0")
                         xDeclare.ListInfo(j).List = xDeclare.ListInfo(j).List.Replace("3.0", "3,0")
                         xDeclare.ListInfo(j).List = xDeclare.ListInfo(j).List.Replace("6.0", "6,0")
@@ -181,11 +179,11 @@ Public Class cAdmin
             Next
         End If
 
-        Dim g2 As Graphics
-        g2 = frmMain.CreateGraphics
-        Dim DpiX As Single = g2.DpiX
-        Dim DpiY As Single = g2.DpiY
-        g2.Dispose()
+        Dim g As Graphics
+        g = frmMain.CreateGraphics
+        Dim DpiX As Single = g.DpiX
+        Dim DpiY As Single = g.DpiY
+        g.Dispose()
         ' Only the horizontal DPI sets the correction, e.g. 144 DPI gives 1.5; DpiY is logged but
         ' not used.
         DPI_Correction = DpiX / 96.0F
