@@ -8,13 +8,13 @@ Public Class clsFile_Action
 #Region "Dialogs"
 
     ''' <summary>
-    ''' The folder the dialogs start in: the project folder (variable 11 of the defaults) when it
-    ''' exists, otherwise Documents.
+    ''' The folder the dialogs start in: the project folder (variable kProj_Folder of the defaults)
+    ''' when it exists, otherwise Documents.
     ''' </summary>
     Private Function Project_Folder() As String
         Dim Folder As String = ""
         Try
-            Folder = cVariables.Get_Base_Variable(11, 1, 0, 0)
+            Folder = cVariables.Get_Base_Variable(kProj_Folder, 1, 0, 0)
         Catch ex As Exception
             Folder = ""
         End Try

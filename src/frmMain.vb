@@ -84,18 +84,18 @@ Public Class frmMain
 
     ''' <summary>
     ''' Registers the window with the others and restores its size, place and state from the user
-    ''' defaults (variables 50 to 54 of group FormID), as every other window does. A stored value
-    ''' that does not fit the screen gives a window of 85% of the screen, centred.
+    ''' defaults (variables kForm_Width to kForm_State of group FormID), as every other window does.
+    ''' A stored value that does not fit the screen gives a window of 85% of the screen, centred.
     ''' </summary>
     Private Sub Initialize_Form(ByVal FormID As Integer)
         All_Forms.Add(Me)
         Me.Tag = FormID
 
-        Dim SizeX As Integer = CInt(Val(cVariables.Get_Base_Variable(50, FormID, 0, 0)))
-        Dim SizeY As Integer = CInt(Val(cVariables.Get_Base_Variable(51, FormID, 0, 0)))
-        Dim LocationX As Integer = CInt(Val(cVariables.Get_Base_Variable(52, FormID, 0, 0)))
-        Dim LocationY As Integer = CInt(Val(cVariables.Get_Base_Variable(53, FormID, 0, 0)))
-        Dim State As Integer = CInt(Val(cVariables.Get_Base_Variable(54, FormID, 0, 0)))
+        Dim SizeX As Integer = CInt(Val(cVariables.Get_Base_Variable(kForm_Width, FormID, 0, 0)))
+        Dim SizeY As Integer = CInt(Val(cVariables.Get_Base_Variable(kForm_Height, FormID, 0, 0)))
+        Dim LocationX As Integer = CInt(Val(cVariables.Get_Base_Variable(kForm_Left, FormID, 0, 0)))
+        Dim LocationY As Integer = CInt(Val(cVariables.Get_Base_Variable(kForm_Top, FormID, 0, 0)))
+        Dim State As Integer = CInt(Val(cVariables.Get_Base_Variable(kForm_State, FormID, 0, 0)))
 
         Dim Area As Rectangle = My.Computer.Screen.WorkingArea
         Dim BadCoords As Boolean = False
