@@ -110,16 +110,16 @@ Public Class clsUser_Defaults
     ''' </summary>
     Private Function Get_TableID(ByVal VarID As Integer, ByRef TableName As String) As Integer
         Select Case VariableInfo(RevVarID(VarID)).VarType
-            Case 1
+            Case kType_Int32
                 Get_TableID = 1
                 TableName = "tData_Int32"
-            Case 2
+            Case kType_Double
                 Get_TableID = 2
                 TableName = "tData_Double"
-            Case 3
+            Case kType_String
                 Get_TableID = 3
                 TableName = "tData_String"
-            Case 4
+            Case kType_Memo
                 Get_TableID = 4
                 TableName = "tData_Memo"
         End Select
@@ -137,11 +137,11 @@ Public Class clsUser_Defaults
             Dim TableName As String = ""
             Dim TableID As Integer = Get_TableID(VarID, TableName)
             Select Case VarType
-                Case 1
+                Case kType_Int32
                     Value = CLng(Value)
-                Case 2
+                Case kType_Double
                     Value = CDbl(Value)
-                Case 3, 4
+                Case kType_String, kType_Memo
                     Value = CStr(Value)
                 Case Else
                     Exit Function
