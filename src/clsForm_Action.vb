@@ -2,7 +2,7 @@ Public Class clsForm_Action
 
     Friend Sub Initialize_All_Forms()
         AppLog.Add("Initialize_All_Forms()...")
-        Dim ID As Integer = 2
+        Dim ID As Integer = kfrmTreeGrid
 
         Dim arrSize() As Object
 
@@ -14,7 +14,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID)
         End With
 
-        ID = 3
+        ID = kfrmPreferences
         ' arrSize gets a fresh array before each window that takes one. Its elements pass through
         ' unread here, so their meaning lives only in each form's Initialize_Form.
         arrSize = New Object() {120, 0, 0, 0, False}
@@ -25,7 +25,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 4
+        ID = kfrmInfo
         arrSize = New Object() {100, 0, 0, 0, False}
         With frmInfo
             .Tag = ID
@@ -34,7 +34,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 5
+        ID = kfrmSettings
         arrSize = New Object() {200, 0, 0, 0, False}
         With frmSettings
             .Tag = ID
@@ -43,7 +43,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 6
+        ID = kfrmLayer
         arrSize = New Object() {255, 0, 0, 0, False}
         With frmLayer
             .Tag = ID
@@ -52,7 +52,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 8
+        ID = kfrmPore
         ' The data windows receive five elements ending in a Boolean, which is True for frmPore,
         ' frmMeshXY and frmMeshZ and False for the others.
         arrSize = New Object() {130, 100, 100, 0, True}
@@ -63,7 +63,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 10
+        ID = kfrmLoad
         arrSize = New Object() {160, 80, 80, 265, False}
         With frmLoad
             .Tag = ID
@@ -74,7 +74,7 @@ Public Class clsForm_Action
 
         ' IDs are not handed out in ascending order: frmLoad gets 10 before frmExcv gets 9, and
         ' the numbers skip 7 and 11.
-        ID = 9
+        ID = kfrmExcv
         arrSize = New Object() {160, 80, 1, 265, False}
         With frmExcv
             .Tag = ID
@@ -83,7 +83,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 12
+        ID = kfrmMeshXY
         arrSize = New Object() {130, 80, 80, 0, True}
         With frmMeshXY
             .Tag = ID
@@ -92,7 +92,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 13
+        ID = kfrmMeshZ
         arrSize = New Object() {130, 130, 0, 0, True}
         With frmMeshZ
             .Tag = ID
@@ -101,7 +101,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 28
+        ID = kfrmCad
         ' frmCad and frmChart receive a one-element array instead of the five-element layout used
         ' by the data windows.
         arrSize = New Object() {0}
@@ -112,7 +112,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 29
+        ID = kfrmChart
         arrSize = New Object() {0}
         With frmChart
             .Tag = ID
@@ -121,7 +121,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 30
+        ID = kfrmProgress
         ' frmProgress is given no size array; arrSize still holds frmChart's array here but is not
         ' passed.
         With frmProgress
@@ -131,7 +131,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID)
         End With
 
-        ID = 31
+        ID = kfrmStressEff
         ' Result windows take a four-element array of two integers followed by two Booleans, with
         ' the integer pair differing between the stress and settlement windows.
         arrSize = New Object() {5, 7, False, False}
@@ -142,7 +142,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 33
+        ID = kfrmStressTotal
         arrSize = New Object() {4, 4, False, False}
         With frmStressTotal
             .Tag = ID
@@ -151,7 +151,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 32
+        ID = kfrmStressComp
         arrSize = New Object() {5, 7, False, False}
         With frmStressComp
             .Tag = ID
@@ -160,7 +160,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 34
+        ID = kfrmSettlTotal
         arrSize = New Object() {4, 7, False, False}
         With frmSettlTotal
             .Tag = ID
@@ -169,7 +169,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 35
+        ID = kfrmSettlDiff
         arrSize = New Object() {4, 7, False, False}
         With frmSettlDiff
             .Tag = ID
@@ -178,7 +178,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 36
+        ID = kfrmSettlComp
         arrSize = New Object() {4, 7, False, False}
         With frmSettlComp
             .Tag = ID
@@ -187,7 +187,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 37
+        ID = kfrmSettlLayer
         arrSize = New Object() {4, 8, False, False}
         With frmSettlLayer
             .Tag = ID
@@ -196,7 +196,7 @@ Public Class clsForm_Action
             .Initialize_Form(ID, arrSize)
         End With
 
-        ID = 38
+        ID = kfrmSettlTime
         arrSize = New Object() {4, 6, False, False}
         With frmSettlTime
             .Tag = ID
@@ -343,13 +343,13 @@ Public Class clsForm_Action
                 frmStressComp.Refresh_Form(True)
 
                 'Enable		 All Results... and Results... buttons after Analysis is complete
-                cMainMenu.Modify_Menu_Item(20, "All Results to Excel...", True, True, False)
-                cMainMenu.Modify_Menu_Item(51, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(52, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(53, "", True, True, False)
-                cToolbar.Modify_Toolbar_Button(15, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(16, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(17, "", 0, True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuExport_All_Results, "All Results to Excel...", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuStress_Eff, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuStress_Total, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuStress_Comp, "", True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnStress_Eff, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnStress_Total, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnStress_Comp, "", 0, True, True, False)
 
             Case "Settlement Analysis"
                 ' Same pattern for the five settlement windows: menu items 55 to 59 and 61, and
@@ -361,18 +361,18 @@ Public Class clsForm_Action
                 frmSettlTime.Refresh_Form(True)
 
                 'Enable Results... buttons after Analysis is complete
-                cMainMenu.Modify_Menu_Item(55, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(56, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(57, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(58, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(59, "", True, True, False)
-                cMainMenu.Modify_Menu_Item(61, "", True, True, False)
-                cToolbar.Modify_Toolbar_Button(19, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(20, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(21, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(22, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(23, "", 0, True, True, False)
-                cToolbar.Modify_Toolbar_Button(25, "", 0, True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuSettl_Total, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuSettl_Diff, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuSettl_Comp, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuSettl_Layer, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuSettl_Time, "", True, True, False)
+                cMainMenu.Modify_Menu_Item(mnuChart_Results, "", True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnSettl_Total, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnSettl_Diff, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnSettl_Comp, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnSettl_Layer, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnSettl_Time, "", 0, True, True, False)
+                cToolbar.Modify_Toolbar_Button(btnChart_Results, "", 0, True, True, False)
 
             Case "Method", "Layer", "Group", "XY1", "XY2", "Period1", "Period2"
                 ' Output option changes refresh anything only when Validate_Output_Options accepts
