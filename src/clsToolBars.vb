@@ -96,22 +96,22 @@ Friend Class clsToolBars
     Friend Sub Disable_All_Results_Buttons()
 
         'Results Analysis
-        Modify_Toolbar_Button(15, "", 0, False, True, False)
-        Modify_Toolbar_Button(16, "", 0, False, True, False)
-        Modify_Toolbar_Button(17, "", 0, False, True, False)
-        Modify_Toolbar_Button(19, "", 0, False, True, False)
-        Modify_Toolbar_Button(20, "", 0, False, True, False)
-        Modify_Toolbar_Button(21, "", 0, False, True, False)
-        Modify_Toolbar_Button(22, "", 0, False, True, False)
-        Modify_Toolbar_Button(23, "", 0, False, True, False)
-        Modify_Toolbar_Button(25, "", 0, False, True, False)
-        Modify_Toolbar_Combobox(43, False, True)
-        Modify_Toolbar_Combobox(45, False, False)
-        Modify_Toolbar_Combobox(47, False, False)
-        Modify_Toolbar_Combobox(49, False, False)
-        Modify_Toolbar_Combobox(51, False, False)
-        Modify_Toolbar_Combobox(53, False, False)
-        Modify_Toolbar_Combobox(55, False, False)
+        Modify_Toolbar_Button(btnStress_Eff, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnStress_Total, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnStress_Comp, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Total, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Diff, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Comp, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Layer, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Time, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnChart_Results, "", 0, False, True, False)
+        Modify_Toolbar_Combobox(cboMethod, False, True)
+        Modify_Toolbar_Combobox(cboLayer, False, False)
+        Modify_Toolbar_Combobox(cboGroup, False, False)
+        Modify_Toolbar_Combobox(cboXY1, False, False)
+        Modify_Toolbar_Combobox(cboXY2, False, False)
+        Modify_Toolbar_Combobox(cboPeriod1, False, False)
+        Modify_Toolbar_Combobox(cboPeriod2, False, False)
 
     End Sub
 
@@ -223,31 +223,31 @@ Friend Class clsToolBars
                     ' These are the same fixed entry numbers that Disable_All_Results_Buttons
                     ' addresses. Each gets one starting item and its own width.
                     Select Case X
-                        Case 43
+                        Case cboMethod
                             myComboBox(X).Items.Add("Boussinesq")
                             myComboBox(X).Size = New System.Drawing.Size(100 * DPI_Correction, 25)
 
-                        Case 45
+                        Case cboLayer
                             myComboBox(X).Items.Add("All Layers")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 47
+                        Case cboGroup
                             myComboBox(X).Items.Add("All Layers")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 49
+                        Case cboXY1
                             myComboBox(X).Items.Add("(0,0)")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 51
+                        Case cboXY2
                             myComboBox(X).Items.Add("(0,0)")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 53
+                        Case cboPeriod1
                             myComboBox(X).Items.Add("Initial")
                             myComboBox(X).Size = New System.Drawing.Size(90 * DPI_Correction, 25)
 
-                        Case 55
+                        Case cboPeriod2
                             myComboBox(X).Items.Add("Final")
                             myComboBox(X).Size = New System.Drawing.Size(90 * DPI_Correction, 25)
 
@@ -419,7 +419,7 @@ Friend Class clsToolBars
 
         ' The base variable is written on every selection, even when the unit system stays the
         ' same.
-        Call cVariables.Set_Base_Variable(Design_Units.Name, 10, 1, 0, 1)
+        Call cVariables.Set_Base_Variable(Design_Units.Name, kDesign_Units, 1, 0, 1)
 
         If Old_Design_Units <> Design_Units.Name Then 'Units Changed globally change design units
 
