@@ -130,7 +130,7 @@ Public Class clsUser_Data
         ' fill TreeInfo(1) to TreeInfo(3), and Count ends as 3.
         ReDim TreeInfo(RowCount)
         TreeInfo(0).Count = RowCount
-        Dim TreeSize As Integer = CType(cVariables.Get_Base_Variable(5, 1, 0, 1), Integer)
+        Dim TreeSize As Integer = CType(cVariables.Get_Base_Variable(kRelease_Version, 1, 0, 1), Integer)
         Dim dtTree As DataTable = ds.Tables("tTree")
         Dim r As Integer = 0
         For Each dr As DataRow In dtTree.Rows
@@ -147,10 +147,10 @@ Public Class clsUser_Data
             TreeInfo(r).Edit = CType(dr.Item("fEdit"), Boolean)
 
             'Added to force refresh from outdated tTree in .Prj file
-            If TreeInfo(r).GroupID = 401 Then
+            If TreeInfo(r).GroupID = kGroup_MeshXY Then
                 TreeInfo(r).Text = "Mesh Points"
             End If
-            If TreeInfo(r).GroupID = 402 Then
+            If TreeInfo(r).GroupID = kGroup_MeshZ Then
                 TreeInfo(r).Text = "Depth Points"
             End If
 
@@ -196,16 +196,16 @@ Public Class clsUser_Data
         Dim tVarID As Integer = RevVarID(VarID)
 
         Select Case VariableInfo(tVarID).VarType
-            Case 1
+            Case kType_Int32
                 Get_TableID = 1
                 TableName = "tData_Int32"
-            Case 2
+            Case kType_Double
                 Get_TableID = 2
                 TableName = "tData_Double"
-            Case 3
+            Case kType_String
                 Get_TableID = 3
                 TableName = "tData_String"
-            Case 4
+            Case kType_Memo
                 Get_TableID = 4
                 TableName = "tData_Memo"
         End Select
@@ -231,11 +231,11 @@ Public Class clsUser_Data
             ' example, "3.6" becomes 4. For a VarType outside 1 to 4, the function returns True
             ' without writing anything.
             Select Case VarType
-                Case 1
+                Case kType_Int32
                     Value = CLng(Value)
-                Case 2
+                Case kType_Double
                     Value = CDbl(Value)
-                Case 3, 4
+                Case kType_String, kType_Memo
                     Value = CStr(Value)
                 Case Else
                     Exit Function
@@ -325,7 +325,7 @@ Public Class clsUser_Data
 
             Select Case fVarID
                 'Simulation Time Steps
-                Case 753, 764
+                Case kLayer_tv90, kLayer_th90
                     ' Values are clamped to the range 0 to 365000. For example, -5 becomes 0 and
                     ' 400000 becomes 365000.
                     If CType(obj, Double) < 0.0 Then obj = 0
