@@ -24,8 +24,8 @@ Public Class clsMath
     Friend Function Integrate_Point(ByVal GroupID As Integer, ByRef Layer As Integer, ByVal Full_Intg As Boolean) As Double
         'Point load: a small square of side kPoint_Side centred on the point, carrying P / side^2
         Dim Row0(4) As strIntgInfo
-        Dim X As Double = Num(641, GroupID, 1), Y As Double = Num(642, GroupID, 1)
-        Dim P As Double = Num(631, GroupID, 1)
+        Dim X As Double = Num(kLoad_Point_X, GroupID, 1), Y As Double = Num(kLoad_Point_Y, GroupID, 1)
+        Dim P As Double = Num(kLoad_P, GroupID, 1)
         Dim Qo As Double = 0
         '
         Row0(0).nXY = 1
@@ -44,9 +44,9 @@ Public Class clsMath
         'Line load: dL steps (618) along the line. Each segment becomes the box it spans in X and
         'Y (at least kPoint_Side wide, so a line along an axis is a thin ribbon) carrying w * dL.
         Dim Row0(4) As strIntgInfo
-        Dim X1 As Double = Num(643, GroupID, 1), Y1 As Double = Num(644, GroupID, 1)
-        Dim X2 As Double = Num(643, GroupID, 2), Y2 As Double = Num(644, GroupID, 2)
-        Dim w1 As Double = Num(633, GroupID, 1), w2 As Double = Num(633, GroupID, 2)
+        Dim X1 As Double = Num(kLoad_Line_X, GroupID, 1), Y1 As Double = Num(kLoad_Line_Y, GroupID, 1)
+        Dim X2 As Double = Num(kLoad_Line_X, GroupID, 2), Y2 As Double = Num(kLoad_Line_Y, GroupID, 2)
+        Dim w1 As Double = Num(kLoad_Plr, GroupID, 1), w2 As Double = Num(kLoad_Plr, GroupID, 2)
         Dim Length As Double = Dist(X1, Y1, X2, Y2)
         '
         Row0(0).nXY = 2
@@ -55,7 +55,7 @@ Public Class clsMath
         Row0(2).X = To_Units(X2) : Row0(2).Y = To_Units(Y2)
         '
         If Full_Intg And Length > 0 Then
-            Dim N As Integer = Steps(618, GroupID)
+            Dim N As Integer = Steps(kLoad_dL_Steps, GroupID)
             Dim dL As Double = Length / N
             Dim Sx As Double = Math.Max(kPoint_Side, Math.Abs(X2 - X1) / N)
             Dim Sy As Double = Math.Max(kPoint_Side, Math.Abs(Y2 - Y1) / N)
@@ -75,8 +75,8 @@ Public Class clsMath
         'Rectangle: reference point 645/646(1) is the centre, W (624) along X, L (627) along Y.
         'The corner formula is exact for it, so one sub-area is enough.
         Dim Row0(4) As strIntgInfo
-        Dim Xc As Double = Num(645, GroupID, 1), Yc As Double = Num(646, GroupID, 1)
-        Dim W As Double = Math.Abs(Num(624, GroupID)), L As Double = Math.Abs(Num(627, GroupID))
+        Dim Xc As Double = Num(kLoad_Surface_X, GroupID, 1), Yc As Double = Num(kLoad_Surface_Y, GroupID, 1)
+        Dim W As Double = Math.Abs(Num(kLoad_W, GroupID)), L As Double = Math.Abs(Num(kLoad_L, GroupID))
         Dim Qo As Double = 0
         '
         Row0(0).nXY = 4
@@ -106,7 +106,7 @@ Public Class clsMath
         '
         Row0(0).nXY = nVertices
         For k = 1 To nVertices
-            PX(k) = Num(645, GroupID, k) : PY(k) = Num(646, GroupID, k)
+            PX(k) = Num(kLoad_Surface_X, GroupID, k) : PY(k) = Num(kLoad_Surface_Y, GroupID, k)
             Row0(k).X = To_Units(PX(k)) : Row0(k).Y = To_Units(PY(k))
             Row0(0).X += Row0(k).X \ nVertices : Row0(0).Y += Row0(k).Y \ nVertices
         Next
@@ -128,9 +128,9 @@ Public Class clsMath
             For k = 2 To nVertices
                 Ymin = Math.Min(Ymin, PY(k)) : Ymax = Math.Max(Ymax, PY(k))
             Next
-            Dim nY As Integer = Steps(617, GroupID)
+            Dim nY As Integer = Steps(kLoad_dY_Steps, GroupID)
             Dim nX As Integer = 1
-            If Not Uniform Then nX = Steps(616, GroupID)
+            If Not Uniform Then nX = Steps(kLoad_dX_Steps, GroupID)
             Dim j, m, c As Integer
             For j = 1 To nY
                 Dim Ya As Double = Ymin + (Ymax - Ymin) * (j - 1) / nY
@@ -165,8 +165,8 @@ Public Class clsMath
         'Circle: centre 645/646(1), radius 629. dY (617) horizontal strips, each as wide as keeps
         'the exact circle area between its two edges.
         Dim Row0(4) As strIntgInfo
-        Dim Xc As Double = Num(645, GroupID, 1), Yc As Double = Num(646, GroupID, 1)
-        Dim R As Double = Math.Abs(Num(629, GroupID))
+        Dim Xc As Double = Num(kLoad_Surface_X, GroupID, 1), Yc As Double = Num(kLoad_Surface_Y, GroupID, 1)
+        Dim R As Double = Math.Abs(Num(kLoad_Radius, GroupID))
         Dim Qo As Double = 0
         '
         Row0(0).nXY = 2
@@ -176,7 +176,7 @@ Public Class clsMath
         '
         If Full_Intg And R > 0 Then
             Qo = Surface_Pressure(GroupID, Strength, 1)
-            Dim N As Integer = Steps(617, GroupID)
+            Dim N As Integer = Steps(kLoad_dY_Steps, GroupID)
             Dim j As Integer
             For j = 1 To N
                 Dim Ya As Double = -R + 2 * R * (j - 1) / N
@@ -211,7 +211,7 @@ Public Class clsMath
             If Strength <> "" Then
                 Qo = CDbl(Strength)
             ElseIf Not Is_Excavation(GroupID) Then
-                Qo = Num(635, GroupID)
+                Qo = Num(kLoad_Pprcst, GroupID)
             End If
         End If
         Store_Shape(Layer, Row0, Qo)
@@ -229,11 +229,11 @@ Public Class clsMath
         If B = 0 Or L = 0 Or Z <= 0 Then Exit Sub
         Dim m As Double = CDbl(B) / Z, n As Double = CDbl(L) / Z
         Dim m2 As Double = m * m, n2 As Double = n * n
-        If Method = 1 Or Method = 12 Or Method = 123 Then
+        If Method = kCalc_Boussinesq Or Method = 12 Or Method = kCalc_All_Methods Then
             Dim V As Double = Math.Sqrt(m2 + n2 + 1)
             qB = (m * n * (m2 + n2 + 2) / ((m2 + 1) * (n2 + 1) * V) + Math.Atan(m * n / V)) / (2 * Math.PI)
         End If
-        If Method = 2 Or Method = 12 Or Method = 123 Then
+        If Method = kCalc_Westergaard Or Method = 12 Or Method = kCalc_All_Methods Then
             qW = Math.Atan(1 / Math.Sqrt(0.5 * (1 / m2 + 1 / n2) + 0.25 / (m2 * n2))) / (2 * Math.PI)
         End If
     End Sub
@@ -332,10 +332,10 @@ Public Class clsMath
         'vertical face on the axis, the fill on the left of A -> B (crest Bt, toe at Bb).
         'Pressure = density x g x fill height at the distance d from the axis.
         Dim Row0(4) As strIntgInfo
-        Dim Ax As Double = Num(647, GroupID, 1), Ay As Double = Num(648, GroupID, 1)
-        Dim Bx As Double = Num(647, GroupID, 2), By As Double = Num(648, GroupID, 2)
-        Dim Bb As Double = Math.Abs(Num(625, GroupID)), Bt As Double = Math.Abs(Num(626, GroupID))
-        Dim H As Double = Num(628, GroupID)
+        Dim Ax As Double = Num(kLoad_Embk_X, GroupID, 1), Ay As Double = Num(kLoad_Embk_Y, GroupID, 1)
+        Dim Bx As Double = Num(kLoad_Embk_X, GroupID, 2), By As Double = Num(kLoad_Embk_Y, GroupID, 2)
+        Dim Bb As Double = Math.Abs(Num(kLoad_Bb, GroupID)), Bt As Double = Math.Abs(Num(kLoad_Bt, GroupID))
+        Dim H As Double = Num(kLoad_Bh, GroupID)
         Bb = Math.Max(Bb, Bt)
         Dim Length As Double = Dist(Ax, Ay, Bx, By)
         Dim ux As Double = 1, uy As Double = 0
@@ -351,10 +351,10 @@ Public Class clsMath
         Row0(2).X = To_Units(Bx) : Row0(2).Y = To_Units(By)
         '
         If Full_Intg And Length > 0 And Bb > 0 Then
-            Dim q As Double = Num(634, GroupID) * Num(127, 110) * H
+            Dim q As Double = Num(kLoad_Density, GroupID) * Num(kGravity, kGroup_Settings) * H
             If Math.Abs(ux) < 0.000001 Or Math.Abs(uy) < 0.000001 Then
                 'Axis along X or Y: strips parallel to the axis, dL steps (618) across the width
-                Dim N As Integer = Steps(618, GroupID)
+                Dim N As Integer = Steps(kLoad_dL_Steps, GroupID)
                 Dim i As Integer
                 For i = 1 To N
                     Dim da As Double = dR + (dL - dR) * (i - 1) / N, db As Double = dR + (dL - dR) * i / N
@@ -364,7 +364,7 @@ Public Class clsMath
                 Next
             Else
                 'Sloping axis: dX x dY (616 x 617) cells over the footprint box, kept by their centre
-                Dim nXc As Integer = Steps(616, GroupID), nYc As Integer = Steps(617, GroupID)
+                Dim nXc As Integer = Steps(kLoad_dX_Steps, GroupID), nYc As Integer = Steps(kLoad_dY_Steps, GroupID)
                 Dim X0 As Double = Math.Min(Ax, Bx) + Math.Min(dL * nx, dR * nx), Y0 As Double = Math.Min(Ay, By) + Math.Min(dL * ny, dR * ny)
                 Dim sX As Double = (Math.Max(Ax, Bx) + Math.Max(dL * nx, dR * nx) - X0) / nXc, sY As Double = (Math.Max(Ay, By) + Math.Max(dL * ny, dR * ny) - Y0) / nYc
                 Dim i, j As Integer
@@ -451,7 +451,7 @@ Public Class clsMath
         'Excavations pass their unloading pressure in Strength; without it they unload nothing
         If Strength <> "" Then Return CDbl(Strength)
         If Is_Excavation(GroupID) Then Return 0
-        Return Num(632, GroupID, ArrayID)
+        Return Num(kLoad_Ppr, GroupID, ArrayID)
     End Function
 
     Private Function Is_Excavation(ByVal GroupID As Integer) As Boolean
