@@ -32,7 +32,7 @@ Public Class clsSoil_Action
         '   DETERMINE IF LAYER PROPERTY IS INTERPOLATED
         '============================================================
 
-        Step2 = cVariables.Get_Base_Variable(206, GroupID, 0, 1)
+        Step2 = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
 
         ' The exact text of field 206 is compared, so any other wording counts as not
         ' interpolated.
@@ -44,21 +44,21 @@ Public Class clsSoil_Action
         '============================================================
         Cohesion_Input_Janbu = True
         ' Cohesion_Input_Janbu is set here but not read anywhere below in this method.
-        If cVariables.Get_Base_Variable(701, GroupID, 0, 1) <> "Janbu j and modulus number" Then
+        If cVariables.Get_Base_Variable(kLayer_Method, GroupID, 0, 1) <> "Janbu j and modulus number" Then
             Cohesion_Input_Janbu = False
         End If
 
         ' Field 702 is read and converted before any branch runs, so it must hold numeric text
         ' even when VarID is unrelated; CDbl throws on anything else. Both this value and TcPor
         ' are snapshots taken before this call writes anything.
-        CurrentStr = cVariables.Get_Base_Variable(702, GroupID, 0, 1)
+        CurrentStr = cVariables.Get_Base_Variable(kLayer_Janbu_j, GroupID, 0, 1)
         CurrentValue_local = CDbl(CurrentStr)
         TcPor = False
         ' TcPor is True for any value of 703 other than exactly "Non-Linear".
-        If cVariables.Get_Base_Variable(703, GroupID, 0, 1) <> "Non-Linear" Then
+        If cVariables.Get_Base_Variable(kLayer_Response, GroupID, 0, 1) <> "Non-Linear" Then
             TcPor = True
         End If
-        If VarID = 201 Then
+        If VarID = kLayer_Name Then
             UniSettle4.frmTreeGrid.Update_LayerInfo_Array()
         End If
 
@@ -69,7 +69,7 @@ Public Class clsSoil_Action
             ' When 709 or 710 is raised above its partner 740 or 741 (VarID + 31), the partner is
             ' pulled up to match. Example: 709 = 8 and 740 = 5 gives 740 = 8, and "740|" and "8|"
             ' are appended.
-            Case 709, 710
+            Case kLayer_mi_top, kLayer_mi_bot
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID + 31, GroupID, 0, 1)
                 If CDbl(CurrentStr) < CDbl(NewStr) Then
@@ -83,7 +83,7 @@ Public Class clsSoil_Action
         Select Case VarID
             ' This is the mirror rule: lowering 740 or 741 below 709 or 710 pulls that field down
             ' to the new value.
-            Case 740, 741
+            Case kLayer_mir_top, kLayer_mir_bot
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID - 31, GroupID, 0, 1)
                 If CDbl(NewStr) < CDbl(CurrentStr) Then
@@ -97,7 +97,7 @@ Public Class clsSoil_Action
         Select Case VarID
             ' This pair is linked by an offset of 27: 715 and 716 against 742 and 743, using the
             ' same raise-the-partner rule as above.
-            Case 715, 716
+            Case kLayer_Ei_top, kLayer_Ei_bot
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID + 27, GroupID, 0, 1)
                 If CDbl(CurrentStr) < CDbl(NewStr) Then
@@ -111,7 +111,7 @@ Public Class clsSoil_Action
         Select Case VarID
             ' Lowering 742 or 743 below 715 or 716 pulls the lower field down, so the 27-apart
             ' pair keeps its order from either side.
-            Case 742, 743
+            Case kLayer_Eir_top, kLayer_Eir_bot
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID - 27, GroupID, 0, 1)
                 If CDbl(NewStr) < CDbl(CurrentStr) Then
@@ -126,9 +126,9 @@ Public Class clsSoil_Action
         Select Case VarID
             ' These pairs are linked by an offset of 2, so 711 pairs with 713, 712 with 714, 717
             ' with 719, and 718 with 720. Example: 711 = 5 and 713 = 3 gives 713 = 5.
-            Case 711, 712, _
-            717, _
-            718
+            Case kLayer_mc_top, kLayer_mc_bot, _
+            kLayer_Ec_top, _
+            kLayer_Ec_bot
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID + 2, GroupID, 0, 1)
                 If CDbl(CurrentStr) < CDbl(NewStr) Then
@@ -143,9 +143,9 @@ Public Class clsSoil_Action
             ' This is the reverse direction for the same pairs: if 711 is above the newly edited
             ' 713, 711 is lowered to 713's value. Either way the lower-numbered field ends up no
             ' greater than its partner.
-            Case 713, 714, _
-            719, _
-            720
+            Case kLayer_mr_top, kLayer_mr_bot, _
+            kLayer_Er_top, _
+            kLayer_Er_bot
                 CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 NewStr = cVariables.Get_Base_Variable(VarID - 2, GroupID, 0, 1)
                 If CDbl(NewStr) > CDbl(CurrentStr) Then
@@ -158,7 +158,7 @@ Public Class clsSoil_Action
         Select Case VarID
             ' This pair runs the other way: 725 must not exceed 723. Editing 723 below 725 lowers
             ' 725 to match.
-            Case 723, 724
+            Case kLayer_Index_Cc_top, kLayer_Index_Cc_bot
                 CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 NewStr = cVariables.Get_Base_Variable(VarID + 2, GroupID, 0, 1)
                 If CDbl(NewStr) > CDbl(CurrentStr) Then
@@ -172,7 +172,7 @@ Public Class clsSoil_Action
         Select Case VarID
             ' Editing 725 above 723 raises 723 to 725's value, so 723 stays at or above 725 from
             ' both sides.
-            Case 725, 726
+            Case kLayer_Index_Ccr_top, kLayer_Index_Ccr_bot
                 CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 NewStr = cVariables.Get_Base_Variable(VarID - 2, GroupID, 0, 1)
                 If CDbl(NewStr) < CDbl(CurrentStr) Then
@@ -193,13 +193,13 @@ Public Class clsSoil_Action
             ' top value even though 740 may already have been adjusted. Example: editing 207 to 12
             ' writes 208 = 12.
             Select Case VarID
-                Case 207, 209, _
-                705, 707, _
-                709, 711, _
-                713, 715, _
-                717, 719, _
-                723, 725, _
-                740, 742
+                Case kLayer_Density_top, kLayer_e0_top, _
+                kLayer_OCR_top, kLayer_Margin_top, _
+                kLayer_mi_top, kLayer_mc_top, _
+                kLayer_mr_top, kLayer_Ei_top, _
+                kLayer_Ec_top, kLayer_Er_top, _
+                kLayer_Index_Cc_top, kLayer_Index_Ccr_top, _
+                kLayer_mir_top, kLayer_Eir_top
                     CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                     cVariables.Set_Base_Variable(CurrentStr, VarID + 1, GroupID, 0, 1)  '//give Top value to Bot value
                     VarIDList = VarIDList & CStr(VarID + 1) & sep
@@ -217,69 +217,69 @@ Public Class clsSoil_Action
         '       If current variable = z_bot Then
         '         UPDATE thickness = (z_bot - z_top)
         '===========================================================================================
-        If VarID = 203 Then
+        If VarID = kLayer_Thickness Then
             ' After a thickness (203) change, fields 204 and 205 are read only after
             ' Update_LayerInfo_Array runs. Whatever that call leaves in them is what gets
             ' reported.
             UniSettle4.frmTreeGrid.Update_LayerInfo_Array()
 
-            CurrentStr = cVariables.Get_Base_Variable(204, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(204) & sep
+            CurrentStr = cVariables.Get_Base_Variable(kLayer_Depth_top, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Depth_top) & sep
             ValueList = ValueList & CurrentStr & sep    'update ztop()
 
-            CurrentStr = cVariables.Get_Base_Variable(205, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(205) & sep
+            CurrentStr = cVariables.Get_Base_Variable(kLayer_Depth_bot, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Depth_bot) & sep
             ValueList = ValueList & CurrentStr & sep    'update zbot()
 
         End If
 
-        If VarID = 205 Then
+        If VarID = kLayer_Depth_bot Then
             Dim z_top As Double
             Dim z_bot As Double
             Dim thick As Double
 
-            z_top = CDbl(cVariables.Get_Base_Variable(204, GroupID, 0, 1))
-            z_bot = CDbl(cVariables.Get_Base_Variable(205, GroupID, 0, 1))
+            z_top = CDbl(cVariables.Get_Base_Variable(kLayer_Depth_top, GroupID, 0, 1))
+            z_bot = CDbl(cVariables.Get_Base_Variable(kLayer_Depth_bot, GroupID, 0, 1))
 
             ' The thickness is z_bot minus z_top, with negatives clamped to zero. Example: z_top 2
             ' and z_bot 5 give 3, while z_bot 1 gives 0. Only 203 is written here.
             thick = z_bot - z_top
             If thick < 0.0 Then thick = 0.0
 
-            cVariables.Set_Base_Variable(thick, 203, GroupID, 0, 1)
+            cVariables.Set_Base_Variable(thick, kLayer_Thickness, GroupID, 0, 1)
 
             ' Update_LayerInfo_Array is called after the new thickness is stored. Then 203, 204
             ' and 205 are all read back and reported in that order.
             Call UniSettle4.frmTreeGrid.Update_LayerInfo_Array()
 
-            CurrentStr = cVariables.Get_Base_Variable(203, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(203) & sep
+            CurrentStr = cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Thickness) & sep
             ValueList = ValueList & CurrentStr & sep    'update thickness()
 
-            CurrentStr = cVariables.Get_Base_Variable(204, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(204) & sep
+            CurrentStr = cVariables.Get_Base_Variable(kLayer_Depth_top, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Depth_top) & sep
             ValueList = ValueList & CurrentStr & sep    'update ztop()
 
-            CurrentStr = cVariables.Get_Base_Variable(205, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(205) & sep
+            CurrentStr = cVariables.Get_Base_Variable(kLayer_Depth_bot, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Depth_bot) & sep
             ValueList = ValueList & CurrentStr & sep    'update zbot()
         End If
 
         ' This uses the 702 value read at the top of the method. Exactly 1.0 maps 703 to "Linear",
         ' and any other number maps it to "Non-Linear".
-        If VarID = 702 Then
+        If VarID = kLayer_Janbu_j Then
             NewStr = "Non-Linear"
             If CurrentValue_local = 1.0 Then
                 NewStr = "Linear"
             End If
-            cVariables.Set_Base_Variable(NewStr, 703, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(703) & sep
+            cVariables.Set_Base_Variable(NewStr, kLayer_Response, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Response) & sep
             ValueList = ValueList & NewStr & sep
 
         End If
 
         '=======================================================
-        If VarID = 703 Then
+        If VarID = kLayer_Response Then
             NewStr = CStr(0)
             ' This is the inverse of the 702 rule: 702 becomes 1 when 703 is anything but
             ' "Non-Linear", and 0 otherwise. The two branches keep the two fields in agreement
@@ -287,8 +287,8 @@ Public Class clsSoil_Action
             If TcPor = True Then
                 NewStr = CStr(1)
             End If
-            cVariables.Set_Base_Variable(NewStr, 702, GroupID, 0, 1)
-            VarIDList = VarIDList & CStr(702) & sep
+            cVariables.Set_Base_Variable(NewStr, kLayer_Janbu_j, GroupID, 0, 1)
+            VarIDList = VarIDList & CStr(kLayer_Janbu_j) & sep
             ValueList = ValueList & NewStr & sep
         End If
         '=====================================================
@@ -302,53 +302,53 @@ Public Class clsSoil_Action
             ' A change to 205, 203, 751 or 752 recomputes 753 from 203, 752 and the spacer. 752 is
             ' floored at 0.001 to avoid dividing by zero. Example: 751 "Double", 203 = 4 and 752 =
             ' 0.5 give 0.848*(4/2)^2/0.5 = 6.784, then 6.784*1e8/86400 ≈ 7851.85.
-            Case 205, 203, 751, 752
+            Case kLayer_Depth_bot, kLayer_Thickness, kLayer_Drainage_Hdr, kLayer_Cv
 
                 Dim spacer, nulls As Integer
                 Dim eoed1_kpa, k_ft_day, gammaf_kN As Double
 
                 spacer = 1
-                Step2 = cVariables.Get_Base_Variable(751, GroupID, 0, 1)
+                Step2 = cVariables.Get_Base_Variable(kLayer_Drainage_Hdr, GroupID, 0, 1)
                 ' Only the exact text "Double" halves the 203 value in the formula; any other
                 ' choice uses a divisor of 1.
                 If Step2 = "Double" Then
                     spacer = 2
                 End If
 
-                eoed1_kpa = CDbl(cVariables.Get_Base_Variable(203, GroupID, 0, 1))
-                k_ft_day = CDbl(cVariables.Get_Base_Variable(752, GroupID, 0, 1))
+                eoed1_kpa = CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1))
+                k_ft_day = CDbl(cVariables.Get_Base_Variable(kLayer_Cv, GroupID, 0, 1))
                 If k_ft_day < 0.001 Then k_ft_day = 0.001
 
-                test = (0.848 * ((eoed1_kpa / spacer) ^ 2) / k_ft_day)
+                test = (kTv90_Factor * ((eoed1_kpa / spacer) ^ 2) / k_ft_day)
                 NewValue_locale = CStr((test * 100000000.0) / (86400.0))
 
-                cVariables.Set_Base_Variable(NewValue_locale, 753, GroupID, 0, 1)
+                cVariables.Set_Base_Variable(NewValue_locale, kLayer_tv90, GroupID, 0, 1)
 
-                VarIDList = VarIDList & CStr(753) & sep
+                VarIDList = VarIDList & CStr(kLayer_tv90) & sep
                 ValueList = ValueList & NewValue_locale & sep
 
             ' Editing 753 goes the other way and writes 752. The same squared term is divided by
             ' the 753 value, which is floored at 0.1, then scaled by 1e8/86400.
-            Case 753
+            Case kLayer_tv90
                 Dim spacer, nulls As Integer
                 Dim eoed1_kpa, gammaf_kN As Double
 
                 spacer = 1
-                Step2 = cVariables.Get_Base_Variable(751, GroupID, 0, 1)
+                Step2 = cVariables.Get_Base_Variable(kLayer_Drainage_Hdr, GroupID, 0, 1)
                 If Step2 = "Double" Then
                     spacer = 2
                 End If
 
-                eoed1_kpa = CDbl(cVariables.Get_Base_Variable(203, GroupID, 0, 1))
-                gammaf_kN = CDbl(cVariables.Get_Base_Variable(753, GroupID, 0, 1))
+                eoed1_kpa = CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1))
+                gammaf_kN = CDbl(cVariables.Get_Base_Variable(kLayer_tv90, GroupID, 0, 1))
                 If gammaf_kN < 0.1 Then gammaf_kN = 0.1
 
-                test = (0.848 * ((eoed1_kpa / spacer) ^ 2) / gammaf_kN)
+                test = (kTv90_Factor * ((eoed1_kpa / spacer) ^ 2) / gammaf_kN)
                 NewValue_locale = CStr((test * 100000000.0) / (86400.0))
 
-                cVariables.Set_Base_Variable(NewValue_locale, 752, GroupID, 0, 1)
+                cVariables.Set_Base_Variable(NewValue_locale, kLayer_Cv, GroupID, 0, 1)
 
-                VarIDList = VarIDList & CStr(752) & sep
+                VarIDList = VarIDList & CStr(kLayer_Cv) & sep
                 ValueList = ValueList & NewValue_locale & sep
 
         End Select
@@ -365,10 +365,10 @@ Public Class clsSoil_Action
             ' Editing 762 recomputes 764 from the global values 141 and 142, which are always read
             ' from group 110 and not from the layer's own group. Zero or negative inputs fall back
             ' to 1.0, and 762 is floored at 1e-8.
-            Case 762
-                DTr = CDbl(cVariables.Get_Base_Variable(141, 110, 0, 1))
-                Drw = CDbl(cVariables.Get_Base_Variable(142, 110, 0, 1))
-                Ch_m2_day = CDbl(cVariables.Get_Base_Variable(762, GroupID, 0, 1))
+            Case kLayer_Ch
+                DTr = CDbl(cVariables.Get_Base_Variable(kDrain_Diam, kGroup_Settings, 0, 1))
+                Drw = CDbl(cVariables.Get_Base_Variable(kDrain_Zone, kGroup_Settings, 0, 1))
+                Ch_m2_day = CDbl(cVariables.Get_Base_Variable(kLayer_Ch, GroupID, 0, 1))
                 If DTr <= 0.0 Then DTr = 1.0
                 If Drw <= 0.0 Then Drw = 1.0
                 If Ch_m2_day < 0.00000001 Then Ch_m2_day = 0.00000001
@@ -384,18 +384,18 @@ Public Class clsSoil_Action
                 ' The value is scaled by 100/86400 before storing, so the example's 2.93 is stored
                 ' as about 0.00339.
                 NewValue_locale = CStr((DT_days * 100.0) / (24.0 * 60.0 * 60.0))
-                cVariables.Set_Base_Variable(NewValue_locale, 764, GroupID, 0, 1)
+                cVariables.Set_Base_Variable(NewValue_locale, kLayer_th90, GroupID, 0, 1)
 
-                VarIDList = VarIDList & CStr(764) & sep
+                VarIDList = VarIDList & CStr(kLayer_th90) & sep
                 ValueList = ValueList & NewValue_locale & sep
 
             ' Editing 764 writes 762 using the same expression with the roles of 762 and 764
             ' swapped. 764 is floored at 0.1, and a negative result again becomes 0 before the
             ' same 100/86400 scaling.
-            Case 764
-                DTr = CDbl(cVariables.Get_Base_Variable(141, 110, 0, 1))
-                Drw = CDbl(cVariables.Get_Base_Variable(142, 110, 0, 1))
-                DT_days = CDbl(cVariables.Get_Base_Variable(764, GroupID, 0, 1))
+            Case kLayer_th90
+                DTr = CDbl(cVariables.Get_Base_Variable(kDrain_Diam, kGroup_Settings, 0, 1))
+                Drw = CDbl(cVariables.Get_Base_Variable(kDrain_Zone, kGroup_Settings, 0, 1))
+                DT_days = CDbl(cVariables.Get_Base_Variable(kLayer_th90, GroupID, 0, 1))
                 If DTr <= 0.0 Then DTr = 1.0
                 If Drw <= 0.0 Then Drw = 1.0
                 If DT_days <= 0.1 Then DT_days = 0.1
@@ -404,9 +404,9 @@ Public Class clsSoil_Action
                 If Ch_m2_day < 0.0 Then Ch_m2_day = 0.0
 
                 NewValue_locale = CStr((Ch_m2_day * 100.0) / (24.0 * 60.0 * 60.0))
-                cVariables.Set_Base_Variable(NewValue_locale, 762, GroupID, 0, 1)
+                cVariables.Set_Base_Variable(NewValue_locale, kLayer_Ch, GroupID, 0, 1)
 
-                VarIDList = VarIDList & CStr(762) & sep
+                VarIDList = VarIDList & CStr(kLayer_Ch) & sep
                 ValueList = ValueList & NewValue_locale & sep
 
         End Select
@@ -426,7 +426,7 @@ Public Class clsSoil_Action
         Dim Hide As String = ""
         Dim step2, Cohesion_Input_Janbu As String
 
-        Col = 6
+        Col = kfrmLayer
 
         ' Entry 0 of the column carries the count, so rows run from 1 to that count.
         For Row = 1 To InputInfo(Col, 0).Count
@@ -440,7 +440,7 @@ Public Class clsSoil_Action
         '       determine if layer property is Interpolated
         '=====================================================
         InterpolateChoice = True
-        step2 = cVariables.Get_Base_Variable(206, GroupID, 0, 1)
+        step2 = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
 
         ' The flag here means the opposite of Layer_Action's: it stays True, and the listed inputs
         ' are hidden, whenever 206 is anything other than the interpolate option.
@@ -459,7 +459,7 @@ Public Class clsSoil_Action
         '============================================================
         '       Janbu j and modulus number
         '============================================================
-        Cohesion_Input_Janbu = cVariables.Get_Base_Variable(701, GroupID, 0, 1)
+        Cohesion_Input_Janbu = cVariables.Get_Base_Variable(kLayer_Method, GroupID, 0, 1)
 
         ' The Janbu choice hides one group of inputs and the other choice hides the complementary
         ' group. The two groups never overlap here, though later rules may add to either.
@@ -487,7 +487,7 @@ Public Class clsSoil_Action
         If Not JanbuExists Then
             ' The 703 check only applies outside the Janbu choice. "Linear" hides 1723-1726, and
             ' every other value, including an empty one, hides 1717-1720.
-            step2 = cVariables.Get_Base_Variable(703, GroupID, 0, 1)
+            step2 = cVariables.Get_Base_Variable(kLayer_Response, GroupID, 0, 1)
             If step2 = "Linear" Then
                 Hide = Hide & "1723|1724|1725|1726|"
             Else
@@ -499,7 +499,7 @@ Public Class clsSoil_Action
         '-----------------------------
         ' Determine overconsolidation method
         '-----------------------------
-        step2 = cVariables.Get_Base_Variable(704, GroupID, 0, 1)
+        step2 = cVariables.Get_Base_Variable(kLayer_Preconsolidation, GroupID, 0, 1)
 
         ' Exactly one of the two pairs is hidden on every call, because any text other than the
         ' OCR option falls to the Else.
@@ -512,7 +512,7 @@ Public Class clsSoil_Action
         '------------------------------------------
         '   Hide if the ww method is chosen
         '------------------------------------------
-        step2 = cVariables.Get_Base_Variable(765, GroupID, 0, 1)
+        step2 = cVariables.Get_Base_Variable(kLayer_Drainage_Type, GroupID, 0, 1)
 
         ' Only these three exact texts hide anything; any other value of 765 leaves both the
         ' 1751-1756 and the 1762-1764 groups visible.
@@ -562,8 +562,8 @@ Public Class clsSoil_Action
         Dim NewValue_locale As String
 
         ' The group-110 values 141 and 142 are read once and shared by every layer in the loop.
-        DTr = CDbl(cVariables.Get_Base_Variable(141, 110, 0, 1))
-        Drw = CDbl(cVariables.Get_Base_Variable(142, 110, 0, 1))
+        DTr = CDbl(cVariables.Get_Base_Variable(kDrain_Diam, kGroup_Settings, 0, 1))
+        Drw = CDbl(cVariables.Get_Base_Variable(kDrain_Zone, kGroup_Settings, 0, 1))
         If DTr <= 0.0 Then DTr = 1.0
         If Drw <= 0.0 Then Drw = 1.0
 
@@ -571,14 +571,14 @@ Public Class clsSoil_Action
         ' group to read and write.
         For i = 1 To LayerInfo(0).Count
             group = LayerInfo(i).GroupID
-            Ch_m2_day = CDbl(cVariables.Get_Base_Variable(762, group, 0, 1))
+            Ch_m2_day = CDbl(cVariables.Get_Base_Variable(kLayer_Ch, group, 0, 1))
             If Ch_m2_day < 0.00000001 Then Ch_m2_day = 0.00000001
 
             DT_days = ((Drw ^ 2) / 8.0 / Ch_m2_day) * (Math.Log(Drw / DTr) - 0.75) * (Math.Log(10.0))
             If DT_days < 0.0 Then DT_days = 0.0
 
             NewValue_locale = CStr((DT_days * 100.0) / (24.0 * 60.0 * 60.0))
-            cVariables.Set_Base_Variable(NewValue_locale, 764, group, 0, 1)
+            cVariables.Set_Base_Variable(NewValue_locale, kLayer_th90, group, 0, 1)
 
         Next
 
