@@ -213,7 +213,6 @@ Public Class clsForm_Action
     ''' validation, and an unknown Action falls to Case Else and changes nothing.
     ''' </summary>
     Friend Sub Refresh_Forms(ByVal Action As String, Optional ByVal ActionID As Integer = 0)
-        Dim blnCheck As Boolean
         Select Case Action
             Case "Units" 'Possible event
                 ' A unit change refreshes every data window except frmInfo and frmCad, whatever
@@ -378,8 +377,7 @@ Public Class clsForm_Action
                 ' Output option changes refresh anything only when Validate_Output_Options accepts
                 ' the Action and ActionID pair. A rejected change leaves every window, the chart
                 ' included, as it was.
-                blnCheck = cOutput_Options.Validate_Output_Options(Action, ActionID)
-                If blnCheck = True Then
+                If cOutput_Options.Validate_Output_Options(Action, ActionID) Then
 
                     ' Each option refreshes its own set of windows. For example, Action "XY2" with
                     ' an accepted ActionID refreshes frmSettlDiff and then frmChart, and nothing
