@@ -323,9 +323,7 @@ Friend Class clsToolBars
 
     Private Sub Button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim MyToolBarButton As New Windows.Forms.ToolStripButton
-        ' The cast replaces the instance just created, so only the clicked button is used.
-        MyToolBarButton = CType(sender, Windows.Forms.ToolStripButton)
+        Dim MyToolBarButton As Windows.Forms.ToolStripButton = CType(sender, Windows.Forms.ToolStripButton)
         ' Disabling the button while its action runs stops a second click from starting the action
         ' again. Afterwards the button is re-enabled, whatever the action set its Enabled state
         ' to.
@@ -347,8 +345,7 @@ Friend Class clsToolBars
         frmWait.Show_Form()
         My.Application.DoEvents()
 
-        Dim comboBox As New ToolStripComboBox
-        comboBox = CType(sender, ToolStripComboBox)
+        Dim comboBox As ToolStripComboBox = CType(sender, ToolStripComboBox)
         Dim SelectedIndex As Integer = comboBox.SelectedIndex
 
         ' Forms are refreshed by the list's Name and its new index, so each list's configured Name
@@ -456,16 +453,16 @@ Friend Class clsToolBars
 
             ' Both strips are read, so both must exist. Tag.ToString needs every item to carry a
             ' Tag, and Build_Toolbars sets one on every item type it creates.
-            For Each MyToolbarButtons As ToolStripItem In Toolbar(X).Items
+            For Each Item As ToolStripItem In Toolbar(X).Items
 
                 Dim Toolbar_Info As String = ""
 
-                Toolbar_Info &= MyToolbarButtons.Tag.ToString & ": "
-                Toolbar_Info &= MyToolbarButtons.Name & ": "
-                Toolbar_Info &= MyToolbarButtons.Text
+                Toolbar_Info &= Item.Tag.ToString & ": "
+                Toolbar_Info &= Item.Name & ": "
+                Toolbar_Info &= Item.Text
 
                 myButtonList.Add(Toolbar_Info)
-            Next MyToolbarButtons
+            Next Item
 
         Next X
 
@@ -475,19 +472,19 @@ Friend Class clsToolBars
 
         Get_Toolbarbutton_List()
 
-        Dim X_String As String = ""
+        Dim Info_Text As String = ""
         ' The header columns follow the Tag format "entry|toolbar|mode", then the item's Name and
         ' Text.
-        X_String &= "Toolbars Info > ID|TOOLBAR|MODE: NAME: TEXT" & vbNewLine
-        X_String &= "---------------------------------------------------------------" & vbNewLine
-        Dim MyToolbarButtons As Object
-        For Each MyToolbarButtons In myButtonList
-            X_String &= (MyToolbarButtons.ToString & vbNewLine)
-        Next MyToolbarButtons
+        Info_Text &= "Toolbars Info > ID|TOOLBAR|MODE: NAME: TEXT" & vbNewLine
+        Info_Text &= "---------------------------------------------------------------" & vbNewLine
+        Dim Toolbar_Info As Object
+        For Each Toolbar_Info In myButtonList
+            Info_Text &= (Toolbar_Info.ToString & vbNewLine)
+        Next Toolbar_Info
 
-        X_String &= vbNewLine
-        X_String &= "LIST ALSO DISPLAYED IN IMMEDIATE WINDOW"
-        MessageBox.Show(X_String, "Toolbars Info")
+        Info_Text &= vbNewLine
+        Info_Text &= "LIST ALSO DISPLAYED IN IMMEDIATE WINDOW"
+        MessageBox.Show(Info_Text, "Toolbars Info")
 
     End Sub
 
