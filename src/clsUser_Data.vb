@@ -130,7 +130,7 @@ Public Class clsUser_Data
         ' fill TreeInfo(1) to TreeInfo(3), and Count ends as 3.
         ReDim TreeInfo(RowCount)
         TreeInfo(0).Count = RowCount
-        Dim TreeSize As Integer = CType(cVariables.Get_Base_Variable(kRelease_Version, 1, 0, 1), Integer)
+        Dim Release_Version As Integer = CType(cVariables.Get_Base_Variable(kRelease_Version, 1, 0, 1), Integer)
         Dim dtTree As DataTable = ds.Tables("tTree")
         Dim r As Integer = 0
         For Each dr As DataRow In dtTree.Rows
@@ -294,9 +294,6 @@ Public Class clsUser_Data
     Friend Function Get_Data_From_tData(ByVal fVarID As Integer, ByVal fGroupID As Integer, ByVal fArrayID As Integer) As String
         Dim obj As Object
         Try
-            Dim tfVarID As Integer = RevVarID(fVarID)
-            Dim VarType As Integer = VariableInfo(tfVarID).VarType
-
             Dim TableName As String = ""
             Dim TableID As Integer = Get_TableID(fVarID, TableName)
             Dim RowFilter As String
