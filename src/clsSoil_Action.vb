@@ -18,13 +18,13 @@ Public Class clsSoil_Action
         ' Zero or negative IDs are ignored, and nothing is appended to the lists.
         If VarID <= 0 Then Return
 
-        Dim Step2, NewValue_local, NewStr, CurrentStr, NewValue_locale As String
+        Dim Selection, NewStr, CurrentStr, NewValue_locale As String
         Dim CurrentValue_local As Double
-        Dim test As Double
+        Dim Result As Double
         Dim sep As String = "|"
         Dim InterpolateChoice As Boolean = False
         Dim Cohesion_Input_Janbu As Boolean
-        Dim TcPor As Boolean
+        Dim Linear_Response As Boolean
 
         NewStr = ""
 
@@ -32,11 +32,11 @@ Public Class clsSoil_Action
         '   DETERMINE IF LAYER PROPERTY IS INTERPOLATED
         '============================================================
 
-        Step2 = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
+        Selection = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
 
         ' The exact text of field 206 is compared, so any other wording counts as not
         ' interpolated.
-        If Step2 = "Interpolate between top and bottom" Then
+        If Selection = "Interpolate between top and bottom" Then
             InterpolateChoice = True
         End If
         '============================================================
@@ -49,14 +49,14 @@ Public Class clsSoil_Action
         End If
 
         ' Field 702 is read and converted before any branch runs, so it must hold numeric text
-        ' even when VarID is unrelated; CDbl throws on anything else. Both this value and TcPor
-        ' are snapshots taken before this call writes anything.
+        ' even when VarID is unrelated; CDbl throws on anything else. Both this value and
+        ' Linear_Response are snapshots taken before this call writes anything.
         CurrentStr = cVariables.Get_Base_Variable(kLayer_Janbu_j, GroupID, 0, 1)
         CurrentValue_local = CDbl(CurrentStr)
-        TcPor = False
-        ' TcPor is True for any value of 703 other than exactly "Non-Linear".
+        Linear_Response = False
+        ' Linear_Response is True for any value of 703 other than exactly "Non-Linear".
         If cVariables.Get_Base_Variable(kLayer_Response, GroupID, 0, 1) <> "Non-Linear" Then
-            TcPor = True
+            Linear_Response = True
         End If
         If VarID = kLayer_Name Then
             UniSettle4.frmTreeGrid.Update_LayerInfo_Array()
@@ -73,10 +73,9 @@ Public Class clsSoil_Action
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID + 31, GroupID, 0, 1)
                 If CDbl(CurrentStr) < CDbl(NewStr) Then
-                    NewValue_local = NewStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID + 31, GroupID, 0, 1)  '//give min value to max value
+                    cVariables.Set_Base_Variable(NewStr, VarID + 31, GroupID, 0, 1)  '//give min value to max value
                     VarIDList = VarIDList & CStr(VarID + 31) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & NewStr & sep
                 End If
         End Select
 
@@ -87,10 +86,9 @@ Public Class clsSoil_Action
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID - 31, GroupID, 0, 1)
                 If CDbl(NewStr) < CDbl(CurrentStr) Then
-                    NewValue_local = NewStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID - 31, GroupID, 0, 1)  '//give min value to max value
+                    cVariables.Set_Base_Variable(NewStr, VarID - 31, GroupID, 0, 1)  '//give min value to max value
                     VarIDList = VarIDList & CStr(VarID - 31) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & NewStr & sep
                 End If
         End Select
 
@@ -101,10 +99,9 @@ Public Class clsSoil_Action
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID + 27, GroupID, 0, 1)
                 If CDbl(CurrentStr) < CDbl(NewStr) Then
-                    NewValue_local = NewStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID + 27, GroupID, 0, 1)  '//give min value to max value
+                    cVariables.Set_Base_Variable(NewStr, VarID + 27, GroupID, 0, 1)  '//give min value to max value
                     VarIDList = VarIDList & CStr(VarID + 27) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & NewStr & sep
                 End If
         End Select
 
@@ -115,10 +112,9 @@ Public Class clsSoil_Action
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID - 27, GroupID, 0, 1)
                 If CDbl(NewStr) < CDbl(CurrentStr) Then
-                    NewValue_local = NewStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID - 27, GroupID, 0, 1)  '//give min value to max value
+                    cVariables.Set_Base_Variable(NewStr, VarID - 27, GroupID, 0, 1)  '//give min value to max value
                     VarIDList = VarIDList & CStr(VarID - 27) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & NewStr & sep
                 End If
         End Select
 
@@ -132,10 +128,9 @@ Public Class clsSoil_Action
                 NewStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 CurrentStr = cVariables.Get_Base_Variable(VarID + 2, GroupID, 0, 1)
                 If CDbl(CurrentStr) < CDbl(NewStr) Then
-                    NewValue_local = NewStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID + 2, GroupID, 0, 1)  '//give min value to max value
+                    cVariables.Set_Base_Variable(NewStr, VarID + 2, GroupID, 0, 1)  '//give min value to max value
                     VarIDList = VarIDList & CStr(VarID + 2) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & NewStr & sep
                 End If
         End Select
 
@@ -149,10 +144,9 @@ Public Class clsSoil_Action
                 CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 NewStr = cVariables.Get_Base_Variable(VarID - 2, GroupID, 0, 1)
                 If CDbl(NewStr) > CDbl(CurrentStr) Then
-                    NewValue_local = CurrentStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID - 2, GroupID, 0, 1)  '//give max value to min value
+                    cVariables.Set_Base_Variable(CurrentStr, VarID - 2, GroupID, 0, 1)  '//give max value to min value
                     VarIDList = VarIDList & CStr(VarID - 2) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & CurrentStr & sep
                 End If
         End Select
         Select Case VarID
@@ -162,10 +156,9 @@ Public Class clsSoil_Action
                 CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 NewStr = cVariables.Get_Base_Variable(VarID + 2, GroupID, 0, 1)
                 If CDbl(NewStr) > CDbl(CurrentStr) Then
-                    NewValue_local = CurrentStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID + 2, GroupID, 0, 1)  '//give max value to min value
+                    cVariables.Set_Base_Variable(CurrentStr, VarID + 2, GroupID, 0, 1)  '//give max value to min value
                     VarIDList = VarIDList & CStr(VarID + 2) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & CurrentStr & sep
                 End If
         End Select
 
@@ -176,10 +169,9 @@ Public Class clsSoil_Action
                 CurrentStr = cVariables.Get_Base_Variable(VarID, GroupID, 0, 1)
                 NewStr = cVariables.Get_Base_Variable(VarID - 2, GroupID, 0, 1)
                 If CDbl(NewStr) < CDbl(CurrentStr) Then
-                    NewValue_local = CurrentStr
-                    cVariables.Set_Base_Variable(NewValue_local, VarID - 2, GroupID, 0, 1)
+                    cVariables.Set_Base_Variable(CurrentStr, VarID - 2, GroupID, 0, 1)
                     VarIDList = VarIDList & CStr(VarID - 2) & sep
-                    ValueList = ValueList & NewValue_local & sep
+                    ValueList = ValueList & CurrentStr & sep
                 End If
         End Select
 
@@ -284,7 +276,7 @@ Public Class clsSoil_Action
             ' This is the inverse of the 702 rule: 702 becomes 1 when 703 is anything but
             ' "Non-Linear", and 0 otherwise. The two branches keep the two fields in agreement
             ' whichever one the user edits.
-            If TcPor = True Then
+            If Linear_Response = True Then
                 NewStr = CStr(1)
             End If
             cVariables.Set_Base_Variable(NewStr, kLayer_Janbu_j, GroupID, 0, 1)
@@ -293,34 +285,34 @@ Public Class clsSoil_Action
         End If
         '=====================================================
         '
-        '   Update Cv_Top using k_ft_day, eoed1_kpa and gammaf_kN
+        '   Update Cv_Top using Cv, Thickness and tv90
         '
         '    Cv Units = %FT^2/DAY
         '
         '=====================================================
         Select Case VarID
-            ' A change to 205, 203, 751 or 752 recomputes 753 from 203, 752 and the spacer. 752 is
-            ' floored at 0.001 to avoid dividing by zero. Example: 751 "Double", 203 = 4 and 752 =
+            ' A change to 205, 203, 751 or 752 recomputes 753 from 203, 752 and Drainage_Faces. 752
+            ' is floored at 0.001 to avoid dividing by zero. Example: 751 "Double", 203 = 4 and 752 =
             ' 0.5 give 0.848*(4/2)^2/0.5 = 6.784, then 6.784*1e8/86400 ≈ 7851.85.
             Case kLayer_Depth_bot, kLayer_Thickness, kLayer_Drainage_Hdr, kLayer_Cv
 
-                Dim spacer, nulls As Integer
-                Dim eoed1_kpa, k_ft_day, gammaf_kN As Double
+                Dim Drainage_Faces As Integer
+                Dim Thickness, Cv As Double
 
-                spacer = 1
-                Step2 = cVariables.Get_Base_Variable(kLayer_Drainage_Hdr, GroupID, 0, 1)
+                Drainage_Faces = 1
+                Selection = cVariables.Get_Base_Variable(kLayer_Drainage_Hdr, GroupID, 0, 1)
                 ' Only the exact text "Double" halves the 203 value in the formula; any other
                 ' choice uses a divisor of 1.
-                If Step2 = "Double" Then
-                    spacer = 2
+                If Selection = "Double" Then
+                    Drainage_Faces = 2
                 End If
 
-                eoed1_kpa = CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1))
-                k_ft_day = CDbl(cVariables.Get_Base_Variable(kLayer_Cv, GroupID, 0, 1))
-                If k_ft_day < 0.001 Then k_ft_day = 0.001
+                Thickness = CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1))
+                Cv = CDbl(cVariables.Get_Base_Variable(kLayer_Cv, GroupID, 0, 1))
+                If Cv < 0.001 Then Cv = 0.001
 
-                test = (kTv90_Factor * ((eoed1_kpa / spacer) ^ 2) / k_ft_day)
-                NewValue_locale = CStr((test * 100000000.0) / (86400.0))
+                Result = (kTv90_Factor * ((Thickness / Drainage_Faces) ^ 2) / Cv)
+                NewValue_locale = CStr((Result * 100000000.0) / (86400.0))
 
                 cVariables.Set_Base_Variable(NewValue_locale, kLayer_tv90, GroupID, 0, 1)
 
@@ -330,21 +322,21 @@ Public Class clsSoil_Action
             ' Editing 753 goes the other way and writes 752. The same squared term is divided by
             ' the 753 value, which is floored at 0.1, then scaled by 1e8/86400.
             Case kLayer_tv90
-                Dim spacer, nulls As Integer
-                Dim eoed1_kpa, gammaf_kN As Double
+                Dim Drainage_Faces As Integer
+                Dim Thickness, tv90 As Double
 
-                spacer = 1
-                Step2 = cVariables.Get_Base_Variable(kLayer_Drainage_Hdr, GroupID, 0, 1)
-                If Step2 = "Double" Then
-                    spacer = 2
+                Drainage_Faces = 1
+                Selection = cVariables.Get_Base_Variable(kLayer_Drainage_Hdr, GroupID, 0, 1)
+                If Selection = "Double" Then
+                    Drainage_Faces = 2
                 End If
 
-                eoed1_kpa = CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1))
-                gammaf_kN = CDbl(cVariables.Get_Base_Variable(kLayer_tv90, GroupID, 0, 1))
-                If gammaf_kN < 0.1 Then gammaf_kN = 0.1
+                Thickness = CDbl(cVariables.Get_Base_Variable(kLayer_Thickness, GroupID, 0, 1))
+                tv90 = CDbl(cVariables.Get_Base_Variable(kLayer_tv90, GroupID, 0, 1))
+                If tv90 < 0.1 Then tv90 = 0.1
 
-                test = (kTv90_Factor * ((eoed1_kpa / spacer) ^ 2) / gammaf_kN)
-                NewValue_locale = CStr((test * 100000000.0) / (86400.0))
+                Result = (kTv90_Factor * ((Thickness / Drainage_Faces) ^ 2) / tv90)
+                NewValue_locale = CStr((Result * 100000000.0) / (86400.0))
 
                 cVariables.Set_Base_Variable(NewValue_locale, kLayer_Cv, GroupID, 0, 1)
 
@@ -421,18 +413,18 @@ Public Class clsSoil_Action
     ''' rule are simply hidden again.
     ''' </summary>
     Friend Sub Set_Visibility(ByVal GroupID As Integer)
-        Dim Col, step1, Watervar As Integer
+        Dim Col, VarID, VarIndex As Integer
         Dim InterpolateChoice, JanbuExists As Boolean
         Dim Hide As String = ""
-        Dim step2, Cohesion_Input_Janbu As String
+        Dim Selection, Cohesion_Input_Janbu As String
 
         Col = kfrmLayer
 
         ' Entry 0 of the column carries the count, so rows run from 1 to that count.
         For Row = 1 To InputInfo(Col, 0).Count
-            Watervar = InputInfo(Col, Row).VarID1
-            step1 = RevVarID(Watervar)
-            VariableInfo(step1).Visible = True
+            VarID = InputInfo(Col, Row).VarID1
+            VarIndex = RevVarID(VarID)
+            VariableInfo(VarIndex).Visible = True
         Next
 
         ' WATER INPUT VARIABLES
@@ -440,11 +432,11 @@ Public Class clsSoil_Action
         '       determine if layer property is Interpolated
         '=====================================================
         InterpolateChoice = True
-        step2 = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
+        Selection = cVariables.Get_Base_Variable(kLayer_Display, GroupID, 0, 1)
 
         ' The flag here means the opposite of Layer_Action's: it stays True, and the listed inputs
         ' are hidden, whenever 206 is anything other than the interpolate option.
-        If step2 = "Interpolate between top and bottom" Then
+        If Selection = "Interpolate between top and bottom" Then
             InterpolateChoice = False
         End If
 
@@ -487,8 +479,8 @@ Public Class clsSoil_Action
         If Not JanbuExists Then
             ' The 703 check only applies outside the Janbu choice. "Linear" hides 1723-1726, and
             ' every other value, including an empty one, hides 1717-1720.
-            step2 = cVariables.Get_Base_Variable(kLayer_Response, GroupID, 0, 1)
-            If step2 = "Linear" Then
+            Selection = cVariables.Get_Base_Variable(kLayer_Response, GroupID, 0, 1)
+            If Selection = "Linear" Then
                 Hide = Hide & "1723|1724|1725|1726|"
             Else
                 Hide = Hide & "1717|1718|1719|1720|"
@@ -499,11 +491,11 @@ Public Class clsSoil_Action
         '-----------------------------
         ' Determine overconsolidation method
         '-----------------------------
-        step2 = cVariables.Get_Base_Variable(kLayer_Preconsolidation, GroupID, 0, 1)
+        Selection = cVariables.Get_Base_Variable(kLayer_Preconsolidation, GroupID, 0, 1)
 
         ' Exactly one of the two pairs is hidden on every call, because any text other than the
         ' OCR option falls to the Else.
-        If step2 = "Use overconsolidation ratio, OCR" Then
+        If Selection = "Use overconsolidation ratio, OCR" Then
             Hide = Hide & "1707|1708|"     '<-- mod_no_top and mod_no_bot
         Else
             Hide = Hide & "1705|1706|"     '<-- mod_no and m
@@ -512,17 +504,17 @@ Public Class clsSoil_Action
         '------------------------------------------
         '   Hide if the ww method is chosen
         '------------------------------------------
-        step2 = cVariables.Get_Base_Variable(kLayer_Drainage_Type, GroupID, 0, 1)
+        Selection = cVariables.Get_Base_Variable(kLayer_Drainage_Type, GroupID, 0, 1)
 
         ' Only these three exact texts hide anything; any other value of 765 leaves both the
         ' 1751-1756 and the 1762-1764 groups visible.
-        If step2 = "Vertical only" Then
+        If Selection = "Vertical only" Then
             Hide = Hide & "1762|1763|1764|"
 
-        ElseIf step2 = "Horizontal only" Then
+        ElseIf Selection = "Horizontal only" Then
             Hide = Hide & "1751|1752|1753|1756|"
 
-        ElseIf step2 = "Immediate" Then
+        ElseIf Selection = "Immediate" Then
             Hide = Hide & "1751|1752|1753|1756|"
             Hide = Hide & "1762|1763|1764|"
         End If
@@ -532,16 +524,16 @@ Public Class clsSoil_Action
         If Len(Hide) > 0 Then
 
             Dim n As Integer
-            Dim x() As String
+            Dim Hide_IDs() As String
 
             ' Each entry ends with "|", so Split leaves an empty last element, which the length
             ' check below skips.
-            x = Hide.Split("|"c)
-            For n = 0 To x.Count - 1
-                If Len(x(n)) > 0 Then
-                    step1 = CInt(x(n))
-                    Watervar = RevVarID(step1)
-                    VariableInfo(Watervar).Visible = False
+            Hide_IDs = Hide.Split("|"c)
+            For n = 0 To Hide_IDs.Count - 1
+                If Len(Hide_IDs(n)) > 0 Then
+                    VarID = CInt(Hide_IDs(n))
+                    VarIndex = RevVarID(VarID)
+                    VariableInfo(VarIndex).Visible = False
                 End If
             Next
         End If
