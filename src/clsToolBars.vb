@@ -96,22 +96,22 @@ Friend Class clsToolBars
     Friend Sub Disable_All_Results_Buttons()
 
         'Results Analysis
-        Modify_Toolbar_Button(15, "", 0, False, True, False)
-        Modify_Toolbar_Button(16, "", 0, False, True, False)
-        Modify_Toolbar_Button(17, "", 0, False, True, False)
-        Modify_Toolbar_Button(19, "", 0, False, True, False)
-        Modify_Toolbar_Button(20, "", 0, False, True, False)
-        Modify_Toolbar_Button(21, "", 0, False, True, False)
-        Modify_Toolbar_Button(22, "", 0, False, True, False)
-        Modify_Toolbar_Button(23, "", 0, False, True, False)
-        Modify_Toolbar_Button(25, "", 0, False, True, False)
-        Modify_Toolbar_Combobox(43, False, True)
-        Modify_Toolbar_Combobox(45, False, False)
-        Modify_Toolbar_Combobox(47, False, False)
-        Modify_Toolbar_Combobox(49, False, False)
-        Modify_Toolbar_Combobox(51, False, False)
-        Modify_Toolbar_Combobox(53, False, False)
-        Modify_Toolbar_Combobox(55, False, False)
+        Modify_Toolbar_Button(btnStress_Eff, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnStress_Total, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnStress_Comp, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Total, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Diff, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Comp, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Layer, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnSettl_Time, "", 0, False, True, False)
+        Modify_Toolbar_Button(btnChart_Results, "", 0, False, True, False)
+        Modify_Toolbar_Combobox(cboMethod, False, True)
+        Modify_Toolbar_Combobox(cboLayer, False, False)
+        Modify_Toolbar_Combobox(cboGroup, False, False)
+        Modify_Toolbar_Combobox(cboXY1, False, False)
+        Modify_Toolbar_Combobox(cboXY2, False, False)
+        Modify_Toolbar_Combobox(cboPeriod1, False, False)
+        Modify_Toolbar_Combobox(cboPeriod2, False, False)
 
     End Sub
 
@@ -223,31 +223,31 @@ Friend Class clsToolBars
                     ' These are the same fixed entry numbers that Disable_All_Results_Buttons
                     ' addresses. Each gets one starting item and its own width.
                     Select Case X
-                        Case 43
+                        Case cboMethod
                             myComboBox(X).Items.Add("Boussinesq")
                             myComboBox(X).Size = New System.Drawing.Size(100 * DPI_Correction, 25)
 
-                        Case 45
+                        Case cboLayer
                             myComboBox(X).Items.Add("All Layers")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 47
+                        Case cboGroup
                             myComboBox(X).Items.Add("All Layers")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 49
+                        Case cboXY1
                             myComboBox(X).Items.Add("(0,0)")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 51
+                        Case cboXY2
                             myComboBox(X).Items.Add("(0,0)")
                             myComboBox(X).Size = New System.Drawing.Size(200 * DPI_Correction, 25)
 
-                        Case 53
+                        Case cboPeriod1
                             myComboBox(X).Items.Add("Initial")
                             myComboBox(X).Size = New System.Drawing.Size(90 * DPI_Correction, 25)
 
-                        Case 55
+                        Case cboPeriod2
                             myComboBox(X).Items.Add("Final")
                             myComboBox(X).Size = New System.Drawing.Size(90 * DPI_Correction, 25)
 
@@ -323,9 +323,7 @@ Friend Class clsToolBars
 
     Private Sub Button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim MyToolBarButton As New Windows.Forms.ToolStripButton
-        ' The cast replaces the instance just created, so only the clicked button is used.
-        MyToolBarButton = CType(sender, Windows.Forms.ToolStripButton)
+        Dim MyToolBarButton As Windows.Forms.ToolStripButton = CType(sender, Windows.Forms.ToolStripButton)
         ' Disabling the button while its action runs stops a second click from starting the action
         ' again. Afterwards the button is re-enabled, whatever the action set its Enabled state
         ' to.
@@ -347,8 +345,7 @@ Friend Class clsToolBars
         frmWait.Show_Form()
         My.Application.DoEvents()
 
-        Dim comboBox As New ToolStripComboBox
-        comboBox = CType(sender, ToolStripComboBox)
+        Dim comboBox As ToolStripComboBox = CType(sender, ToolStripComboBox)
         Dim SelectedIndex As Integer = comboBox.SelectedIndex
 
         ' Forms are refreshed by the list's Name and its new index, so each list's configured Name
@@ -419,7 +416,7 @@ Friend Class clsToolBars
 
         ' The base variable is written on every selection, even when the unit system stays the
         ' same.
-        Call cVariables.Set_Base_Variable(Design_Units.Name, 10, 1, 0, 1)
+        Call cVariables.Set_Base_Variable(Design_Units.Name, kDesign_Units, 1, 0, 1)
 
         If Old_Design_Units <> Design_Units.Name Then 'Units Changed globally change design units
 
@@ -456,16 +453,16 @@ Friend Class clsToolBars
 
             ' Both strips are read, so both must exist. Tag.ToString needs every item to carry a
             ' Tag, and Build_Toolbars sets one on every item type it creates.
-            For Each MyToolbarButtons As ToolStripItem In Toolbar(X).Items
+            For Each Item As ToolStripItem In Toolbar(X).Items
 
                 Dim Toolbar_Info As String = ""
 
-                Toolbar_Info &= MyToolbarButtons.Tag.ToString & ": "
-                Toolbar_Info &= MyToolbarButtons.Name & ": "
-                Toolbar_Info &= MyToolbarButtons.Text
+                Toolbar_Info &= Item.Tag.ToString & ": "
+                Toolbar_Info &= Item.Name & ": "
+                Toolbar_Info &= Item.Text
 
                 myButtonList.Add(Toolbar_Info)
-            Next MyToolbarButtons
+            Next Item
 
         Next X
 
@@ -475,19 +472,19 @@ Friend Class clsToolBars
 
         Get_Toolbarbutton_List()
 
-        Dim X_String As String = ""
+        Dim Info_Text As String = ""
         ' The header columns follow the Tag format "entry|toolbar|mode", then the item's Name and
         ' Text.
-        X_String &= "Toolbars Info > ID|TOOLBAR|MODE: NAME: TEXT" & vbNewLine
-        X_String &= "---------------------------------------------------------------" & vbNewLine
-        Dim MyToolbarButtons As Object
-        For Each MyToolbarButtons In myButtonList
-            X_String &= (MyToolbarButtons.ToString & vbNewLine)
-        Next MyToolbarButtons
+        Info_Text &= "Toolbars Info > ID|TOOLBAR|MODE: NAME: TEXT" & vbNewLine
+        Info_Text &= "---------------------------------------------------------------" & vbNewLine
+        Dim Toolbar_Info As Object
+        For Each Toolbar_Info In myButtonList
+            Info_Text &= (Toolbar_Info.ToString & vbNewLine)
+        Next Toolbar_Info
 
-        X_String &= vbNewLine
-        X_String &= "LIST ALSO DISPLAYED IN IMMEDIATE WINDOW"
-        MessageBox.Show(X_String, "Toolbars Info")
+        Info_Text &= vbNewLine
+        Info_Text &= "LIST ALSO DISPLAYED IN IMMEDIATE WINDOW"
+        MessageBox.Show(Info_Text, "Toolbars Info")
 
     End Sub
 
