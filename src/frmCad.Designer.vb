@@ -54,7 +54,7 @@ Partial Class frmCad
         Me.img1.Magnifier.Size = New System.Drawing.Size(100, 100)
         Me.img1.Margin = New System.Windows.Forms.Padding(4)
         Me.img1.Name = "img1"
-        Me.img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+        Me.img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
         Me.img1.Selection = Nothing
         Me.img1.Size = New System.Drawing.Size(745, 516)
         Me.img1.TabIndex = 4

@@ -493,10 +493,10 @@ Public Class frmCad
         ' If user forces redrawing, then all data is reprocessed and the site plan is regenerated.
 
         ' Refresh scroll bars
-        img1.ScrollBarStyle = CType(1, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
-        ' The style is switched away from 2 and back, so it ends at the same value the designer
+        img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Always
+        ' The style is switched away from Auto and back, so it ends at the same value the designer
         ' sets.
-        img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+        img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
 
         ' refresh image if refresh image is required
         If Force_Refresh = True Then Site_Plan_Marker = True
@@ -512,13 +512,13 @@ Public Class frmCad
         ' here; PrintPage relies on the same call filling them with the image size.
         img1.Image = cCad.aDraw_Site_Plan(ImageX, ImageY)
 
-        img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+        img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
         ' BestFit fits the new image to the viewer once. Switching back to None keeps that zoom as
         ' a plain value that the wheel and zoom tools can then change.
         img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.BestFit
         img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.None
-        img1.ScrollBarStyle = CType(1, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
-        img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+        img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Always
+        img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
 
     End Sub
 
@@ -593,15 +593,15 @@ Public Class frmCad
                 ' zooming is not overridden.
                 img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.BestFit
                 img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.None
-                img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+                img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
             Case "Zoom_Width"
                 img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.FitToWidth
                 img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.None
-                img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+                img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
             Case "Zoom_Height"
                 img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.FitToHeight
                 img1.AutoZoom = Atalasoft.Imaging.WinControls.AutoZoomMode.None
-                img1.ScrollBarStyle = CType(2, Atalasoft.Imaging.WinControls.ScrollBarVisibility)
+                img1.ScrollBarStyle = Atalasoft.Imaging.WinControls.ScrollBarVisibility.Auto
             ' Forcing the redraw regenerates the image even when Site_Plan_Marker is clear.
             Case "Redraw"
                 Refresh_Form(True)
