@@ -114,9 +114,9 @@ Public Class frmCad
         Me.Size = New System.Drawing.Size(SizeX, SizeY)
         Me.StartPosition = FormStartPosition.Manual
         Me.Location = New Point(LocationX, LocationY)
-        ' Only a stored value of 2 maximizes the window; any other value opens it in the normal
-        ' state.
-        If WindowState = 2 Then
+        ' Only a stored value of 2 (Maximized) maximizes the window; any other value opens it in
+        ' the normal state.
+        If WindowState = FormWindowState.Maximized Then
             Me.WindowState = FormWindowState.Maximized
         Else
             Me.WindowState = FormWindowState.Normal
