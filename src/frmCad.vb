@@ -423,8 +423,7 @@ Public Class frmCad
         DropDownCombo(0).DropDownStyle = ComboBoxStyle.DropDownList
         DropDownCombo(0).Sorted = False
         ' For example, a DPI factor of 1.5 gives a 150-pixel-wide combo. The height stays at 25.
-        Dim Width As Integer = CInt(100 * cAdmin.DPI_Correction)
-        DropDownCombo(0).Size = New Size(Width, 25)
+        DropDownCombo(0).Size = New Size(CInt(100 * cAdmin.DPI_Correction), 25)
         ' Setting SelectedIndex from code also raises this event, which is why the Loading flag
         ' exists.
         AddHandler DropDownCombo(0).SelectedIndexChanged, AddressOf DropDownCombo_Changed
@@ -559,13 +558,11 @@ Public Class frmCad
     ''' </summary>
     Private Sub Button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim ThisButton As New ToolStripButton
         ' Only ToolStripButtons are wired to this handler; any other sender would make DirectCast
         ' throw InvalidCastException.
-        ThisButton = DirectCast(sender, ToolStripButton)
-        Dim ThisButtonName As String = ThisButton.Name
+        Dim ThisButton As ToolStripButton = DirectCast(sender, ToolStripButton)
 
-        Select Case ThisButtonName
+        Select Case ThisButton.Name
             Case "Arrow"
                 ' The three mouse-tool buttons act like radio buttons: the chosen tool is checked
                 ' and the other two cleared, and Arrow clears all three.
@@ -615,11 +612,9 @@ Public Class frmCad
     ''' </summary>
     Private Sub DropDown_Item_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim ThisItem As New ToolStripMenuItem
-        ThisItem = DirectCast(sender, ToolStripMenuItem)
-        Dim currentstate As Boolean = ThisItem.Checked
+        Dim ThisItem As ToolStripMenuItem = DirectCast(sender, ToolStripMenuItem)
         ' The check state is flipped by hand because CheckOnClick is never set on these items.
-        If currentstate = True Then ' If true, uncheck menu
+        If ThisItem.Checked = True Then ' If true, uncheck menu
             ThisItem.Checked = False
         Else ' If false, check menu
             ThisItem.Checked = True
@@ -776,18 +771,14 @@ Public Class frmCad
         ' paper size stays.
         For X = 0 To PrintDocument1.PrinterSettings.PaperSizes.Count - 1
             If PrintDocument1.PrinterSettings.PaperSizes(X).PaperName = PrinterArray(6) Then
-                Dim PaperSize As PaperSize
-                PaperSize = PrintDocument1.PrinterSettings.PaperSizes(X)
-                PrintDocument1.DefaultPageSettings.PaperSize = PaperSize
+                PrintDocument1.DefaultPageSettings.PaperSize = PrintDocument1.PrinterSettings.PaperSizes(X)
             End If
         Next X
         ' Matched by name in the same way: the last match wins, and no match leaves the default
         ' source.
         For X = 0 To PrintDocument1.PrinterSettings.PaperSources.Count - 1
             If PrintDocument1.PrinterSettings.PaperSources(X).SourceName = PrinterArray(7) Then
-                Dim Source As PaperSource
-                Source = PrintDocument1.PrinterSettings.PaperSources(X)
-                PrintDocument1.DefaultPageSettings.PaperSource = Source
+                PrintDocument1.DefaultPageSettings.PaperSource = PrintDocument1.PrinterSettings.PaperSources(X)
             End If
         Next X
 
@@ -831,11 +822,9 @@ Public Class frmCad
         Dim ImageX As Integer
         Dim ImageY As Integer
         Dim image As System.Drawing.Bitmap
-        Dim g As Graphics
 
         ' Determine if the paper should be landscape or portrait
-        Dim landscape As Boolean = False
-        landscape = PrintDocument1.DefaultPageSettings.Landscape
+        Dim landscape As Boolean = PrintDocument1.DefaultPageSettings.Landscape
 
         ' Get paper extent value (pixels)
         Dim PaperBounds(2) As Integer
@@ -911,10 +900,9 @@ Public Class frmCad
         PageBounds.Y = CInt(PageMargins(3) - HardMargin(2))
 
         ' Draw image to signal user/printer...
-        g = e.Graphics
         ' DrawImage stretches the bitmap to PageBounds, which already holds the aspect-preserving
         ' size.
-        g.DrawImage(image, PageBounds)
+        e.Graphics.DrawImage(image, PageBounds)
         image.Dispose()
         ' The plan always fits on one page.
         e.HasMorePages = False
@@ -944,8 +932,7 @@ Public Class frmCad
         Loading = True
         DropDownCombo(0).Items.Clear()
         For i As Integer = 1 To PeriodsTotal
-            Dim PeriodText As String = cVariables.yNumerical_To_Period(Periods(i))
-            DropDownCombo(0).Items.Add(PeriodText)
+            DropDownCombo(0).Items.Add(cVariables.yNumerical_To_Period(Periods(i)))
         Next i
 
         ' Keeps the saved period within 1 to count. For example, with 5 periods the initial 100000
