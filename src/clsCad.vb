@@ -215,16 +215,15 @@ Partial Public Class clsCad
         ' Collects the distinct periods of all loads and excavations into a 1-based integer array
         ' whose element 0 holds the count, hands it to frmCad, then reads back the selected cutoff
         ' and history flag.
-        Dim nRecord As Integer = 1
+        Dim nRecord As Integer
         Dim EntryID As Integer
         Dim Period_Numerical As Integer
-        Dim Next_Period_Numerical As Integer = -999999999
-        Dim TempCount As Integer = 0
-        Dim Count As Integer
+        Dim Last_Period_Numerical As Integer = -999999999
+        Dim nPeriods As Integer = 0
 
         ' Every load and excavation adds its period, including disabled ones, so the list of
         ' choices does not depend on the exit code or on the show flags.
-        For nRecord = nRecord To TreeInfo(0).Count
+        For nRecord = 1 To TreeInfo(0).Count
             If TreeInfo(nRecord).Name = "frmLoad" Or TreeInfo(nRecord).Name = "frmExcv" Then
                 EntryID = TreeInfo(nRecord).GroupID
                 Dim Period_str As String = cVariables.Get_Validated_Variable(604, EntryID, 0, 1)
@@ -248,15 +247,15 @@ Partial Public Class clsCad
         ' entry is always kept.
         For Each Value As Object In Periods
             Period_Numerical = CInt(Value)
-            If Not Period_Numerical = Next_Period_Numerical Then
-                TempCount = TempCount + 1
-                Period_List(TempCount) = Period_Numerical
-                Next_Period_Numerical = Period_Numerical
+            If Not Period_Numerical = Last_Period_Numerical Then
+                nPeriods = nPeriods + 1
+                Period_List(nPeriods) = Period_Numerical
+                Last_Period_Numerical = Period_Numerical
             End If
         Next Value
         ' Element 0 carries the number of distinct periods, so readers loop from 1 to
         ' Period_List(0).
-        Period_List(0) = TempCount
+        Period_List(0) = nPeriods
 
         frmCad.Update_Period_List(Period_List)
         ' frmCad.Cad_Period is used directly as an index, so it must lie between 1 and
