@@ -273,8 +273,6 @@ Partial Public Class clsCad
         ' coordinate units; periods are not checked here, so the scale stays the same whichever
         ' period is selected.
         Dim EntryID As Integer           ' EntryID
-        Dim EntryName As String         ' Entry Name
-        Dim MeshID As Integer           ' Mesh ID
 
         ' Reinitialize
         If Show_Origin = True Then
@@ -776,8 +774,6 @@ Partial Public Class clsCad
         Dim Radius As Integer
         Dim X, Y As Integer
         Dim rect As Rectangle
-        Dim Location As String
-        Dim Radius1 As Integer
 
         ' Draw the shape
         Radius = 20
@@ -808,8 +804,7 @@ Partial Public Class clsCad
         If Show_XY = True Then
             ' The coordinate text uses the unconverted DrwgInfo values, while the anchor is the
             ' pixel position computed above.
-            Location = Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y)
-            Coord_Label.Add(Location)
+            Coord_Label.Add(Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y))
             Coord_X.Add(X)
             Coord_Y.Add(Y)
         End If
@@ -824,8 +819,6 @@ Partial Public Class clsCad
         Dim Radius As Integer
         Dim X, Y As Integer
         Dim rect As Rectangle
-        Dim Location As String
-        Dim Radius1 As Integer
 
         ' Draw the shape
         Radius = DrwgInfo(1).R / Ratio
@@ -865,8 +858,7 @@ Partial Public Class clsCad
 
         ' Show the X,Y coordinates
         If Show_XY = True Then
-            Location = Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y)
-            Coord_Label.Add(Location)
+            Coord_Label.Add(Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y))
             Coord_X.Add(X)
             Coord_Y.Add(Y)
         End If
