@@ -294,14 +294,14 @@ Partial Public Class clsCad
         Dim nRecord As Integer
         Dim EntryType As String
         Dim Exit_Code As String
-        Dim i, n, nP As Integer
+        Dim i, Load_Layer, Excv_Layer As Integer
         ' For each shape the matching cMath.Integrate routine is called, and the code then reads
         ' its outline from DrwgInfo, relying on that call to leave the points and their count in
         ' DrwgInfo(0).nXY.
         If Show_Load = True Then
             For nRecord = 1 To TreeInfo(0).Count
                 EntryID = TreeInfo(nRecord).GroupID
-                n = 0
+                Load_Layer = 0
                 If TreeInfo(nRecord).Name = "frmLoad" AndAlso Show_Load = True Then
 
                     ' Get the load type and exit code
@@ -312,14 +312,14 @@ Partial Public Class clsCad
                     Select Case EntryType
                         ' These type strings match those in Show_All_Loads; "Entire Site" counts
                         ' the site corners (901 to 904 of group 401) that Draw_Entire_Site_Load uses.
-                        Case "Point" : cMath.Integrate_Point(EntryID, n, False)
-                        Case "Line" : cMath.Integrate_Line(EntryID, n, False)
-                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, n, "", False)
-                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, n, "", False, 3)
-                        Case "Circle" : cMath.Integrate_Circle(EntryID, n, "", False)
-                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, n, "", False, 4)
-                        Case "Embankment - Symmetrical" : cMath.Integrate_Embankment_Full(EntryID, n, False)
-                        Case "Embankment - Half" : cMath.Integrate_Embankment_Half(EntryID, n, False)
+                        Case "Point" : cMath.Integrate_Point(EntryID, Load_Layer, False)
+                        Case "Line" : cMath.Integrate_Line(EntryID, Load_Layer, False)
+                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, Load_Layer, "", False)
+                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, Load_Layer, "", False, 3)
+                        Case "Circle" : cMath.Integrate_Circle(EntryID, Load_Layer, "", False)
+                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, Load_Layer, "", False, 4)
+                        Case "Embankment - Symmetrical" : cMath.Integrate_Embankment_Full(EntryID, Load_Layer, False)
+                        Case "Embankment - Half" : cMath.Integrate_Embankment_Half(EntryID, Load_Layer, False)
                         Case "Entire Site"
                             ReDim DrwgInfo(2) : DrwgInfo(0).nXY = 2
                             DrwgInfo(1).X = cVariables.Get_Base_Variable(901, 401, 0, 1) * 1000 : DrwgInfo(1).Y = cVariables.Get_Base_Variable(902, 401, 0, 1) * 1000
@@ -340,7 +340,7 @@ Partial Public Class clsCad
         If Show_Excv = True Then
             For nRecord = 1 To TreeInfo(0).Count
                 EntryID = TreeInfo(nRecord).GroupID
-                nP = 0
+                Excv_Layer = 0
                 If TreeInfo(nRecord).Name = "frmExcv" AndAlso Show_Excv = True Then
 
                     ' Get the excavation type and exit code
@@ -349,10 +349,10 @@ Partial Public Class clsCad
 
                     ' Depending on the excavation type
                     Select Case EntryType
-                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, nP, "", False)
-                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, nP, "", False, 3)
-                        Case "Circle" : cMath.Integrate_Circle(EntryID, nP, "", False)
-                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, nP, "", False, 4)
+                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, Excv_Layer, "", False)
+                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, Excv_Layer, "", False, 3)
+                        Case "Circle" : cMath.Integrate_Circle(EntryID, Excv_Layer, "", False)
+                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, Excv_Layer, "", False, 4)
                         Case "Entire Site"
                             ReDim DrwgInfo(2) : DrwgInfo(0).nXY = 2
                             DrwgInfo(1).X = cVariables.Get_Base_Variable(901, 401, 0, 1) * 1000 : DrwgInfo(1).Y = cVariables.Get_Base_Variable(902, 401, 0, 1) * 1000
