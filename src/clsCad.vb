@@ -215,16 +215,15 @@ Partial Public Class clsCad
         ' Collects the distinct periods of all loads and excavations into a 1-based integer array
         ' whose element 0 holds the count, hands it to frmCad, then reads back the selected cutoff
         ' and history flag.
-        Dim nRecord As Integer = 1
+        Dim nRecord As Integer
         Dim EntryID As Integer
         Dim Period_Numerical As Integer
-        Dim Next_Period_Numerical As Integer = -999999999
-        Dim TempCount As Integer = 0
-        Dim Count As Integer
+        Dim Last_Period_Numerical As Integer = -999999999
+        Dim nPeriods As Integer = 0
 
         ' Every load and excavation adds its period, including disabled ones, so the list of
         ' choices does not depend on the exit code or on the show flags.
-        For nRecord = nRecord To TreeInfo(0).Count
+        For nRecord = 1 To TreeInfo(0).Count
             If TreeInfo(nRecord).Name = "frmLoad" Or TreeInfo(nRecord).Name = "frmExcv" Then
                 EntryID = TreeInfo(nRecord).GroupID
                 Dim Period_str As String = cVariables.Get_Validated_Variable(604, EntryID, 0, 1)
@@ -248,15 +247,15 @@ Partial Public Class clsCad
         ' entry is always kept.
         For Each Value As Object In Periods
             Period_Numerical = CInt(Value)
-            If Not Period_Numerical = Next_Period_Numerical Then
-                TempCount = TempCount + 1
-                Period_List(TempCount) = Period_Numerical
-                Next_Period_Numerical = Period_Numerical
+            If Not Period_Numerical = Last_Period_Numerical Then
+                nPeriods = nPeriods + 1
+                Period_List(nPeriods) = Period_Numerical
+                Last_Period_Numerical = Period_Numerical
             End If
         Next Value
         ' Element 0 carries the number of distinct periods, so readers loop from 1 to
         ' Period_List(0).
-        Period_List(0) = TempCount
+        Period_List(0) = nPeriods
 
         frmCad.Update_Period_List(Period_List)
         ' frmCad.Cad_Period is used directly as an index, so it must lie between 1 and
@@ -274,8 +273,6 @@ Partial Public Class clsCad
         ' coordinate units; periods are not checked here, so the scale stays the same whichever
         ' period is selected.
         Dim EntryID As Integer           ' EntryID
-        Dim EntryName As String         ' Entry Name
-        Dim MeshID As Integer           ' Mesh ID
 
         ' Reinitialize
         If Show_Origin = True Then
@@ -297,14 +294,14 @@ Partial Public Class clsCad
         Dim nRecord As Integer
         Dim EntryType As String
         Dim Exit_Code As String
-        Dim i, n, nP As Integer
+        Dim i, Load_Layer, Excv_Layer As Integer
         ' For each shape the matching cMath.Integrate routine is called, and the code then reads
         ' its outline from DrwgInfo, relying on that call to leave the points and their count in
         ' DrwgInfo(0).nXY.
         If Show_Load = True Then
             For nRecord = 1 To TreeInfo(0).Count
                 EntryID = TreeInfo(nRecord).GroupID
-                n = 0
+                Load_Layer = 0
                 If TreeInfo(nRecord).Name = "frmLoad" AndAlso Show_Load = True Then
 
                     ' Get the load type and exit code
@@ -315,14 +312,14 @@ Partial Public Class clsCad
                     Select Case EntryType
                         ' These type strings match those in Show_All_Loads; "Entire Site" counts
                         ' the site corners (901 to 904 of group 401) that Draw_Entire_Site_Load uses.
-                        Case "Point" : cMath.Integrate_Point(EntryID, n, False)
-                        Case "Line" : cMath.Integrate_Line(EntryID, n, False)
-                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, n, "", False)
-                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, n, "", False, 3)
-                        Case "Circle" : cMath.Integrate_Circle(EntryID, n, "", False)
-                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, n, "", False, 4)
-                        Case "Embankment - Symmetrical" : cMath.Integrate_Embankment_Full(EntryID, n, False)
-                        Case "Embankment - Half" : cMath.Integrate_Embankment_Half(EntryID, n, False)
+                        Case "Point" : cMath.Integrate_Point(EntryID, Load_Layer, False)
+                        Case "Line" : cMath.Integrate_Line(EntryID, Load_Layer, False)
+                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, Load_Layer, "", False)
+                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, Load_Layer, "", False, 3)
+                        Case "Circle" : cMath.Integrate_Circle(EntryID, Load_Layer, "", False)
+                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, Load_Layer, "", False, 4)
+                        Case "Embankment - Symmetrical" : cMath.Integrate_Embankment_Full(EntryID, Load_Layer, False)
+                        Case "Embankment - Half" : cMath.Integrate_Embankment_Half(EntryID, Load_Layer, False)
                         Case "Entire Site"
                             ReDim DrwgInfo(2) : DrwgInfo(0).nXY = 2
                             DrwgInfo(1).X = cVariables.Get_Base_Variable(901, 401, 0, 1) * 1000 : DrwgInfo(1).Y = cVariables.Get_Base_Variable(902, 401, 0, 1) * 1000
@@ -343,7 +340,7 @@ Partial Public Class clsCad
         If Show_Excv = True Then
             For nRecord = 1 To TreeInfo(0).Count
                 EntryID = TreeInfo(nRecord).GroupID
-                nP = 0
+                Excv_Layer = 0
                 If TreeInfo(nRecord).Name = "frmExcv" AndAlso Show_Excv = True Then
 
                     ' Get the excavation type and exit code
@@ -352,10 +349,10 @@ Partial Public Class clsCad
 
                     ' Depending on the excavation type
                     Select Case EntryType
-                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, nP, "", False)
-                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, nP, "", False, 3)
-                        Case "Circle" : cMath.Integrate_Circle(EntryID, nP, "", False)
-                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, nP, "", False, 4)
+                        Case "Rectangle" : cMath.Integrate_Rectangle(EntryID, Excv_Layer, "", False)
+                        Case "Triangle" : cMath.Integrate_Polygon(EntryID, Excv_Layer, "", False, 3)
+                        Case "Circle" : cMath.Integrate_Circle(EntryID, Excv_Layer, "", False)
+                        Case "Polygon" : cMath.Integrate_Polygon(EntryID, Excv_Layer, "", False, 4)
                         Case "Entire Site"
                             ReDim DrwgInfo(2) : DrwgInfo(0).nXY = 2
                             DrwgInfo(1).X = cVariables.Get_Base_Variable(901, 401, 0, 1) * 1000 : DrwgInfo(1).Y = cVariables.Get_Base_Variable(902, 401, 0, 1) * 1000
@@ -777,8 +774,6 @@ Partial Public Class clsCad
         Dim Radius As Integer
         Dim X, Y As Integer
         Dim rect As Rectangle
-        Dim Location As String
-        Dim Radius1 As Integer
 
         ' Draw the shape
         Radius = 20
@@ -809,8 +804,7 @@ Partial Public Class clsCad
         If Show_XY = True Then
             ' The coordinate text uses the unconverted DrwgInfo values, while the anchor is the
             ' pixel position computed above.
-            Location = Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y)
-            Coord_Label.Add(Location)
+            Coord_Label.Add(Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y))
             Coord_X.Add(X)
             Coord_Y.Add(Y)
         End If
@@ -825,8 +819,6 @@ Partial Public Class clsCad
         Dim Radius As Integer
         Dim X, Y As Integer
         Dim rect As Rectangle
-        Dim Location As String
-        Dim Radius1 As Integer
 
         ' Draw the shape
         Radius = DrwgInfo(1).R / Ratio
@@ -866,8 +858,7 @@ Partial Public Class clsCad
 
         ' Show the X,Y coordinates
         If Show_XY = True Then
-            Location = Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y)
-            Coord_Label.Add(Location)
+            Coord_Label.Add(Format_XY_Coordinates(DrwgInfo(1).X, DrwgInfo(1).Y))
             Coord_X.Add(X)
             Coord_Y.Add(Y)
         End If
