@@ -85,13 +85,13 @@ Public Class frmChart
         Me.MdiParent = frmMain
         Me.MinimizeBox = False
 
-        ' Base variables 50 to 54, keyed by FormID, hold the saved width, height, left, top and
+        ' Base variables kForm_Width to kForm_State, keyed by FormID, hold the saved width, height, left, top and
         ' window state.
-        Dim FormWidth As Integer = CInt(cVariables.Get_Base_Variable(50, FormID, 0, 0))
-        Dim FormHeight As Integer = CInt(cVariables.Get_Base_Variable(51, FormID, 0, 0))
-        Dim FormLeft As Integer = CInt(cVariables.Get_Base_Variable(52, FormID, 0, 0))
-        Dim FormTop As Integer = CInt(cVariables.Get_Base_Variable(53, FormID, 0, 0))
-        Dim FormState As Integer = CInt(cVariables.Get_Base_Variable(54, FormID, 0, 0))
+        Dim FormWidth As Integer = CInt(cVariables.Get_Base_Variable(kForm_Width, FormID, 0, 0))
+        Dim FormHeight As Integer = CInt(cVariables.Get_Base_Variable(kForm_Height, FormID, 0, 0))
+        Dim FormLeft As Integer = CInt(cVariables.Get_Base_Variable(kForm_Left, FormID, 0, 0))
+        Dim FormTop As Integer = CInt(cVariables.Get_Base_Variable(kForm_Top, FormID, 0, 0))
+        Dim FormState As Integer = CInt(cVariables.Get_Base_Variable(kForm_State, FormID, 0, 0))
 
         ' Any size below 50 pixels or above the screen's working area, and any position outside
         ' the working area, discards all saved geometry, not only the bad value.
@@ -502,20 +502,20 @@ Public Class frmChart
     ''' </summary>
     Private Sub Get_User_Defaults()
 
-        ' Base variable 75 holds the user's quadrant; 0 or anything outside 1 to 4 falls back to
+        ' Base variable kChart_Quadrant holds the user's quadrant; 0 or anything outside 1 to 4 falls back to
         ' the chart's default, so a stored 0 for chart 8 gives quadrant 1.
-        Quadrant(0) = CInt(cVariables.Get_Base_Variable(75, ChartID, 0, 1))
+        Quadrant(0) = CInt(cVariables.Get_Base_Variable(kChart_Quadrant, ChartID, 0, 1))
 
         If Quadrant(0) < 1 Then Quadrant(0) = Quadrant(ChartID)
         If Quadrant(0) > 4 Then Quadrant(0) = Quadrant(ChartID)
 
         For N As Integer = 0 To (nSeries(ChartID) - 1)
-            ' Base variable 76 is read once per series index, giving one visibility flag for each
+            ' Base variable kChart_Series is read once per series index, giving one visibility flag for each
             ' series.
-            Show_Series(ChartID, N) = CBool(cVariables.Get_Base_Variable(76, ChartID, N, 1))
+            Show_Series(ChartID, N) = CBool(cVariables.Get_Base_Variable(kChart_Series, ChartID, N, 1))
         Next
 
-        Show_Points(ChartID) = CBool(cVariables.Get_Base_Variable(77, ChartID, 0, 1))
+        Show_Points(ChartID) = CBool(cVariables.Get_Base_Variable(kChart_Points, ChartID, 0, 1))
 
     End Sub
 
@@ -621,27 +621,27 @@ Public Class frmChart
         Dim Hdr(1) As String
         Dim Ftr(1) As String
         Select Case ChartID
-            Case 1 : Hdr(0) = "Stress Distribution" : Hdr(1) = cVariables.Get_Validated_Variable(961, 0, 0, 1) : Ftr(0) = "At T1 = " & cVariables.Get_Validated_Variable(964, 0, 0, 1) : Ftr(1) = "At T2 = " & cVariables.Get_Validated_Variable(965, 0, 0, 1)
-            Case 2 : Hdr(0) = "Effective Stress Comparison" : Hdr(1) = cVariables.Get_Validated_Variable(969, 0, 0, 1) : Ftr(0) = "At T1 = " & cVariables.Get_Validated_Variable(964, 0, 0, 1) : Ftr(1) = "At T2 = " & cVariables.Get_Validated_Variable(965, 0, 0, 1)
-            Case 3 : Hdr(0) = "Total Stress" : Hdr(1) = cVariables.Get_Validated_Variable(968, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
-            Case 4 : Hdr(0) = "Total Settlement" : Hdr(1) = cVariables.Get_Validated_Variable(961, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
-            Case 5 : Hdr(0) = "Differential Settlement" : Hdr(1) = cVariables.Get_Validated_Variable(971, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
+            Case 1 : Hdr(0) = "Stress Distribution" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Method_XY1, 0, 0, 1) : Ftr(0) = "At T1 = " & cVariables.Get_Validated_Variable(kCalc_T1_Long, 0, 0, 1) : Ftr(1) = "At T2 = " & cVariables.Get_Validated_Variable(kCalc_T2_Long, 0, 0, 1)
+            Case 2 : Hdr(0) = "Effective Stress Comparison" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Stress_Comp_XY1, 0, 0, 1) : Ftr(0) = "At T1 = " & cVariables.Get_Validated_Variable(kCalc_T1_Long, 0, 0, 1) : Ftr(1) = "At T2 = " & cVariables.Get_Validated_Variable(kCalc_T2_Long, 0, 0, 1)
+            Case 3 : Hdr(0) = "Total Stress" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Group_XY1, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
+            Case 4 : Hdr(0) = "Total Settlement" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Method_XY1, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
+            Case 5 : Hdr(0) = "Differential Settlement" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Method, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
                 ' For chart 5 the first two legend labels are replaced by the two point names, so
                 ' the legend shows them instead of "1st Point" and "2nd Point".
-                Labels(5, 0) = cVariables.Get_Validated_Variable(960, 0, 0, 1)
-                Labels(5, 1) = cVariables.Get_Validated_Variable(962, 0, 0, 1)
-            Case 6 : Hdr(0) = "Settlement Comparison" : Hdr(1) = cVariables.Get_Validated_Variable(970, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
-            Case 7 : Hdr(0) = "Layer Compression" : Hdr(1) = cVariables.Get_Validated_Variable(961, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
-            Case 8 : Hdr(0) = "Time Related Settlement" : Hdr(1) = cVariables.Get_Validated_Variable(972, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
+                Labels(5, 0) = cVariables.Get_Validated_Variable(kCalc_XY1, 0, 0, 1)
+                Labels(5, 1) = cVariables.Get_Validated_Variable(kCalc_XY2, 0, 0, 1)
+            Case 6 : Hdr(0) = "Settlement Comparison" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Settl_Comp_XY1, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
+            Case 7 : Hdr(0) = "Layer Compression" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Method_XY1, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
+            Case 8 : Hdr(0) = "Time Related Settlement" : Hdr(1) = cVariables.Get_Validated_Variable(kCalc_Layer_Method_XY1, 0, 0, 1) : Ftr(0) = "" : Ftr(1) = ""
         End Select
 
         ' The header has up to three lines joined by line feeds: the chart name, a validated
-        ' subtitle, and the group title from base variable 101 when that is not empty.
+        ' subtitle, and the project name from base variable kProj_Name when that is not empty.
         Dim Head As String = ""
         If Len(Hdr(0)) > 0 Then Head = Hdr(0)
         If Len(Hdr(1)) > 0 Then Head &= vbLf & Hdr(1)
-        Dim GrpTitle As String = cVariables.Get_Base_Variable(101, 100, 0, 1)
-        If Len(GrpTitle) > 0 Then Head &= vbLf & GrpTitle
+        Dim ProjName As String = cVariables.Get_Base_Variable(kProj_Name, 100, 0, 1)
+        If Len(ProjName) > 0 Then Head &= vbLf & ProjName
 
         cChart.Header.Style.Font = New Font(FontName, 12, FontStyle.Bold)
         cChart.Header.Compass = CompassEnum.North
@@ -698,9 +698,9 @@ Public Class frmChart
                 XScale_Text = "Layer "
                 YScale_Text = "Compression "
             Case 8
-                ' Base variable 137 picks the time unit; any value other than "Days" or "Months"
+                ' Base variable kTime_Scale picks the time unit; any value other than "Days" or "Months"
                 ' is shown as years.
-                Dim X As String = cVariables.Get_Base_Variable(137, 110, 0, 1)
+                Dim X As String = cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
                 Select Case X
                     Case "Days" : XAxisText = "Time (days)"
                     Case "Months" : XAxisText = "Time (months)"
@@ -1023,9 +1023,9 @@ Public Class frmChart
         PrintInfo.Form = Me.Name
         PrintInfo.Topic = Title(ChartID)
         Dim MenuText As String = "Print Chart: " & PrintInfo.Topic & "..."
-        cMainMenu.Modify_Menu_Item(26, MenuText, True, True, False)
-        cToolbar.Modify_Toolbar_Button(6, MenuText, 0, True, True, False)
-        cMainMenu.Modify_Menu_Item(22, "", True, True, False)
+        cMainMenu.Modify_Menu_Item(mnuPrint, MenuText, True, True, False)
+        cToolbar.Modify_Toolbar_Button(btnPrint, MenuText, 0, True, True, False)
+        cMainMenu.Modify_Menu_Item(mnuExport_Chart, "", True, True, False)
 
     End Sub
 
