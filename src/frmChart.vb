@@ -700,8 +700,7 @@ Public Class frmChart
             Case 8
                 ' Base variable kTime_Scale picks the time unit; any value other than "Days" or "Months"
                 ' is shown as years.
-                Dim X As String = cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
-                Select Case X
+                Select Case cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
                     Case "Days" : XAxisText = "Time (days)"
                     Case "Months" : XAxisText = "Time (months)"
                     Case Else : XAxisText = "Time (years)"
@@ -829,8 +828,7 @@ Public Class frmChart
     ''' </summary>
     Private Sub Button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim TSB As New ToolStripButton
-        TSB = CType(sender, ToolStripButton)
+        Dim TSB As ToolStripButton = CType(sender, ToolStripButton)
 
         Select Case TSB.Name
 
@@ -838,30 +836,26 @@ Public Class frmChart
                 ' The options form receives a flat array: slot 0 is the chart number, 1 the title
                 ' and 2 the quadrant; each series then takes a pair of slots, label and visible
                 ' flag, from slot 3 on; slot 15 is the show-points flag.
-                Dim SeriesLabels(15) As String
+                Dim Options(15) As String
 
-                SeriesLabels(0) = CStr(ChartID)
-                SeriesLabels(1) = Title(ChartID)
-                SeriesLabels(2) = CStr(Quadrant(0))
+                Options(0) = CStr(ChartID)
+                Options(1) = Title(ChartID)
+                Options(2) = CStr(Quadrant(0))
 
                 Dim C As Integer = 2
                 ' Six series fill slots 3 to 14, the most that fits before slot 15. A chart with
                 ' three series fills slots 3 to 8 and leaves 9 to 14 empty.
                 For S As Integer = 0 To (nSeries(ChartID) - 1)
-                    C += 1 : SeriesLabels(C) = Labels(ChartID, S)
-                    C += 1 : SeriesLabels(C) = CStr(Show_Series(ChartID, S))
+                    C += 1 : Options(C) = Labels(ChartID, S)
+                    C += 1 : Options(C) = CStr(Show_Series(ChartID, S))
                 Next
 
-                SeriesLabels(15) = CStr(Show_Points(ChartID))
-
-                Dim R As Boolean = False
-
-                R = frmChart_Options.Show_Chart_Options(SeriesLabels)
+                Options(15) = CStr(Show_Points(ChartID))
 
                 ' A True result triggers a full rebuild, which reads the quadrant, series
                 ' visibility and point flags from the base variables again through
                 ' Get_User_Defaults.
-                If R = True Then Refresh_Form(True)
+                If frmChart_Options.Show_Chart_Options(Options) Then Refresh_Form(True)
 
             Case "Reset_Scaling"
 
@@ -885,7 +879,7 @@ Public Class frmChart
         ' Set_Axis_Scale.
         If Loading = True Then Exit Sub
 
-        Dim TSC As New ToolStripComboBox
+        Dim TSC As ToolStripComboBox
         Dim OldIndex As Integer
         Dim NewIndex As Integer
 
