@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Chart Options dialog of frmChart: the quadrant (which way the axes run), the series shown and
-''' whether points are marked. OK writes them to the project data as variables 75 (quadrant), 76
-''' (one flag per series, ArrayID = series) and 77 (points), keyed by the chart number, which is
-''' where frmChart.Get_User_Defaults reads them on the next build.
+''' whether points are marked. OK writes them to the project data as variables kChart_Quadrant,
+''' kChart_Series (one flag per series, ArrayID = series) and kChart_Points, keyed by the chart
+''' number, which is where frmChart.Get_User_Defaults reads them on the next build.
 ''' </summary>
 Public Class frmChart_Options
 
@@ -66,13 +66,13 @@ Public Class frmChart_Options
 
         ' Save to the project data, keyed by the chart number
         For Q As Integer = 1 To 4
-            If Quadrant_Buttons(Q).Checked Then cVariables.Set_Base_Variable(Q, 75, ChartID, 0, 1)
+            If Quadrant_Buttons(Q).Checked Then cVariables.Set_Base_Variable(Q, kChart_Quadrant, ChartID, 0, 1)
         Next
         For S As Integer = 0 To 5
             If Series_Boxes(S) Is Nothing Then Exit For
-            cVariables.Set_Base_Variable(Series_Boxes(S).Checked, 76, ChartID, S, 1)
+            cVariables.Set_Base_Variable(Series_Boxes(S).Checked, kChart_Series, ChartID, S, 1)
         Next
-        cVariables.Set_Base_Variable(chkPoints.Checked, 77, ChartID, 0, 1)
+        cVariables.Set_Base_Variable(chkPoints.Checked, kChart_Points, ChartID, 0, 1)
         Return True
 
     End Function
