@@ -85,8 +85,8 @@ Public Class frmChart
         Me.MdiParent = frmMain
         Me.MinimizeBox = False
 
-        ' Base variables kForm_Width to kForm_State, keyed by FormID, hold the saved width, height, left, top and
-        ' window state.
+        ' Base variables kForm_Width to kForm_State, keyed by FormID, hold the saved width, height,
+        ' left, top and window state.
         Dim FormWidth As Integer = CInt(cVariables.Get_Base_Variable(kForm_Width, FormID, 0, 0))
         Dim FormHeight As Integer = CInt(cVariables.Get_Base_Variable(kForm_Height, FormID, 0, 0))
         Dim FormLeft As Integer = CInt(cVariables.Get_Base_Variable(kForm_Left, FormID, 0, 0))
@@ -502,16 +502,16 @@ Public Class frmChart
     ''' </summary>
     Private Sub Get_User_Defaults()
 
-        ' Base variable kChart_Quadrant holds the user's quadrant; 0 or anything outside 1 to 4 falls back to
-        ' the chart's default, so a stored 0 for chart 8 gives quadrant 1.
+        ' Base variable kChart_Quadrant holds the user's quadrant; 0 or anything outside 1 to 4 falls
+        ' back to the chart's default, so a stored 0 for chart 8 gives quadrant 1.
         Quadrant(0) = CInt(cVariables.Get_Base_Variable(kChart_Quadrant, ChartID, 0, 1))
 
         If Quadrant(0) < 1 Then Quadrant(0) = Quadrant(ChartID)
         If Quadrant(0) > 4 Then Quadrant(0) = Quadrant(ChartID)
 
         For N As Integer = 0 To (nSeries(ChartID) - 1)
-            ' Base variable kChart_Series is read once per series index, giving one visibility flag for each
-            ' series.
+            ' Base variable kChart_Series is read once per series index, giving one visibility flag
+            ' for each series.
             Show_Series(ChartID, N) = CBool(cVariables.Get_Base_Variable(kChart_Series, ChartID, N, 1))
         Next
 
@@ -698,8 +698,8 @@ Public Class frmChart
                 XScale_Text = "Layer "
                 YScale_Text = "Compression "
             Case 8
-                ' Base variable kTime_Scale picks the time unit; any value other than "Days" or "Months"
-                ' is shown as years.
+                ' Base variable kTime_Scale picks the time unit; any value other than "Days" or
+                ' "Months" is shown as years.
                 Select Case cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
                     Case "Days" : XAxisText = "Time (days)"
                     Case "Months" : XAxisText = "Time (months)"
