@@ -65,11 +65,11 @@ Public Class frmOutput
         '*************************************************
         ' set window attributes:
         '*************************************************
-        Dim Width As Integer = cVariables.Get_Base_Variable(50, FormID, 0, 0)
-        Dim Height As Integer = cVariables.Get_Base_Variable(51, FormID, 0, 0)
-        Dim X_Pos As Integer = cVariables.Get_Base_Variable(52, FormID, 0, 0)
-        Dim Y_Pos As Integer = cVariables.Get_Base_Variable(53, FormID, 0, 0)
-        Dim State As Integer = cVariables.Get_Base_Variable(54, FormID, 0, 0)
+        Dim Width As Integer = cVariables.Get_Base_Variable(kForm_Width, FormID, 0, 0)
+        Dim Height As Integer = cVariables.Get_Base_Variable(kForm_Height, FormID, 0, 0)
+        Dim X_Pos As Integer = cVariables.Get_Base_Variable(kForm_Left, FormID, 0, 0)
+        Dim Y_Pos As Integer = cVariables.Get_Base_Variable(kForm_Top, FormID, 0, 0)
+        Dim State As Integer = cVariables.Get_Base_Variable(kForm_State, FormID, 0, 0)
 
         Dim Reset As Boolean = False
         ' If any one saved size or position falls outside the screen working area, or the size is
@@ -187,7 +187,7 @@ Public Class frmOutput
 
         '*************************************************
         Select Case FormID
-            Case 37 ' Output_Table
+            Case kfrmSettlLayer
                 ' Widths are scaled by DPI_Correction so the columns keep their proportions on
                 ' high-DPI displays.
                 grid.Cols(1).Width = 40 * DPI_Correction
@@ -337,31 +337,31 @@ Public Class frmOutput
         ' Each getter returns its record count in element 0. An unmatched form ID keeps {0}, so
         ' the data loop below never runs.
         Select Case Form
-            Case 31 ' Stress_Eff
+            Case kfrmStressEff
                 OutputResults = cUser_Results.Get_Results_Stress_Eff() 'RETURNS ARRAY OF DEPTHS INCLUDING # RECORDS INTO [0]
-            Case 32 ' Stress_Comp
+            Case kfrmStressComp
                 OutputResults = cUser_Results.Get_Results_Stress_Comp() 'RETURNS ARRAY OF DEPTHS INCLUDING # RECORDS INTO [0]
-            Case 33 ' Stress_Total
+            Case kfrmStressTotal
                 OutputResults = cUser_Results.Get_Results_Stress_Total() 'RETURNS ARRAY OF DEPTHS INCLUDING # RECORDS INTO [0]
-            Case 34 ' Settl_Total
+            Case kfrmSettlTotal
                 OutputResults = cUser_Results.Get_Results_Settl_Total() 'RETURNS ARRAY OF LAYERS INCLUDING # RECORDS INTO [0]
                 Is_Settlement = True
-            Case 35 ' Settl_Diff
+            Case kfrmSettlDiff
                 OutputResults = cUser_Results.Get_Results_Settl_Diff() 'RETURNS ARRAY OF LAYERS INCLUDING # RECORDS INTO [0]
                 Is_Settlement = True
-            Case 36 ' Settl_Comp
+            Case kfrmSettlComp
                 OutputResults = cUser_Results.Get_Results_Settl_Comp() 'RETURNS ARRAY OF LAYERS INCLUDING # RECORDS INTO [0]
                 Is_Settlement = True
-            Case 37 ' Output_Table
+            Case kfrmSettlLayer
                 OutputResults = cUser_Results.Get_Results_Settl_Layer() 'RETURNS ARRAY OF LAYERS INCLUDING # RECORDS INTO [0]
                 NeedsDepth = False
-            Case 38 ' Settl_Time
+            Case kfrmSettlTime
                 OutputResults = cUser_Results.Get_Results_Settl_Time() 'RETURNS ARRAY OF TIMES INCLUDING # RECORDS INTO [0]
                 NeedsDepth = False
                 HasMethod = True
                 ' The value read here selects the unit label written to the header cell at row 4,
                 ' column 1; any other value leaves that cell as built from OutputInfo.
-                VariableText = cVariables.Get_Base_Variable(137, 110, 0, 1)
+                VariableText = cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
                 Select Case VariableText
                     Case "Days"
                         grid(4, 1) = "(days)"
@@ -428,7 +428,7 @@ Public Class frmOutput
         '*********************************************************************************
         Dim Title As String = Me.Text
 
-        Dim Footer_Text As String = cVariables.Get_Base_Variable(101, 100, 0, 1)
+        Dim Footer_Text As String = cVariables.Get_Base_Variable(kProj_Name, 100, 0, 1)
         Dim Footer_Left As String = Title & " - " & Footer_Text
 
         ' The hidden title row gets the window title and footer text and is shown only for the
@@ -590,11 +590,11 @@ Public Class frmOutput
         Dim Menu_Text As String = "Print " & PrintInfo.Topic & "..."
         ' The print and export menu entries are relabelled with this window's title each time it
         ' becomes active.
-        cMainMenu.Modify_Menu_Item(26, Menu_Text, True, True, False)
-        cToolbar.Modify_Toolbar_Button(6, Menu_Text, 0, True, True, False)
+        cMainMenu.Modify_Menu_Item(mnuPrint, Menu_Text, True, True, False)
+        cToolbar.Modify_Toolbar_Button(btnPrint, Menu_Text, 0, True, True, False)
 
         Menu_Text = "Export " & PrintInfo.Topic & " to Text File..."
-        cMainMenu.Modify_Menu_Item(21, Menu_Text, True, True, False)
+        cMainMenu.Modify_Menu_Item(mnuExport_Results, Menu_Text, True, True, False)
 
         '*************************************************
         Dim This_FormID As Integer = Me.Tag
