@@ -267,7 +267,7 @@ Public Class frmOutput
         ' rows.
         grid.MergedRanges.Clear()
 
-        Dim Form As Integer = Me.Tag
+        Dim FormID As Integer = Me.Tag
         '*************************************************
         Dim cr As CellRange = grid.GetCellRange(0, 0, 0, nCols)
         ' Row 0 is merged across all columns and styled as a title; it stays hidden on screen, and
@@ -287,15 +287,15 @@ Public Class frmOutput
 
         ' Entry 0 of OutputInfo for this form carries the entry count, and entries 1 to Count each
         ' describe one header cell.
-        For i As Integer = 1 To OutputInfo(Form, 0).Count
-            iRow = OutputInfo(Form, i).Row
+        For i As Integer = 1 To OutputInfo(FormID, 0).Count
+            iRow = OutputInfo(FormID, i).Row
             iRow += 1 'plotting data starts on row 1 (fixed rows start on row 0)
-            iCol1 = OutputInfo(Form, i).Col1
-            iCol2 = OutputInfo(Form, i).Col2
-            iVar = OutputInfo(Form, i).VarID
-            strText = OutputInfo(Form, i).Text
-            iUnit = OutputInfo(Form, i).UnitID
-            iStyle = OutputInfo(Form, i).Style
+            iCol1 = OutputInfo(FormID, i).Col1
+            iCol2 = OutputInfo(FormID, i).Col2
+            iVar = OutputInfo(FormID, i).VarID
+            strText = OutputInfo(FormID, i).Text
+            iUnit = OutputInfo(FormID, i).UnitID
+            iStyle = OutputInfo(FormID, i).Style
 
             Contents = ""
 
@@ -331,12 +331,11 @@ Public Class frmOutput
         Dim NeedsDepth As Boolean = True
         Dim HasMethod As Boolean = False
         Dim OutputResults() As Integer = {0}
-        Dim VariableText As String
         Dim Is_Settlement As Boolean = False
 
         ' Each getter returns its record count in element 0. An unmatched form ID keeps {0}, so
         ' the data loop below never runs.
-        Select Case Form
+        Select Case FormID
             Case kfrmStressEff
                 OutputResults = cUser_Results.Get_Results_Stress_Eff() 'RETURNS ARRAY OF DEPTHS INCLUDING # RECORDS INTO [0]
             Case kfrmStressComp
@@ -361,8 +360,7 @@ Public Class frmOutput
                 HasMethod = True
                 ' The value read here selects the unit label written to the header cell at row 4,
                 ' column 1; any other value leaves that cell as built from OutputInfo.
-                VariableText = cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
-                Select Case VariableText
+                Select Case cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
                     Case "Days"
                         grid(4, 1) = "(days)"
                     Case "Months"
@@ -479,8 +477,7 @@ Public Class frmOutput
 
         ' The grid is scaled to fit the page width, so wide tables do not spill onto extra pages
         ' horizontally.
-        Dim Flags As Integer = PrintGridFlags.FitToPageWidth
-        grid.PrintGrid(Me.Text, Flags)
+        grid.PrintGrid(Me.Text, PrintGridFlags.FitToPageWidth)
 
         grid.Rows(0).Visible = False
         Application.DoEvents() 'prevents calling form from being left in grayed-out state
@@ -548,10 +545,8 @@ Public Class frmOutput
     End Function
     '*************************************************************************************************************
     Private Sub Button_Click(ByVal sender As Object, ByVal e As EventArgs)
-        ' The new button is discarded at once when it is replaced by the cast, so sender must be a
-        ' ToolStripButton.
-        Dim Button As New ToolStripButton
-        Button = CType(sender, ToolStripButton)
+        ' sender must be a ToolStripButton.
+        Dim Button As ToolStripButton = CType(sender, ToolStripButton)
         Dim This_FormID As Integer = Me.Tag
         ' The dispatch matches the Name given to the button in Initialize_Form, so renaming the
         ' button means changing this case as well.
