@@ -1,8 +1,9 @@
 ''' <summary>
-''' Keeps the output toolbar combos in step with stored choices: code 350 is the layer (combo 45),
-''' 351 the method (43), 352 the group (47), 353/354 the two points (49/51) and 355/356 the two
-''' periods (53/55). Stored choices are 1-based while SelectedIndex is 0-based. The Initialize
-''' routines therefore set N - 1, and Validate_Output_Options stores the index plus 1.
+''' Keeps the output toolbar combos in step with stored choices: kOpt_Layer is the layer (combo
+''' cboLayer), kOpt_Method the method (cboMethod), kOpt_Group the group (cboGroup), kOpt_XY1/kOpt_XY2
+''' the two points (cboXY1/cboXY2) and kOpt_T1/kOpt_T2 the two periods (cboPeriod1/cboPeriod2).
+''' Stored choices are 1-based while SelectedIndex is 0-based. The Initialize routines therefore set
+''' N - 1, and Validate_Output_Options stores the index plus 1.
 ''' </summary>
 Public Class clsOutput_Options
     '
@@ -28,24 +29,24 @@ Public Class clsOutput_Options
         '
         Dim i As Integer, N As Integer, j As Integer
         '
-        cToolbar.myComboBox(43).Items.Clear()
+        cToolbar.myComboBox(cboMethod).Items.Clear()
         '
         For i = 1 To 3
             ' Save_Marker is captured on entry and restored on exit, so list changes and stored
             ' writes here leave it unchanged. Only non-empty Method_List names are added, so the
             ' combo may hold fewer than three items.
             If Method_List(i) <> "" Then      'Add Only Valid Names
-                cToolbar.myComboBox(43).Items.Add(Method_List(i))
+                cToolbar.myComboBox(cboMethod).Items.Add(Method_List(i))
             End If
         Next
         '
-        N = cVariables.Get_Base_Variable(351, 0, 0, 1)      'Get Available Method Selection
+        N = cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1)      'Get Available Method Selection
         '
         Select Case Method_Analysis
 
             ' For methods 1 to 3 the stored method is forced to Method_Analysis itself, and the
             ' combo shows its first item.
-            Case 1, 2, 3
+            Case kCalc_Boussinesq, kCalc_Westergaard, kCalc_2To1
                 N = Method_Analysis : j = 0     'End Point
                 'Forcing Output For a Specific Method
                 'which Makes sence only for Effective Stress.
@@ -70,9 +71,9 @@ Public Class clsOutput_Options
                 '
         End Select
         '
-        cVariables.Set_Base_Variable(N, 351, 0, 0, 1)     'Set Valid Selection Based on AnalyID
+        cVariables.Set_Base_Variable(N, kOpt_Method, 0, 0, 1)     'Set Valid Selection Based on AnalyID
         '
-        cToolbar.myComboBox(43).SelectedIndex = j   'Set Value To Selector
+        cToolbar.myComboBox(cboMethod).SelectedIndex = j   'Set Value To Selector
         '
         Save_Marker = Marker
         '
@@ -84,43 +85,43 @@ Public Class clsOutput_Options
         '
         Dim i As Integer, N As Integer
         '
-        N = cVariables.Get_Base_Variable(350, 0, 0, 1)      'Get Requested Output Layer N
+        N = cVariables.Get_Base_Variable(kOpt_Layer, 0, 0, 1)      'Get Requested Output Layer N
         '
         If N < 1 Or N > GroupInfo(0).nLayer Then
             ' An out-of-range stored layer is reset to 1 and saved. SelectedIndex N - 1 is then
             ' valid whenever at least one layer exists.
             N = 1                                   'First Layer is Always A Soil
-            cVariables.Set_Base_Variable(N, 350, 0, 0, 1)
+            cVariables.Set_Base_Variable(N, kOpt_Layer, 0, 0, 1)
         End If
         '
-        cToolbar.myComboBox(45).Items.Clear()
+        cToolbar.myComboBox(cboLayer).Items.Clear()
         '
         For i = 1 To GroupInfo(0).nLayer
             '                                               '
-            cToolbar.myComboBox(45).Items.Add(GroupInfo(i).Text)
+            cToolbar.myComboBox(cboLayer).Items.Add(GroupInfo(i).Text)
             '
         Next
         '
-        cToolbar.myComboBox(45).SelectedIndex = N - 1
+        cToolbar.myComboBox(cboLayer).SelectedIndex = N - 1
         '
-        N = cVariables.Get_Base_Variable(352, 0, 0, 1)      'Goet Requested Output Group N
+        N = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)      'Goet Requested Output Group N
         '
         If N < 1 Or N > GroupInfo(0).Count Then
             ' The group list reads entries 1..GroupInfo(0).Count of the same array whose entries
             ' 1..nLayer fill the layer list, and it is clamped the same way.
             N = 1
-            cVariables.Set_Base_Variable(N, 352, 0, 0, 1)
+            cVariables.Set_Base_Variable(N, kOpt_Group, 0, 0, 1)
         End If
         '
-        cToolbar.myComboBox(47).Items.Clear()
+        cToolbar.myComboBox(cboGroup).Items.Clear()
         '
         For i = 1 To GroupInfo(0).Count
             '                                               '
-            cToolbar.myComboBox(47).Items.Add(GroupInfo(i).Text)
+            cToolbar.myComboBox(cboGroup).Items.Add(GroupInfo(i).Text)
             '
         Next
         '
-        cToolbar.myComboBox(47).SelectedIndex = N - 1
+        cToolbar.myComboBox(cboGroup).SelectedIndex = N - 1
         '
         Save_Marker = Marker
         '
@@ -149,7 +150,7 @@ Public Class clsOutput_Options
                     ' Times other than the two values with fixed labels are formatted by
                     ' xConvert_Double and given a unit.
                     Time = Coord_T1(i)
-                    tStr = cVariables.xConvert_Double(CStr(Time), 19, 2)
+                    tStr = cVariables.xConvert_Double(CStr(Time), kPeriod_Validation, 2)
                     ' The unit depends on the formatted text: a value that formats to 1 or less
                     ' reads "month", and anything larger reads "months".
                     If CDbl(tStr) > 1 Then
@@ -163,35 +164,35 @@ Public Class clsOutput_Options
             '
         Next
         'First, Initialize Start Period Combo
-        N1 = cVariables.Get_Base_Variable(355, 0, 0, 1)      'Get Requested Start Period N1
+        N1 = cVariables.Get_Base_Variable(kOpt_T1, 0, 0, 1)      'Get Requested Start Period N1
         If N1 < 1 Or N1 > Coord_T1(0) Then
             N1 = 1
-            cVariables.Set_Base_Variable(N1, 355, 0, 0, 1)   'Save
+            cVariables.Set_Base_Variable(N1, kOpt_T1, 0, 0, 1)   'Save
         End If
         '
-        cToolbar.myComboBox(53).Items.Clear()  'Set Period List
+        cToolbar.myComboBox(cboPeriod1).Items.Clear()  'Set Period List
         ' Both period combos get the same list, and each keeps its own stored choice with the same
         ' fallback to 1.
         For i = 1 To Coord_T1(0)                    '
-            cToolbar.myComboBox(53).Items.Add(strPeriod(i))
+            cToolbar.myComboBox(cboPeriod1).Items.Add(strPeriod(i))
         Next
         '
-        cToolbar.myComboBox(53).SelectedIndex = N1 - 1   'Display Value
+        cToolbar.myComboBox(cboPeriod1).SelectedIndex = N1 - 1   'Display Value
         '
         'Then, Initialize Second Period Combo
-        N2 = cVariables.Get_Base_Variable(356, 0, 0, 1)      'Get Requested Second Period N2
+        N2 = cVariables.Get_Base_Variable(kOpt_T2, 0, 0, 1)      'Get Requested Second Period N2
         ' The second period is checked independently, so both combos may name the same period.
         If N2 < 1 Or N2 > Coord_T1(0) Then
             N2 = 1
-            cVariables.Set_Base_Variable(N2, 356, 0, 0, 1)   'Save
+            cVariables.Set_Base_Variable(N2, kOpt_T2, 0, 0, 1)   'Save
         End If
         '
-        cToolbar.myComboBox(55).Items.Clear()  'Set Period List
+        cToolbar.myComboBox(cboPeriod2).Items.Clear()  'Set Period List
         For i = 1 To Coord_T1(0)                    '
-            cToolbar.myComboBox(55).Items.Add(strPeriod(i))
+            cToolbar.myComboBox(cboPeriod2).Items.Add(strPeriod(i))
         Next
         '
-        cToolbar.myComboBox(55).SelectedIndex = N2 - 1   'Display Value
+        cToolbar.myComboBox(cboPeriod2).SelectedIndex = N2 - 1   'Display Value
         '
         Save_Marker = Marker
         '
@@ -213,8 +214,8 @@ Public Class clsOutput_Options
             ' positions, so they need at least that many entries.
             tY = CStr(Coord_Y(i))
             '
-            tX = cVariables.xConvert_Double(tX, 950, 2)   'Format950(X) is with 2 digits check the variables
-            tY = cVariables.xConvert_Double(tY, 950, 2)   'Format950(Y) is with 2 digits
+            tX = cVariables.xConvert_Double(tX, kCalc_MeshXY, 2)   'Format of kCalc_MeshXY (X) is with 2 digits check the variables
+            tY = cVariables.xConvert_Double(tY, kCalc_MeshXY, 2)   'Format of kCalc_MeshXY (Y) is with 2 digits
             '
             If Len(Coord_L(i)) > 0 Then
                 ' A non-empty label goes before the coordinates, as in "A (x, y)"; an unlabelled
@@ -226,37 +227,37 @@ Public Class clsOutput_Options
             '
         Next
         'Set Combo-Boxies First Coordinate Output
-        N1 = cVariables.Get_Base_Variable(353, 0, 0, 1) 'Get Requested
+        N1 = cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1) 'Get Requested
         If N1 < 1 Or N1 > Coord_X(0) Then
             N1 = 1
-            cVariables.Set_Base_Variable(N1, 353, 0, 0, 1)
+            cVariables.Set_Base_Variable(N1, kOpt_XY1, 0, 0, 1)
         End If
         '
-        cToolbar.myComboBox(49).Items.Clear()
+        cToolbar.myComboBox(cboXY1).Items.Clear()
         ' Both point combos share one list; an out-of-range stored point becomes 1 and is saved.
         For i = 1 To Coord_X(0)
             '                                               '
-            cToolbar.myComboBox(49).Items.Add(strXY(i))
+            cToolbar.myComboBox(cboXY1).Items.Add(strXY(i))
             '
         Next
         '
-        cToolbar.myComboBox(49).SelectedIndex = N1 - 1
+        cToolbar.myComboBox(cboXY1).SelectedIndex = N1 - 1
         '
         'Set Combo_Boxies Second Coordinate Output
-        N2 = cVariables.Get_Base_Variable(354, 0, 0, 1) 'Get Requested
+        N2 = cVariables.Get_Base_Variable(kOpt_XY2, 0, 0, 1) 'Get Requested
         If N2 < 1 Or N2 > Coord_X(0) Then
             N2 = 1
-            cVariables.Set_Base_Variable(N2, 354, 0, 0, 1)
+            cVariables.Set_Base_Variable(N2, kOpt_XY2, 0, 0, 1)
         End If
         '
-        cToolbar.myComboBox(51).Items.Clear()
+        cToolbar.myComboBox(cboXY2).Items.Clear()
         For i = 1 To Coord_X(0)
             '
-            cToolbar.myComboBox(51).Items.Add(strXY(i))
+            cToolbar.myComboBox(cboXY2).Items.Add(strXY(i))
             '
         Next
         '
-        cToolbar.myComboBox(51).SelectedIndex = N2 - 1
+        cToolbar.myComboBox(cboXY2).SelectedIndex = N2 - 1
         '
         Save_Marker = Marker
         '
@@ -286,65 +287,65 @@ Public Class clsOutput_Options
                 Select Case Method_Analysis
                     ' While Method_Analysis is 1, 2 or 3, the pick is ignored and Method_Analysis
                     ' is stored, matching Initialize_Output_Method.
-                    Case 1, 2, 3 : Selected = Method_Analysis
+                    Case kCalc_Boussinesq, kCalc_Westergaard, kCalc_2To1 : Selected = Method_Analysis
                 End Select
                 '
-                A1 = cVariables.Get_Base_Variable(351, 0, 0, 1)      'Used to control combo list selection
-                ' Example: with method 12, picking the second item gives Selected 2. If code 351
+                A1 = cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1)      'Used to control combo list selection
+                ' Example: with method 12, picking the second item gives Selected 2. If kOpt_Method
                 ' holds 1, it becomes 2 and True is returned.
                 If A1 <> Selected Then                      'If box selection was changed
                     A1 = Selected
-                    cVariables.Set_Base_Variable(A1, 351, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A1, kOpt_Method, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Layer"
                 ' Selected is not range-checked. A combo with no selection (index -1) stores 0,
                 ' which the next Initialize run resets to 1.
-                A2 = cVariables.Get_Base_Variable(350, 0, 0, 1)
+                A2 = cVariables.Get_Base_Variable(kOpt_Layer, 0, 0, 1)
                 If A2 <> Selected Then
                     A2 = Selected
-                    cVariables.Set_Base_Variable(A2, 350, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A2, kOpt_Layer, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Group"
-                A3 = cVariables.Get_Base_Variable(352, 0, 0, 1)
+                A3 = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)
                 If A3 <> Selected Then
                     A3 = Selected
-                    cVariables.Set_Base_Variable(A3, 352, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A3, kOpt_Group, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "XY1"
-                A4 = cVariables.Get_Base_Variable(353, 0, 0, 1)
+                A4 = cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1)
                 If A4 <> Selected Then
                     A4 = Selected
-                    cVariables.Set_Base_Variable(A4, 353, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A4, kOpt_XY1, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "XY2"
-                A5 = cVariables.Get_Base_Variable(354, 0, 0, 1)
+                A5 = cVariables.Get_Base_Variable(kOpt_XY2, 0, 0, 1)
                 If A5 <> Selected Then
                     A5 = Selected
-                    cVariables.Set_Base_Variable(A5, 354, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A5, kOpt_XY2, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Period1"
-                A6 = cVariables.Get_Base_Variable(355, 0, 0, 1)
+                A6 = cVariables.Get_Base_Variable(kOpt_T1, 0, 0, 1)
                 If A6 <> Selected Then
                     A6 = Selected
-                    cVariables.Set_Base_Variable(A6, 355, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A6, kOpt_T1, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Period2"
-                A7 = cVariables.Get_Base_Variable(356, 0, 0, 1)
+                A7 = cVariables.Get_Base_Variable(kOpt_T2, 0, 0, 1)
                 If A7 <> Selected Then
                     A7 = Selected
-                    cVariables.Set_Base_Variable(A7, 356, 0, 0, 1)
+                    cVariables.Set_Base_Variable(A7, kOpt_T2, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
@@ -354,16 +355,16 @@ Public Class clsOutput_Options
     '
     Friend Sub Enable_Output_Options(ByVal frmName As String)
         '
-        cToolbar.Modify_Toolbar_Combobox(43, False, True)        'Allows forcing Multiple Output
+        cToolbar.Modify_Toolbar_Combobox(cboMethod, False, True)        'Allows forcing Multiple Output
         '
-        cToolbar.Modify_Toolbar_Combobox(47, False, False)         'Groups
-        ' Every combo starts inactive, and combo 43 alone keeps its second flag True. The cases
+        cToolbar.Modify_Toolbar_Combobox(cboGroup, False, False)         'Groups
+        ' Every combo starts inactive, and combo cboMethod alone keeps its second flag True. The cases
         ' below activate particular combos, and an unknown form name keeps only this baseline.
-        cToolbar.Modify_Toolbar_Combobox(45, False, False)      'Stress Layers
-        cToolbar.Modify_Toolbar_Combobox(49, False, False)                'XY ComboBoxes
-        cToolbar.Modify_Toolbar_Combobox(51, False, False)
-        cToolbar.Modify_Toolbar_Combobox(53, False, False)                'Time ComboBoxes
-        cToolbar.Modify_Toolbar_Combobox(55, False, False)
+        cToolbar.Modify_Toolbar_Combobox(cboLayer, False, False)      'Stress Layers
+        cToolbar.Modify_Toolbar_Combobox(cboXY1, False, False)                'XY ComboBoxes
+        cToolbar.Modify_Toolbar_Combobox(cboXY2, False, False)
+        cToolbar.Modify_Toolbar_Combobox(cboPeriod1, False, False)                'Time ComboBoxes
+        cToolbar.Modify_Toolbar_Combobox(cboPeriod2, False, False)
         '            N       The combobox user to access ComboBoxes ID
         '                    These 2 numbers need to be synch with
         '                    procmenu.frmMain.Initialize_ToolBar Variable
@@ -374,45 +375,45 @@ Public Class clsOutput_Options
             '
             Case "frmStressEff"
                 ' Effective stress uses the method, the first point and both period pickers.
-                cToolbar.Modify_Toolbar_Combobox(43, True, True)
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
-                cToolbar.Modify_Toolbar_Combobox(53, True, True)
-                cToolbar.Modify_Toolbar_Combobox(55, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboMethod, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboPeriod1, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboPeriod2, True, True)
                 '
             Case "frmStressTotal"
                 ' Total stress is the only form given the group picker.
-                cToolbar.Modify_Toolbar_Combobox(47, True, True)
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboGroup, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
                 '
             Case "frmStressComp"
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
-                cToolbar.Modify_Toolbar_Combobox(53, True, True)
-                cToolbar.Modify_Toolbar_Combobox(55, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboPeriod1, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboPeriod2, True, True)
                 '
             Case "frmSettlTotal"
-                cToolbar.Modify_Toolbar_Combobox(43, True, True)
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboMethod, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
                 '
             Case "frmSettlDiff"
                 ' Differential settlement is the only form that activates the second point picker,
                 ' paired with the first.
-                cToolbar.Modify_Toolbar_Combobox(43, True, True)
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
-                cToolbar.Modify_Toolbar_Combobox(51, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboMethod, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY2, True, True)
                 '
             Case "frmSettlComp"
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
                 '
             Case "frmSettlLayer"
-                cToolbar.Modify_Toolbar_Combobox(43, True, True)
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboMethod, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
                 '
             Case "frmSettlTime"
                 ' Settlement over time is the only form given the layer picker. The first point
                 ' picker is active on every listed form.
-                cToolbar.Modify_Toolbar_Combobox(43, True, True)
-                cToolbar.Modify_Toolbar_Combobox(45, True, True)
-                cToolbar.Modify_Toolbar_Combobox(49, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboMethod, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboLayer, True, True)
+                cToolbar.Modify_Toolbar_Combobox(cboXY1, True, True)
                 '
         End Select
         '
