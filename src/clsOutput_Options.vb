@@ -136,7 +136,6 @@ Public Class clsOutput_Options
         Dim strPeriod(Coord_T1(0)) As String, tStr As String
         ' strPeriod is sized by the count in Coord_T1(0) and filled from 1, so its labels line up
         ' with the 1-based stored periods.
-        Dim Time As Double
         '
         For i = 1 To Coord_T1(0)
             '
@@ -149,8 +148,7 @@ Public Class clsOutput_Options
                 Case Else
                     ' Times other than the two values with fixed labels are formatted by
                     ' xConvert_Double and given a unit.
-                    Time = Coord_T1(i)
-                    tStr = cVariables.xConvert_Double(CStr(Time), kPeriod_Validation, 2)
+                    tStr = cVariables.xConvert_Double(CStr(Coord_T1(i)), kPeriod_Validation, 2)
                     ' The unit depends on the formatted text: a value that formats to 1 or less
                     ' reads "month", and anything larger reads "months".
                     If CDbl(tStr) > 1 Then
@@ -269,11 +267,11 @@ Public Class clsOutput_Options
         '
         If Analysis_Marker < 1 Then Exit Function
         '
-        Dim A1 As Integer, A2 As Integer, A3 As Integer, A4 As Integer, A5 As Integer
+        Dim Stored_Method As Integer, Stored_Layer As Integer, Stored_Group As Integer, Stored_XY1 As Integer, Stored_XY2 As Integer
         ' Returns False and stores nothing until Analysis_Marker is at least 1. Otherwise it
         ' stores the named combo's choice and returns True only when the stored value changed. An
         ' unknown Name also returns False.
-        Dim A6 As Integer, A7 As Integer
+        Dim Stored_Period1 As Integer, Stored_Period2 As Integer
         '
         Selected = Selected + 1
         '
@@ -290,62 +288,62 @@ Public Class clsOutput_Options
                     Case kCalc_Boussinesq, kCalc_Westergaard, kCalc_2To1 : Selected = Method_Analysis
                 End Select
                 '
-                A1 = cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1)      'Used to control combo list selection
+                Stored_Method = cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1)      'Used to control combo list selection
                 ' Example: with method 12, picking the second item gives Selected 2. If kOpt_Method
                 ' holds 1, it becomes 2 and True is returned.
-                If A1 <> Selected Then                      'If box selection was changed
-                    A1 = Selected
-                    cVariables.Set_Base_Variable(A1, kOpt_Method, 0, 0, 1)
+                If Stored_Method <> Selected Then                      'If box selection was changed
+                    Stored_Method = Selected
+                    cVariables.Set_Base_Variable(Stored_Method, kOpt_Method, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Layer"
                 ' Selected is not range-checked. A combo with no selection (index -1) stores 0,
                 ' which the next Initialize run resets to 1.
-                A2 = cVariables.Get_Base_Variable(kOpt_Layer, 0, 0, 1)
-                If A2 <> Selected Then
-                    A2 = Selected
-                    cVariables.Set_Base_Variable(A2, kOpt_Layer, 0, 0, 1)
+                Stored_Layer = cVariables.Get_Base_Variable(kOpt_Layer, 0, 0, 1)
+                If Stored_Layer <> Selected Then
+                    Stored_Layer = Selected
+                    cVariables.Set_Base_Variable(Stored_Layer, kOpt_Layer, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Group"
-                A3 = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)
-                If A3 <> Selected Then
-                    A3 = Selected
-                    cVariables.Set_Base_Variable(A3, kOpt_Group, 0, 0, 1)
+                Stored_Group = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)
+                If Stored_Group <> Selected Then
+                    Stored_Group = Selected
+                    cVariables.Set_Base_Variable(Stored_Group, kOpt_Group, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "XY1"
-                A4 = cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1)
-                If A4 <> Selected Then
-                    A4 = Selected
-                    cVariables.Set_Base_Variable(A4, kOpt_XY1, 0, 0, 1)
+                Stored_XY1 = cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1)
+                If Stored_XY1 <> Selected Then
+                    Stored_XY1 = Selected
+                    cVariables.Set_Base_Variable(Stored_XY1, kOpt_XY1, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "XY2"
-                A5 = cVariables.Get_Base_Variable(kOpt_XY2, 0, 0, 1)
-                If A5 <> Selected Then
-                    A5 = Selected
-                    cVariables.Set_Base_Variable(A5, kOpt_XY2, 0, 0, 1)
+                Stored_XY2 = cVariables.Get_Base_Variable(kOpt_XY2, 0, 0, 1)
+                If Stored_XY2 <> Selected Then
+                    Stored_XY2 = Selected
+                    cVariables.Set_Base_Variable(Stored_XY2, kOpt_XY2, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Period1"
-                A6 = cVariables.Get_Base_Variable(kOpt_T1, 0, 0, 1)
-                If A6 <> Selected Then
-                    A6 = Selected
-                    cVariables.Set_Base_Variable(A6, kOpt_T1, 0, 0, 1)
+                Stored_Period1 = cVariables.Get_Base_Variable(kOpt_T1, 0, 0, 1)
+                If Stored_Period1 <> Selected Then
+                    Stored_Period1 = Selected
+                    cVariables.Set_Base_Variable(Stored_Period1, kOpt_T1, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
             Case "Period2"
-                A7 = cVariables.Get_Base_Variable(kOpt_T2, 0, 0, 1)
-                If A7 <> Selected Then
-                    A7 = Selected
-                    cVariables.Set_Base_Variable(A7, kOpt_T2, 0, 0, 1)
+                Stored_Period2 = cVariables.Get_Base_Variable(kOpt_T2, 0, 0, 1)
+                If Stored_Period2 <> Selected Then
+                    Stored_Period2 = Selected
+                    cVariables.Set_Base_Variable(Stored_Period2, kOpt_T2, 0, 0, 1)
                     Validate_Output_Options = True
                 End If
                 '
