@@ -934,11 +934,11 @@ Public Class frmChart
 
         ' The saved printer settings give the printer name in slot 0, four margins in slots 1 to
         ' 4, and landscape as a Boolean string in slot 5.
-        Dim P() As String = cPrinting.Get_Printer_Settings()
-        PrintDocument.DefaultPageSettings.PrinterSettings.PrinterName = P(0)
+        Dim Settings() As String = cPrinting.Get_Printer_Settings()
+        PrintDocument.DefaultPageSettings.PrinterSettings.PrinterName = Settings(0)
         System.Windows.Forms.Application.DoEvents()
 
-        PageSettings.Landscape = CBool(P(5))
+        PageSettings.Landscape = CBool(Settings(5))
 
         Dim PW As Integer = CInt(PageSettings.PrintableArea.Width)
         Dim PH As Integer = CInt(PageSettings.PrintableArea.Height)
@@ -955,10 +955,10 @@ Public Class frmChart
         Dim Margin(4) As Integer
         ' Margins are reduced by the printer's hard margins because the rectangle is measured from
         ' the printable origin; a saved left margin of 100 with a hard margin of 25 gives 75.
-        Margin(1) = (CInt(P(1)) - HX)
-        Margin(2) = (CInt(P(2)) - HX)
-        Margin(3) = (CInt(P(3)) - HY)
-        Margin(4) = (CInt(P(4)) - HY)
+        Margin(1) = (CInt(Settings(1)) - HX)
+        Margin(2) = (CInt(Settings(2)) - HX)
+        Margin(3) = (CInt(Settings(3)) - HY)
+        Margin(4) = (CInt(Settings(4)) - HY)
 
         Dim CR As New Rectangle
         CR.X = Margin(1)
