@@ -1000,7 +1000,7 @@ Public Class clsData_Action
 
         AppLog.Add("...Update Status Bar")
         Dim MyString As String = ""
-        cVariables.AfterEdit_Action(101, 100, 0, 0)
+        cVariables.AfterEdit_Action(101, kGroup_Info, 0, 0)
         ' For a new project User_Data_Path is empty, so the status label shows no file name.
         MyString = cFile_Action.Extract_FileName(User_Data_Path)
         cStatusbar.Set_Statusbar_Label(2, MyString, True)
@@ -1210,7 +1210,7 @@ Public Class clsData_Action
 
         ' Group 131 holds the initial pore pressures. Selecting it alone is refused here; in a
         ' multiple selection the loop below skips it and deletes the others.
-        If MyName = "frmPore" And VarID = 1 AndAlso MyArray(1) = 131 Then
+        If MyName = "frmPore" And VarID = 1 AndAlso MyArray(1) = kGroup_Initial_Pore Then
             MyMessage = "Sorry!  Cannot delete initial pore pressures."
             MsgBox(MyMessage, MsgBoxStyle.Information, _
                             "Delete Pore Pressures")
@@ -1277,7 +1277,7 @@ Public Class clsData_Action
         ' A failed data delete leaves that node in the tree, and the loop moves on to the next
         ' selected group.
         For Index = 1 To VarID
-            If MyArray(Index) <> 131 Then
+            If MyArray(Index) <> kGroup_Initial_Pore Then
                 myProceed = cUser_Data.Delete_Data_By_GroupID(MyArray(Index))
 
                 If myProceed Then
@@ -1313,7 +1313,7 @@ Public Class clsData_Action
                     Case "frmLayer", "frmLoad", "frmExcv"
                         MyArray.Add(TreeInfo(Index).GroupID)
                     Case "frmPore"
-                        If TreeInfo(Index).GroupID <> 131 Then
+                        If TreeInfo(Index).GroupID <> kGroup_Initial_Pore Then
                             MyArray.Add(TreeInfo(Index).GroupID)
                         End If
                 End Select
@@ -1375,7 +1375,7 @@ Public Class clsData_Action
 
             ' The limit is checked before a GroupID is reserved, so a refused layer does not
             ' advance the counter.
-            If TypeOfData = "Soil Layer" AndAlso LayerInfo(0).Count >= 25 Then
+            If TypeOfData = "Soil Layer" AndAlso LayerInfo(0).Count >= kMaxLayers Then
                 Too_Many_Layers = True
                 ' A bare exception is enough here: the When filter on Too_Many_Layers routes it to
                 ' the limit message instead of the general error.
@@ -1405,7 +1405,7 @@ Public Class clsData_Action
 
             User_Message = ""
             User_Message = User_Message & "Sorry!  This release of " & Title
-            User_Message = User_Message & " is limited to " & 25 & " soil layers."
+            User_Message = User_Message & " is limited to " & kMaxLayers & " soil layers."
             MsgBox(User_Message, MsgBoxStyle.Information, "Limit Exceeded")
 
             GroupID = -2
@@ -1433,13 +1433,13 @@ Public Class clsData_Action
     ''' <summary>
     ''' Describes the new layer node in TreeInfo(0) and asks frmTreeGrid to add it. Add_Node
     ''' receives only the selection flag, so the node's name, text, GroupID and flags travel through
-    ''' TreeInfo(0), which must be filled first. Node 120 is selected before the add, and LayerInfo
+    ''' TreeInfo(0), which must be filled first. Node kGroup_Soil_Profile is selected before the add, and LayerInfo
     ''' is rebuilt afterwards so the layer count includes the new layer.
     ''' </summary>
     Private Sub Add_New_Layer(ByVal GroupID As Integer, ByVal Group_Name As String, ByVal Select_Node As Boolean)
         ' Repeats the 25-layer limit so a direct call cannot go past it; this exit shows no
         ' message.
-        If LayerInfo(0).Count >= 25 Then Exit Sub
+        If LayerInfo(0).Count >= kMaxLayers Then Exit Sub
 
         TreeInfo(0).Name = "frmLayer"
         TreeInfo(0).Text = Group_Name
@@ -1450,14 +1450,14 @@ Public Class clsData_Action
         TreeInfo(0).Disable = False
         TreeInfo(0).ImageID = 0
         TreeInfo(0).Edit = False
-        frmTreeGrid.Select_Node(120)
+        frmTreeGrid.Select_Node(kGroup_Soil_Profile)
         frmTreeGrid.Add_Node(Select_Node)
         frmTreeGrid.Update_LayerInfo_Array()
 
     End Sub
 
     ''' <summary>
-    ''' Same TreeInfo(0) staging as Add_New_Layer for a pore pressure group, with node 130 selected
+    ''' Same TreeInfo(0) staging as Add_New_Layer for a pore pressure group, with node kGroup_Pore_Profile selected
     ''' first; no limit or LayerInfo rebuild applies.
     ''' </summary>
     Private Sub Add_New_Pore(ByVal GroupID As Integer, ByVal Group_Name As String, ByVal Select_Node As Boolean)
@@ -1470,13 +1470,13 @@ Public Class clsData_Action
         TreeInfo(0).Disable = False
         TreeInfo(0).ImageID = 0
         TreeInfo(0).Edit = False
-        frmTreeGrid.Select_Node(130)
+        frmTreeGrid.Select_Node(kGroup_Pore_Profile)
         frmTreeGrid.Add_Node(Select_Node)
 
     End Sub
 
     ''' <summary>
-    ''' Same staging for a load, with node 140 selected first; Site_Plan_Marker is set, as for every
+    ''' Same staging for a load, with node kGroup_Loads selected first; Site_Plan_Marker is set, as for every
     ''' load or excavation change.
     ''' </summary>
     Private Sub Add_New_Load(ByVal GroupID As Integer, ByVal Group_Name As String, ByVal Select_Node As Boolean)
@@ -1489,14 +1489,14 @@ Public Class clsData_Action
         TreeInfo(0).Disable = False
         TreeInfo(0).ImageID = 0
         TreeInfo(0).Edit = False
-        frmTreeGrid.Select_Node(140)
+        frmTreeGrid.Select_Node(kGroup_Loads)
         frmTreeGrid.Add_Node(Select_Node)
         Site_Plan_Marker = True
 
     End Sub
 
     ''' <summary>
-    ''' Same staging for an excavation, with node 150 selected first, and Site_Plan_Marker set as
+    ''' Same staging for an excavation, with node kGroup_Excavations selected first, and Site_Plan_Marker set as
     ''' for loads.
     ''' </summary>
     Private Sub Add_New_Excavation(ByVal GroupID As Integer, ByVal Group_Name As String, ByVal Select_Node As Boolean)
@@ -1509,7 +1509,7 @@ Public Class clsData_Action
         TreeInfo(0).Disable = False
         TreeInfo(0).ImageID = 0
         TreeInfo(0).Edit = False
-        frmTreeGrid.Select_Node(150)
+        frmTreeGrid.Select_Node(kGroup_Excavations)
         frmTreeGrid.Add_Node(Select_Node)
         Site_Plan_Marker = True
 
