@@ -162,7 +162,7 @@ Public Class clsImport
                             Case "frmLayer"
                                 Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Soil Layer", Value_Property)
                             Case "frmPore"
-                                If Data_Group_ID = 131 Then
+                                If Data_Group_ID = kGroup_Initial_Pore Then
                                     frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_X_Text)
                                 Else
                                     Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Pore Pressure", Value_Property)
@@ -263,22 +263,22 @@ Public Class clsImport
             ' order would shift every later field.
             Var_ID = 101
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 102
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 111
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 104
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 114
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 115
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
 
             ' Skips one field so the channel sits at the soil section header that
             ' Unisettle_3_3_Soil_Data expects.
@@ -294,11 +294,11 @@ Public Class clsImport
             ' Writes the site outline stored by Unisettle_3_3_Load_Data. 911 gets a count of
             ' 2, and the four Coordinates become elements 1 and 2 of 912 and 913 in group 401.
             ' If the load read was skipped, these are whatever Coordinates already held.
-            Call cVariables.Set_Base_Variable(2, 911, 401, 0, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(1), 912, 401, 1, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(2), 913, 401, 1, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(3), 912, 401, 2, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(4), 913, 401, 2, 1)
+            Call cVariables.Set_Base_Variable(2, 911, kGroup_MeshXY, 0, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(1), 912, kGroup_MeshXY, 1, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(2), 913, kGroup_MeshXY, 1, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(3), 912, kGroup_MeshXY, 2, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(4), 913, kGroup_MeshXY, 2, 1)
 
             ' Design_Units holds the soil section's unit description. Only the exact text
             ' "Metric" selects SI here, whereas Get_Convertion_Factors matched it ignoring
@@ -367,11 +367,11 @@ Public Class clsImport
             ' Example: a non-metric density of 120 becomes 120 × 16.018463306 ≈ 1922.2.
             ' Cvrt_Gravity is 1 in both unit systems, so value 127 is stored as read.
             PD(Var_ID) = CDbl(PD(Var_ID)) * Cvrt_Density
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 110, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Settings, 0, 1)
             Var_ID = 127
             Input(fn, PD(Var_ID))
             PD(Var_ID) = CDbl(PD(Var_ID)) * Cvrt_Gravity
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 110, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Settings, 0, 1)
 
             ' Initial and final water depths come before the layer records in the file. They
             ' are scaled and stored only later, in the pore loop.
@@ -499,7 +499,7 @@ Public Class clsImport
                 If CID = 1 Then
                     Condition_Name = "Initial Condition"
                     Condition_Depth = IC * Cvrt_Depth
-                    LID = 131
+                    LID = kGroup_Initial_Pore
                     Call cVariables.Set_Base_Variable(Condition_Name, 501, LID, 0, 1)
                     Call frmTreeGrid.Update_Node_Text(LID, Condition_Name)
                 Else
@@ -1021,7 +1021,7 @@ Public Class clsImport
                             Case "frmLayer"
                                 Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Soil Layer", Value_Property)
                             Case "frmPore"
-                                If Data_Group_ID = 131 Then
+                                If Data_Group_ID = kGroup_Initial_Pore Then
                                     frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_X_Text)
                                 Else
                                     Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Pore Pressure", Value_Property)
