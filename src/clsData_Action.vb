@@ -90,10 +90,8 @@ Public Class clsData_Action
 
         Dim myResult As New System.Windows.Forms.DialogResult
         Dim User_Data_File As String
-        Dim Proceed As Boolean
 
         myResult = System.Windows.Forms.DialogResult.OK
-        Proceed = True
 
         User_Data_File = User_Data_Path
 
@@ -280,18 +278,17 @@ Public Class clsData_Action
 
         Dim SourcePath, DestinPath As String
         Dim Success As Boolean
-        Dim SoftVersion As String = DB_Max_Version(2)
-        Dim TitleString As String
+        Dim DB_Version As String = DB_Max_Version(2)
 
-        cVariables.Set_Base_Variable(SoftVersion, 3, 1, 0, 1)
+        cVariables.Set_Base_Variable(DB_Version, 3, 1, 0, 1)
         cVariables.Set_Base_Variable(User_Culture, 15, 1, 0, 1)
 
-        Dim myNumber As Integer = 0
-        myNumber = My.Application.Info.Version.Major * 10000
-        myNumber = myNumber + My.Application.Info.Version.Minor * 1000
-        myNumber = myNumber + My.Application.Info.Version.Build * 100
-        myNumber = myNumber + My.Application.Info.Version.Revision
-        cVariables.Set_Base_Variable(myNumber, 5, 1, 0, 1)
+        Dim Release_Version As Integer = 0
+        Release_Version = My.Application.Info.Version.Major * 10000
+        Release_Version = Release_Version + My.Application.Info.Version.Minor * 1000
+        Release_Version = Release_Version + My.Application.Info.Version.Build * 100
+        Release_Version = Release_Version + My.Application.Info.Version.Revision
+        cVariables.Set_Base_Variable(Release_Version, 5, 1, 0, 1)
 
         ' Each licence field fills the next array position of base variable 14, positions 1 to 9.
         cVariables.Set_Base_Variable(xLicensing4.cMain.Get_Licence_Info("Network_Setup"), 14, 1, 1, 1)  'Network
@@ -358,8 +355,7 @@ Public Class clsData_Action
                 ' User_Data_Path changes only after the reconnect succeeds, so a failure at any
                 ' earlier step leaves it naming the previous file.
                 User_Data_Path = DestinPath
-                TitleString = cFile_Action.Extract_FileName(User_Data_Path)
-                cStatusbar.Set_Statusbar_Label(2, TitleString, True)
+                cStatusbar.Set_Statusbar_Label(2, cFile_Action.Extract_FileName(User_Data_Path), True)
 
             End If
 
@@ -999,11 +995,9 @@ Public Class clsData_Action
         cToolbar.Set_Design_Units(Design_Units.Name)
 
         AppLog.Add("...Update Status Bar")
-        Dim MyString As String = ""
         cVariables.AfterEdit_Action(101, kGroup_Info, 0, 0)
         ' For a new project User_Data_Path is empty, so the status label shows no file name.
-        MyString = cFile_Action.Extract_FileName(User_Data_Path)
-        cStatusbar.Set_Statusbar_Label(2, MyString, True)
+        cStatusbar.Set_Statusbar_Label(2, cFile_Action.Extract_FileName(User_Data_Path), True)
 
         AppLog.Add("...frmTreeGrid.Display_myForm()")
         frmTreeGrid.Display_myForm()
