@@ -503,7 +503,7 @@ Public Class clsData_Action
 
     ''' <summary>
     ''' Upgrades data from format version 1 only; for any other version it does nothing and returns
-    ''' True. Five text-valued variables, whose IDs are listed in MyArray, are parsed as numbers,
+    ''' True. Five text-valued variables, whose IDs are listed in VarIDs, are parsed as numbers,
     ''' written back through Set_Base_Variable under the same VarID and GroupID, and removed from
     ''' tData_String. Success turns False if any store or delete fails, but the loop carries on with
     ''' the remaining values.
@@ -518,12 +518,12 @@ Public Class clsData_Action
 
             ' The fifth ID is the one whose stored text may be a labelled choice rather than a
             ' bare number, handled by the Index = 4 replacements below.
-            Dim MyArray() As Integer = {143, 525, 526, 604, 702}
+            Dim VarIDs() As Integer = {143, 525, 526, 604, 702}
             'New=0.5
             'Old=0,5
             'Unexpected symbol: initial
             'Duplicate symbols: 0,00 / 0.00 / 0x00
-            Dim MyValue As Integer
+            Dim Total_Data As Integer
             ' Parsing uses en-US with only a decimal point allowed, so the text must first be
             ' reduced to digits and a single dot. Anything else left over makes Double.Parse
             ' throw, and with no handler here that exception reaches Open_Project_File as a failed
@@ -533,11 +533,11 @@ Public Class clsData_Action
             For Index As Integer = 0 To 4
                 ' The returned number is used as the count of rows in cUser_Data.Data, which are
                 ' read from index 1.
-                MyValue = cUser_Data.Get_All_VarID_Data(MyArray(Index), "tData_String")
+                Total_Data = cUser_Data.Get_All_VarID_Data(VarIDs(Index), "tData_String")
                 Dim i As Integer, GroupID As Integer, VarID As Integer, Result As Boolean
                 Dim LookAt As String, Dot As Integer, Comma As Integer, Value As Double
 
-                For i = 1 To MyValue
+                For i = 1 To Total_Data
                     LookAt = cUser_Data.Data(i).Value.ToString
                     ' Initial becomes zero for every variable. For the fifth variable, the three
                     ' labelled choices are also reduced to their leading numbers, for example '0.5
@@ -597,7 +597,7 @@ Public Class clsData_Action
         Dim Proceed As Boolean
         Dim Append As Boolean
         Dim New_Project_Import As Boolean
-        Dim myArray(4) As String
+        Dim Fields(4) As String
         Dim Header, Software, Title As String
 
         Header = ""
@@ -606,13 +606,13 @@ Public Class clsData_Action
 
         Try
             ' File number 1 is closed first in case an earlier read left it open. Input reads
-            ' comma- or line-delimited fields, so myArray(1) to myArray(4) each hold one field,
+            ' comma- or line-delimited fields, so Fields(1) to Fields(4) each hold one field,
             ' and index 0 is unused.
             FileClose(1)
             FileOpen(1, FilePath, OpenMode.Input)
             For Index As Integer = 1 To 4
-                Input(1, myArray(Index))
-                myArray(Index) = Trim(myArray(Index))
+                Input(1, Fields(Index))
+                Fields(Index) = Trim(Fields(Index))
             Next Index
             FileClose(1)
 
@@ -621,11 +621,11 @@ Public Class clsData_Action
             ' one-per-line layout that Export_Data_To_XMLU writes with Indent on. Stripping the
             ' tags and joining gives the header; for example, Application 'X' and Title 'Soil
             ' Data' give 'X, Soil Data'.
-            If InStr(UCase(myArray(1)), "XML VERSION") > 0 Then
-                Title = myArray(3)
+            If InStr(UCase(Fields(1)), "XML VERSION") > 0 Then
+                Title = Fields(3)
                 Title = Title.Replace("<Title>", "")
                 Title = Title.Replace("</Title>", "")
-                Software = myArray(4)
+                Software = Fields(4)
                 Software = Software.Replace("<Application>", "")
                 Software = Software.Replace("</Application>", "")
                 ' One older application name is rewritten to the current one so its files match
@@ -635,7 +635,7 @@ Public Class clsData_Action
                 Header = Software & ", " & Title
             Else
                 ' Files that are not XML carry the header as their first field.
-                Header = myArray(1)
+                Header = Fields(1)
             End If
 
         Catch ex As Exception
@@ -1072,17 +1072,17 @@ Public Class clsData_Action
         AppLog.Add("")
         AppLog.Add("Paste_Data()...")
 
-        Dim GroupID As Integer, Form As String, myArray() As Integer, Index As Integer
+        Dim GroupID As Integer, Form As String, Index As Integer
         Dim User_Message As String, myResult As MsgBoxResult, Proceed As Boolean
         Dim OldGroupID As Integer, NewGroupID As Integer, Result As Boolean
-        Dim myTitle As String, PasteTo As String
+        Dim myTitle As String, Status As String
 
         GroupID = 0
         Dim Text As String = ""
         ' VarIDs read and written as each kind's group title below, by buffer index: 201 layer,
         ' 503 pore pressure, 602 load, 601 excavation. Entry 0 is never reached because Index 0
         ' exits at the empty-buffer check.
-        Dim myArray90() As Integer = {0, 201, 503, 602, 601}
+        Dim Title_VarID() As Integer = {0, 201, 503, 602, 601}
         Form = ""
 
         Form = frmTreeGrid.Get_Selected_Node_Info(GroupID, Text)
@@ -1092,7 +1092,6 @@ Public Class clsData_Action
         If Form = "frmLoad" Then Index = 3
         If Form = "frmExcv" Then Index = 4
 
-        myArray = myArray90
         User_Message = ""
 
         If Copy(Index).GroupID < 1 Then
@@ -1131,18 +1130,18 @@ Public Class clsData_Action
         ' The pasted group gets the source's title with a single ' (Copy)' suffix. Every ' (Copy)'
         ' is removed before one is added, so pasting 'Fill (Copy)' again still gives 'Fill (Copy)'
         ' rather than a growing suffix.
-        myTitle = cVariables.Get_Base_Variable(myArray(Index), OldGroupID, 0, 1)
+        myTitle = cVariables.Get_Base_Variable(Title_VarID(Index), OldGroupID, 0, 1)
         myTitle = myTitle.Replace(" (Copy)", "")
         myTitle = myTitle & " (Copy)"
-        cVariables.Set_Base_Variable(myTitle, myArray(Index), NewGroupID, 0, 1)
+        cVariables.Set_Base_Variable(myTitle, Title_VarID(Index), NewGroupID, 0, 1)
         frmTreeGrid.Update_Node_Text(NewGroupID, myTitle)
 
         Select Case Form
             Case "frmLoad", "frmExcv"
                 ' Loads and excavations also pass the source group's variable 605 to the tree,
                 ' which enables or disables the new node from it.
-                PasteTo = cVariables.Get_Base_Variable(605, OldGroupID, 0, 1)
-                frmTreeGrid.Enable_Disable_Node(NewGroupID, PasteTo)
+                Status = cVariables.Get_Base_Variable(605, OldGroupID, 0, 1)
+                frmTreeGrid.Enable_Disable_Node(NewGroupID, Status)
         End Select
 
         Select Case Form     'DO NOT CALL Eable_Disable_Nodes
@@ -1170,20 +1169,20 @@ Public Class clsData_Action
 
     ''' <summary>
     ''' Deletes the tree selection after two confirmations. The returned form name is kept in
-    ''' MyName, the selected GroupIDs and their names are read from MyArray and MyArray2 from index
-    ''' 1, and VarID serves as the number selected. Each group removed from the data also loses its
-    ''' tree node and hides the form of that kind.
+    ''' MyName, the selected GroupIDs and their names are read from Selected_GroupIDs and
+    ''' Selected_Texts from index 1, and Selected_Count holds the number selected. Each group
+    ''' removed from the data also loses its tree node and hides the form of that kind.
     ''' </summary>
     Friend Sub Delete_Data_User()
         Dim MyMessage As String
 
-        Dim myProceed As Boolean, MyArray(1) As Integer, MyName As String
-        Dim MyArray2(1) As String, VarID As Integer
+        Dim myProceed As Boolean, Selected_GroupIDs(1) As Integer, MyName As String
+        Dim Selected_Texts(1) As String, Selected_Count As Integer
         Dim ModName As String
         MyName = ""
         ModName = ""
 
-        MyName = frmTreeGrid.Get_Selected_Range_Info(MyArray, MyArray2, VarID)
+        MyName = frmTreeGrid.Get_Selected_Range_Info(Selected_GroupIDs, Selected_Texts, Selected_Count)
         MyMessage = ""
 
         ' A project must keep at least one soil layer. With one layer left nothing can go, and a
@@ -1195,7 +1194,7 @@ Public Class clsData_Action
             Exit Sub
         End If
 
-        If MyName = "frmLayer" AndAlso VarID >= LayerInfo(0).Count Then
+        If MyName = "frmLayer" AndAlso Selected_Count >= LayerInfo(0).Count Then
             MyMessage = "Sorry!  Cannot delete all soil layers."
             MsgBox(MyMessage, MsgBoxStyle.Information, _
                                     "Delete Soil Layer")
@@ -1204,7 +1203,7 @@ Public Class clsData_Action
 
         ' Group 131 holds the initial pore pressures. Selecting it alone is refused here; in a
         ' multiple selection the loop below skips it and deletes the others.
-        If MyName = "frmPore" And VarID = 1 AndAlso MyArray(1) = kGroup_Initial_Pore Then
+        If MyName = "frmPore" And Selected_Count = 1 AndAlso Selected_GroupIDs(1) = kGroup_Initial_Pore Then
             MyMessage = "Sorry!  Cannot delete initial pore pressures."
             MsgBox(MyMessage, MsgBoxStyle.Information, _
                             "Delete Pore Pressures")
@@ -1215,32 +1214,32 @@ Public Class clsData_Action
 
         Select Case MyName
             Case "frmLayer"
-                If VarID = 1 Then
-                    MyMessage = "Delete Layer " & MyArray2(1) & _
+                If Selected_Count = 1 Then
+                    MyMessage = "Delete Layer " & Selected_Texts(1) & _
                                             " from current project? "
                 Else
                     MyMessage = "Delete selected soil layers " & _
                                             "from current project? "
                 End If
             Case "frmPore"
-                If VarID = 1 Then
-                    MyMessage = "Delete Pore Pressure " & MyArray2(1) & _
+                If Selected_Count = 1 Then
+                    MyMessage = "Delete Pore Pressure " & Selected_Texts(1) & _
                                             " from current project? "
                 Else
                     MyMessage = "Delete selected pore pressures " & _
                                             "from current project? "
                 End If
             Case "frmLoad"
-                If VarID = 1 Then
-                    MyMessage = "Delete Load " & MyArray2(1) & _
+                If Selected_Count = 1 Then
+                    MyMessage = "Delete Load " & Selected_Texts(1) & _
                                             " from current project? "
                 Else
                     MyMessage = "Delete selected loads " & _
                                             "from current project? "
                 End If
             Case "frmExcv"
-                If VarID = 1 Then
-                    MyMessage = "Delete Excavation " & MyArray2(1) & _
+                If Selected_Count = 1 Then
+                    MyMessage = "Delete Excavation " & Selected_Texts(1) & _
                                             " from current project? "
                 Else
                     MyMessage = "Delete selected excavations " & _
@@ -1270,13 +1269,13 @@ Public Class clsData_Action
 
         ' A failed data delete leaves that node in the tree, and the loop moves on to the next
         ' selected group.
-        For Index = 1 To VarID
-            If MyArray(Index) <> kGroup_Initial_Pore Then
-                myProceed = cUser_Data.Delete_Data_By_GroupID(MyArray(Index))
+        For Index = 1 To Selected_Count
+            If Selected_GroupIDs(Index) <> kGroup_Initial_Pore Then
+                myProceed = cUser_Data.Delete_Data_By_GroupID(Selected_GroupIDs(Index))
 
                 If myProceed Then
                     cForm_Action.Hide_Specific_Form(MyName)
-                    frmTreeGrid.Delete_Node(MyArray(Index))
+                    frmTreeGrid.Delete_Node(Selected_GroupIDs(Index))
                 End If
             End If
         Next Index
@@ -1298,25 +1297,25 @@ Public Class clsData_Action
     ''' </summary>
     Friend Sub Delete_Data_Group(ByVal Group_Name As String)
         frmTreeGrid.Update_TreeInfo_Array()
-        Dim MyArray As ArrayList = New ArrayList
+        Dim GroupIDs As ArrayList = New ArrayList
         Dim GroupID As Integer, Proceed As Boolean
 
         For Index = 1 To TreeInfo(0).Count
             If TreeInfo(Index).Name = Group_Name Then
                 Select Case TreeInfo(Index).Name
                     Case "frmLayer", "frmLoad", "frmExcv"
-                        MyArray.Add(TreeInfo(Index).GroupID)
+                        GroupIDs.Add(TreeInfo(Index).GroupID)
                     Case "frmPore"
                         If TreeInfo(Index).GroupID <> kGroup_Initial_Pore Then
-                            MyArray.Add(TreeInfo(Index).GroupID)
+                            GroupIDs.Add(TreeInfo(Index).GroupID)
                         End If
                 End Select
             End If
         Next Index
 
-        For Index = 1 To MyArray.Count
+        For Index = 1 To GroupIDs.Count
             ' The ArrayList is zero-based, hence Index - 1.
-            GroupID = CInt(MyArray(Index - 1))
+            GroupID = CInt(GroupIDs(Index - 1))
             Proceed = cUser_Data.Delete_Data_By_GroupID(GroupID)
             If Proceed Then
                 frmTreeGrid.Delete_Node(GroupID)
