@@ -60,22 +60,22 @@ Public Class clsImport
         ' under which all following variables are stored. A value of -2 from
         ' Add_New_Set_Of_Data selects the partial-import catch below.
         Dim Data_Group_ID As Integer = -1
-        Dim Data_X_Group As String = ""
-        Dim Data_X_Text As String = ""
+        Dim Data_Group_Name As String = ""
+        Dim Data_Group_Text As String = ""
         Dim Var_ID As Integer = 0
         Dim Var_Array_ID As Integer = 0
         Dim Node_ID As String = ""
         Dim Read_Value_ID As Boolean = False
 
         Try
-            Dim XMLData As New System.Xml.XmlReaderSettings
+            Dim Reader_Settings As New System.Xml.XmlReaderSettings
             ' Fragment conformance lets the reader accept content that has no single root
             ' element.
-            XMLData.ConformanceLevel = Xml.ConformanceLevel.Fragment
-            XMLData.IgnoreWhitespace = True
-            XMLData.IgnoreComments = True
+            Reader_Settings.ConformanceLevel = Xml.ConformanceLevel.Fragment
+            Reader_Settings.IgnoreWhitespace = True
+            Reader_Settings.IgnoreComments = True
 
-            Using xReader As XmlReader = XmlReader.Create(FilePath, XMLData)
+            Using xReader As XmlReader = XmlReader.Create(FilePath, Reader_Settings)
                 Do While xReader.Read()
                     Select Case xReader.NodeType
                         Case XmlNodeType.Element
@@ -108,9 +108,9 @@ Public Class clsImport
                                     If Value_Group = "GroupID" _
                                         Then Data_Group_ID = CInt(Value_Property)
                                     If Value_Group = "Name" _
-                                        Then Data_X_Group = Value_Property
+                                        Then Data_Group_Name = Value_Property
                                     If Value_Group = "Text" _
-                                        Then Data_X_Text = Value_Property
+                                        Then Data_Group_Text = Value_Property
                                     If Value_Group = "Text" _
                                         Then Read_Sub_Title_Property = True
                                 Case "VARIABLES"
@@ -158,12 +158,12 @@ Public Class clsImport
                         ' Pore group 131 is kept and only renamed, as the text-format reader
                         ' also does. A Name not listed here leaves Data_Group_ID at the file's
                         ' GroupID.
-                        Select Case Data_X_Group
+                        Select Case Data_Group_Name
                             Case "frmLayer"
                                 Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Soil Layer", Value_Property)
                             Case "frmPore"
                                 If Data_Group_ID = kGroup_Initial_Pore Then
-                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_X_Text)
+                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_Group_Text)
                                 Else
                                     Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Pore Pressure", Value_Property)
                                 End If
@@ -760,8 +760,8 @@ Public Class clsImport
 
                             ' Field 19 is a diameter, halved into a radius. A non-metric 10
                             ' becomes 10 × 0.3048 / 2 = 1.524.
-                            Dim DLI As Double = CDbl(IC_GP(19)) * Cvrt_Dim / 2
-                            Call cVariables.Set_Base_Variable(DLI, 629, LID, 0, 1)
+                            Dim Radius As Double = CDbl(IC_GP(19)) * Cvrt_Dim / 2
+                            Call cVariables.Set_Base_Variable(Radius, 629, LID, 0, 1)
 
                         Case LCases(3)
                             For Var_ID = 1 To 3
@@ -827,10 +827,10 @@ Public Class clsImport
                 If Len(Excv_Name) > 0 Then ReadExcv = True
                 If Len(Excv_Name) < 1 Then Excv_Name = "Unspecified"
 
-                Dim Unit_Force As Double = CDbl(IC_LD(13))
+                Dim Raw_Depth As Double = CDbl(IC_LD(13))
                 ' An excavation is imported when it has a name or when its depth field 13 is
                 ' above zero.
-                If Unit_Force > 0 Then ReadExcv = True
+                If Raw_Depth > 0 Then ReadExcv = True
 
                 If ReadExcv Then
                     LID = cData_Action.Add_New_Set_Of_Data("Excavation", Excv_Name)
@@ -871,8 +871,8 @@ Public Class clsImport
                             Call cVariables.Set_Base_Variable(YC(1), 646, LID, 1, 1)
 
                             ' Field 11 is a diameter, halved into the radius stored on 629.
-                            Dim DI As Double = CDbl(IC_LD(11)) * Cvrt_Dim / 2
-                            Call cVariables.Set_Base_Variable(DI, 629, LID, 0, 1)
+                            Dim Radius As Double = CDbl(IC_LD(11)) * Cvrt_Dim / 2
+                            Call cVariables.Set_Base_Variable(Radius, 629, LID, 0, 1)
 
                         ' Vertex i's coordinates come from fields 2i+1 and 2i+2; vertex 3 uses
                         ' fields 7 and 8.
@@ -952,20 +952,20 @@ Public Class clsImport
         Dim Read_Sub_Title_Property As Boolean = False
         Dim Value_Group As String = ""
         Dim Data_Group_ID As Integer = -1
-        Dim Data_X_Group As String = ""
-        Dim Data_X_Text As String = ""
+        Dim Data_Group_Name As String = ""
+        Dim Data_Group_Text As String = ""
         Dim Var_ID As Integer = 0
         Dim Var_Array_ID As Integer = 0
         Dim Node_ID As String = ""
         Dim Read_Value_ID As Boolean = False
 
         Try
-            Dim XMLData As New System.Xml.XmlReaderSettings
-            XMLData.ConformanceLevel = Xml.ConformanceLevel.Fragment
-            XMLData.IgnoreWhitespace = True
-            XMLData.IgnoreComments = True
+            Dim Reader_Settings As New System.Xml.XmlReaderSettings
+            Reader_Settings.ConformanceLevel = Xml.ConformanceLevel.Fragment
+            Reader_Settings.IgnoreWhitespace = True
+            Reader_Settings.IgnoreComments = True
 
-            Using xReader As XmlReader = XmlReader.Create(FilePath, XMLData)
+            Using xReader As XmlReader = XmlReader.Create(FilePath, Reader_Settings)
                 Do While xReader.Read()
                     Select Case xReader.NodeType
                         Case XmlNodeType.Element
@@ -985,8 +985,8 @@ Public Class clsImport
                                     If Value_Group = "Version" Then Data_Version = Val(Value_Property)
                                 Case "GROUPS"
                                     If Value_Group = "GroupID" Then Data_Group_ID = CInt(Value_Property)
-                                    If Value_Group = "Name" Then Data_X_Group = Value_Property
-                                    If Value_Group = "Text" Then Data_X_Text = Value_Property
+                                    If Value_Group = "Name" Then Data_Group_Name = Value_Property
+                                    If Value_Group = "Text" Then Data_Group_Text = Value_Property
                                     If Value_Group = "Text" Then Read_Sub_Title_Property = True
                                 Case "VARIABLES"
                                     If Value_Group = "VarID" Then Var_ID = CInt(Value_Property)
@@ -1017,12 +1017,12 @@ Public Class clsImport
                     End If
 
                     If Read_Sub_Title_Property Then
-                        Select Case Data_X_Group
+                        Select Case Data_Group_Name
                             Case "frmLayer"
                                 Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Soil Layer", Value_Property)
                             Case "frmPore"
                                 If Data_Group_ID = kGroup_Initial_Pore Then
-                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_X_Text)
+                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_Group_Text)
                                 Else
                                     Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Pore Pressure", Value_Property)
                                 End If
