@@ -388,7 +388,6 @@ Public Class clsImport
                 Dim SL_Unit_Weight As Double
                 Dim SL_YS As Double
                 Dim F1 As Double
-                Dim F2 As String
                 Dim Margin_Top As Double
                 Dim Margin_Bottom As Double
                 Dim SL_Presentation1 As String
@@ -436,8 +435,7 @@ Public Class clsImport
                         F1 = CDbl(IC_LD(5))
                         ' Field 5 passes through CDbl and ToString, so it is stored as the
                         ' text form of the number rather than as the raw field.
-                        F2 = F1.ToString
-                        Call cVariables.Set_Base_Variable(F2, 702, LID, 0, 1)
+                        Call cVariables.Set_Base_Variable(F1.ToString, 702, LID, 0, 1)
                         Call cVariables.Set_Base_Variable(IC_LD(6), 711, LID, 0, 1)
                         Call cVariables.Set_Base_Variable(IC_LD(7), 712, LID, 0, 1)
                         ' Fields 8 and 9 are raised to at least the values of fields 6 and 7;
@@ -905,7 +903,7 @@ Public Class clsImport
                                 Call cVariables.Set_Base_Variable(YC(Var_ID), 646, LID, Var_ID, 1)
                             Next
 
-                        Case LCases(4)
+                        Case LBases(4)
 
                     End Select
                 End If
