@@ -60,22 +60,22 @@ Public Class clsImport
         ' under which all following variables are stored. A value of -2 from
         ' Add_New_Set_Of_Data selects the partial-import catch below.
         Dim Data_Group_ID As Integer = -1
-        Dim Data_X_Group As String = ""
-        Dim Data_X_Text As String = ""
+        Dim Data_Group_Name As String = ""
+        Dim Data_Group_Text As String = ""
         Dim Var_ID As Integer = 0
         Dim Var_Array_ID As Integer = 0
         Dim Node_ID As String = ""
         Dim Read_Value_ID As Boolean = False
 
         Try
-            Dim XMLData As New System.Xml.XmlReaderSettings
+            Dim Reader_Settings As New System.Xml.XmlReaderSettings
             ' Fragment conformance lets the reader accept content that has no single root
             ' element.
-            XMLData.ConformanceLevel = Xml.ConformanceLevel.Fragment
-            XMLData.IgnoreWhitespace = True
-            XMLData.IgnoreComments = True
+            Reader_Settings.ConformanceLevel = Xml.ConformanceLevel.Fragment
+            Reader_Settings.IgnoreWhitespace = True
+            Reader_Settings.IgnoreComments = True
 
-            Using xReader As XmlReader = XmlReader.Create(FilePath, XMLData)
+            Using xReader As XmlReader = XmlReader.Create(FilePath, Reader_Settings)
                 Do While xReader.Read()
                     Select Case xReader.NodeType
                         Case XmlNodeType.Element
@@ -108,9 +108,9 @@ Public Class clsImport
                                     If Value_Group = "GroupID" _
                                         Then Data_Group_ID = CInt(Value_Property)
                                     If Value_Group = "Name" _
-                                        Then Data_X_Group = Value_Property
+                                        Then Data_Group_Name = Value_Property
                                     If Value_Group = "Text" _
-                                        Then Data_X_Text = Value_Property
+                                        Then Data_Group_Text = Value_Property
                                     If Value_Group = "Text" _
                                         Then Read_Sub_Title_Property = True
                                 Case "VARIABLES"
@@ -158,12 +158,12 @@ Public Class clsImport
                         ' Pore group 131 is kept and only renamed, as the text-format reader
                         ' also does. A Name not listed here leaves Data_Group_ID at the file's
                         ' GroupID.
-                        Select Case Data_X_Group
+                        Select Case Data_Group_Name
                             Case "frmLayer"
                                 Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Soil Layer", Value_Property)
                             Case "frmPore"
-                                If Data_Group_ID = 131 Then
-                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_X_Text)
+                                If Data_Group_ID = kGroup_Initial_Pore Then
+                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_Group_Text)
                                 Else
                                     Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Pore Pressure", Value_Property)
                                 End If
@@ -263,22 +263,22 @@ Public Class clsImport
             ' order would shift every later field.
             Var_ID = 101
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 102
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 111
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 104
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 114
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
             Var_ID = 115
             Input(FileNum, PD(Var_ID))
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 100, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Info, 0, 1)
 
             ' Skips one field so the channel sits at the soil section header that
             ' Unisettle_3_3_Soil_Data expects.
@@ -294,11 +294,11 @@ Public Class clsImport
             ' Writes the site outline stored by Unisettle_3_3_Load_Data. 911 gets a count of
             ' 2, and the four Coordinates become elements 1 and 2 of 912 and 913 in group 401.
             ' If the load read was skipped, these are whatever Coordinates already held.
-            Call cVariables.Set_Base_Variable(2, 911, 401, 0, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(1), 912, 401, 1, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(2), 913, 401, 1, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(3), 912, 401, 2, 1)
-            Call cVariables.Set_Base_Variable(Coordinates(4), 913, 401, 2, 1)
+            Call cVariables.Set_Base_Variable(2, 911, kGroup_MeshXY, 0, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(1), 912, kGroup_MeshXY, 1, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(2), 913, kGroup_MeshXY, 1, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(3), 912, kGroup_MeshXY, 2, 1)
+            Call cVariables.Set_Base_Variable(Coordinates(4), 913, kGroup_MeshXY, 2, 1)
 
             ' Design_Units holds the soil section's unit description. Only the exact text
             ' "Metric" selects SI here, whereas Get_Convertion_Factors matched it ignoring
@@ -367,11 +367,11 @@ Public Class clsImport
             ' Example: a non-metric density of 120 becomes 120 × 16.018463306 ≈ 1922.2.
             ' Cvrt_Gravity is 1 in both unit systems, so value 127 is stored as read.
             PD(Var_ID) = CDbl(PD(Var_ID)) * Cvrt_Density
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 110, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Settings, 0, 1)
             Var_ID = 127
             Input(fn, PD(Var_ID))
             PD(Var_ID) = CDbl(PD(Var_ID)) * Cvrt_Gravity
-            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, 110, 0, 1)
+            Call cVariables.Set_Base_Variable(PD(Var_ID), Var_ID, kGroup_Settings, 0, 1)
 
             ' Initial and final water depths come before the layer records in the file. They
             ' are scaled and stored only later, in the pore loop.
@@ -388,7 +388,6 @@ Public Class clsImport
                 Dim SL_Unit_Weight As Double
                 Dim SL_YS As Double
                 Dim F1 As Double
-                Dim F2 As String
                 Dim Margin_Top As Double
                 Dim Margin_Bottom As Double
                 Dim SL_Presentation1 As String
@@ -436,8 +435,7 @@ Public Class clsImport
                         F1 = CDbl(IC_LD(5))
                         ' Field 5 passes through CDbl and ToString, so it is stored as the
                         ' text form of the number rather than as the raw field.
-                        F2 = F1.ToString
-                        Call cVariables.Set_Base_Variable(F2, 702, LID, 0, 1)
+                        Call cVariables.Set_Base_Variable(F1.ToString, 702, LID, 0, 1)
                         Call cVariables.Set_Base_Variable(IC_LD(6), 711, LID, 0, 1)
                         Call cVariables.Set_Base_Variable(IC_LD(7), 712, LID, 0, 1)
                         ' Fields 8 and 9 are raised to at least the values of fields 6 and 7;
@@ -499,7 +497,7 @@ Public Class clsImport
                 If CID = 1 Then
                     Condition_Name = "Initial Condition"
                     Condition_Depth = IC * Cvrt_Depth
-                    LID = 131
+                    LID = kGroup_Initial_Pore
                     Call cVariables.Set_Base_Variable(Condition_Name, 501, LID, 0, 1)
                     Call frmTreeGrid.Update_Node_Text(LID, Condition_Name)
                 Else
@@ -760,8 +758,8 @@ Public Class clsImport
 
                             ' Field 19 is a diameter, halved into a radius. A non-metric 10
                             ' becomes 10 × 0.3048 / 2 = 1.524.
-                            Dim DLI As Double = CDbl(IC_GP(19)) * Cvrt_Dim / 2
-                            Call cVariables.Set_Base_Variable(DLI, 629, LID, 0, 1)
+                            Dim Radius As Double = CDbl(IC_GP(19)) * Cvrt_Dim / 2
+                            Call cVariables.Set_Base_Variable(Radius, 629, LID, 0, 1)
 
                         Case LCases(3)
                             For Var_ID = 1 To 3
@@ -827,10 +825,10 @@ Public Class clsImport
                 If Len(Excv_Name) > 0 Then ReadExcv = True
                 If Len(Excv_Name) < 1 Then Excv_Name = "Unspecified"
 
-                Dim Unit_Force As Double = CDbl(IC_LD(13))
+                Dim Raw_Depth As Double = CDbl(IC_LD(13))
                 ' An excavation is imported when it has a name or when its depth field 13 is
                 ' above zero.
-                If Unit_Force > 0 Then ReadExcv = True
+                If Raw_Depth > 0 Then ReadExcv = True
 
                 If ReadExcv Then
                     LID = cData_Action.Add_New_Set_Of_Data("Excavation", Excv_Name)
@@ -871,8 +869,8 @@ Public Class clsImport
                             Call cVariables.Set_Base_Variable(YC(1), 646, LID, 1, 1)
 
                             ' Field 11 is a diameter, halved into the radius stored on 629.
-                            Dim DI As Double = CDbl(IC_LD(11)) * Cvrt_Dim / 2
-                            Call cVariables.Set_Base_Variable(DI, 629, LID, 0, 1)
+                            Dim Radius As Double = CDbl(IC_LD(11)) * Cvrt_Dim / 2
+                            Call cVariables.Set_Base_Variable(Radius, 629, LID, 0, 1)
 
                         ' Vertex i's coordinates come from fields 2i+1 and 2i+2; vertex 3 uses
                         ' fields 7 and 8.
@@ -905,7 +903,7 @@ Public Class clsImport
                                 Call cVariables.Set_Base_Variable(YC(Var_ID), 646, LID, Var_ID, 1)
                             Next
 
-                        Case LCases(4)
+                        Case LBases(4)
 
                     End Select
                 End If
@@ -952,20 +950,20 @@ Public Class clsImport
         Dim Read_Sub_Title_Property As Boolean = False
         Dim Value_Group As String = ""
         Dim Data_Group_ID As Integer = -1
-        Dim Data_X_Group As String = ""
-        Dim Data_X_Text As String = ""
+        Dim Data_Group_Name As String = ""
+        Dim Data_Group_Text As String = ""
         Dim Var_ID As Integer = 0
         Dim Var_Array_ID As Integer = 0
         Dim Node_ID As String = ""
         Dim Read_Value_ID As Boolean = False
 
         Try
-            Dim XMLData As New System.Xml.XmlReaderSettings
-            XMLData.ConformanceLevel = Xml.ConformanceLevel.Fragment
-            XMLData.IgnoreWhitespace = True
-            XMLData.IgnoreComments = True
+            Dim Reader_Settings As New System.Xml.XmlReaderSettings
+            Reader_Settings.ConformanceLevel = Xml.ConformanceLevel.Fragment
+            Reader_Settings.IgnoreWhitespace = True
+            Reader_Settings.IgnoreComments = True
 
-            Using xReader As XmlReader = XmlReader.Create(FilePath, XMLData)
+            Using xReader As XmlReader = XmlReader.Create(FilePath, Reader_Settings)
                 Do While xReader.Read()
                     Select Case xReader.NodeType
                         Case XmlNodeType.Element
@@ -985,8 +983,8 @@ Public Class clsImport
                                     If Value_Group = "Version" Then Data_Version = Val(Value_Property)
                                 Case "GROUPS"
                                     If Value_Group = "GroupID" Then Data_Group_ID = CInt(Value_Property)
-                                    If Value_Group = "Name" Then Data_X_Group = Value_Property
-                                    If Value_Group = "Text" Then Data_X_Text = Value_Property
+                                    If Value_Group = "Name" Then Data_Group_Name = Value_Property
+                                    If Value_Group = "Text" Then Data_Group_Text = Value_Property
                                     If Value_Group = "Text" Then Read_Sub_Title_Property = True
                                 Case "VARIABLES"
                                     If Value_Group = "VarID" Then Var_ID = CInt(Value_Property)
@@ -1017,12 +1015,12 @@ Public Class clsImport
                     End If
 
                     If Read_Sub_Title_Property Then
-                        Select Case Data_X_Group
+                        Select Case Data_Group_Name
                             Case "frmLayer"
                                 Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Soil Layer", Value_Property)
                             Case "frmPore"
-                                If Data_Group_ID = 131 Then
-                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_X_Text)
+                                If Data_Group_ID = kGroup_Initial_Pore Then
+                                    frmTreeGrid.Update_Node_Text(Data_Group_ID, Data_Group_Text)
                                 Else
                                     Data_Group_ID = cData_Action.Add_New_Set_Of_Data("Pore Pressure", Value_Property)
                                 End If
