@@ -36,14 +36,14 @@ Public Class clsVariables
         Dim Index_Array() As String
         Dim New_Value_Array() As String
         Dim Idummy As Integer
-        Dim Dummy_Integer As Integer
+        Dim Field_VarID As Integer
         Dim New_Value_String As String
 
         'PORE
         Dim Pore_Label As String
-        Dim Itemp_Val As Integer
-        Dim Dummy_String As String
-        Dim Dummy_String2 As String
+        Dim New_ArrayID As Integer
+        Dim Height_Label As String
+        Dim Pressure_Label As String
 
         'EXCAVATION 
         Dim Excv_Label As String
@@ -51,7 +51,7 @@ Public Class clsVariables
         'LOADS 
         Dim Load_Label As String
         Dim Load_Enabled, Load_DesignLoad_Label As String
-        Dim Dempty As Integer
+        Dim Corner_ArrayID As Integer
 
         '----------------------------------------------------------------------
         Select Case VarID
@@ -143,10 +143,10 @@ Public Class clsVariables
                 ' Sort_Profile_By_Depth reorders this group's profile and returns a position; only
                 ' a positive result causes a redraw, and that same number is passed to Set_Focus
                 ' as its second argument.
-                Itemp_Val = cPore_Action.Sort_Profile_By_Depth(ArrayID, GroupID)
-                If Itemp_Val > 0 Then
+                New_ArrayID = cPore_Action.Sort_Profile_By_Depth(ArrayID, GroupID)
+                If New_ArrayID > 0 Then
                     frmPore.Refresh_Form(True)
-                    frmPore.Set_Focus(517, Itemp_Val)
+                    frmPore.Set_Focus(517, New_ArrayID)
                 End If
 
             '--------------------------------------------------------------
@@ -160,17 +160,17 @@ Public Class clsVariables
                 cPore_Action.Calculate_Equivalent_Pressure(VarID, GroupID, ArrayID)
                 '--------------------------------------------------------------
                 'Get validated data and replace form display entry
-                Dummy_String2 = cVariables.Get_Validated_Variable(519, GroupID, ArrayID, 1)
+                Pressure_Label = cVariables.Get_Validated_Variable(519, GroupID, ArrayID, 1)
                 ' The derived value is read from the current data (DatasetID 1) through the full
                 ' validation chain, so it is clamped, converted and formatted like any other
                 ' numeric field before display.
-                frmPore.Refresh_Value(Dummy_String2, 519, ArrayID)
+                frmPore.Refresh_Value(Pressure_Label, 519, ArrayID)
             Case 519
                 cPore_Action.Calculate_Equivalent_Pressure(VarID, GroupID, ArrayID)
                 '--------------------------------------------------------------
                 'Get validated data and replace form display entry
-                Dummy_String = cVariables.Get_Validated_Variable(518, GroupID, ArrayID, 1)
-                frmPore.Refresh_Value(Dummy_String, 518, ArrayID)
+                Height_Label = cVariables.Get_Validated_Variable(518, GroupID, ArrayID, 1)
+                frmPore.Refresh_Value(Height_Label, 518, ArrayID)
 
             '--------------------------------------------------------------------
             ' EXCAVATION FORM
@@ -211,21 +211,21 @@ Public Class clsVariables
             ' Reset polygon coordinates and zoom back to initial coordinate system
             '-------------------------------------------------------------------------
             Case 645, 646, 632
-                ' Dempty starts at 0 so the refresh below is skipped when FormID is not 10 or no
-                ' corner is added.
-                Dempty = 0
+                ' Corner_ArrayID starts at 0 so the refresh below is skipped when FormID is not 10
+                ' or no corner is added.
+                Corner_ArrayID = 0
 
                 ' Corner generation runs only for FormID 10; these three IDs arriving from any
                 ' other form change nothing in this Select.
                 If FormID = 10 Then
                     'Generate the 4th corner.
-                    Dempty = cLoad_Action.Update_Polygon_4th_Corner(VarID, GroupID, ArrayID)
+                    Corner_ArrayID = cLoad_Action.Update_Polygon_4th_Corner(VarID, GroupID, ArrayID)
 
                     'If 4th point is successfully added
-                    If Dempty > 0 Then
+                    If Corner_ArrayID > 0 Then
                         'Get validated area and replace form display entry
-                        Load_DesignLoad_Label = cVariables.Get_Validated_Variable(632, GroupID, Dempty, 1)
-                        frmLoad.Refresh_Value(Load_DesignLoad_Label, 632, Dempty)
+                        Load_DesignLoad_Label = cVariables.Get_Validated_Variable(632, GroupID, Corner_ArrayID, 1)
+                        frmLoad.Refresh_Value(Load_DesignLoad_Label, 632, Corner_ArrayID)
                     End If
 
                 End If
@@ -270,12 +270,12 @@ Public Class clsVariables
 
                 For Idummy = 0 To Index_Array.Count - 1
                     If Len(Index_Array(Idummy)) > 0 Then
-                        Dummy_Integer = CInt(Index_Array(Idummy))
+                        Field_VarID = CInt(Index_Array(Idummy))
                         ' Each new value is treated as a base-unit number and converted to display
                         ' units with the rules of its own variable ID, then written to the form
                         ' with ArrayID 0.
-                        New_Value_String = cVariables.xConvert_Double(New_Value_Array(Idummy), Dummy_Integer, 2)
-                        frmLayer.Refresh_Value(New_Value_String, Dummy_Integer, 0)
+                        New_Value_String = cVariables.xConvert_Double(New_Value_Array(Idummy), Field_VarID, 2)
+                        frmLayer.Refresh_Value(New_Value_String, Field_VarID, 0)
                     End If
                 Next
             End If
