@@ -886,7 +886,6 @@ Public Class clsVariables
                 xValidate_Special = yValidate_Time_Period(Value, VarID, Format)
 
             Case 702
-                Dim SpecialJanbu As Single = 1  'For IF condition only
                 xValidate_Special = yValidate_Janbu_j(Value, Format)
 
             'Output messages for project folder
@@ -1161,8 +1160,7 @@ Public Class clsVariables
         ' A folder that does not exist is replaced by the user's Documents folder, both when shown
         ' and when stored.
         If Not IO.Directory.Exists(Project_Folder) Then
-            Dim Default_Folder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-            yValidate_Project_Folder = Default_Folder
+            yValidate_Project_Folder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         End If
     End Function
 
@@ -1180,7 +1178,7 @@ Public Class clsVariables
             ' Only the first space-separated token is parsed, so the formatted text "0.50 -
             ' Intermediate soils" read back from the form gives 0.5; a first token that is not a
             ' number gives 0.
-            Dim JanbuSplit() As String = Janbu_j.Split(CChar(" "))
+            Dim JanbuSplit() As String = Janbu_j.Split(" "c)
             Double_Janbu = JanbuSplit(0)
 
         Catch
@@ -1480,9 +1478,9 @@ Public Class clsVariables
                 Return 3650001
 
             Case Else
-                Dim Dummy As Double = CDbl(Period) * 365 / 12
-                If Dummy < 1 Then Dummy = 1
-                Return CInt(Dummy)
+                Dim Days As Double = CDbl(Period) * 365 / 12
+                If Days < 1 Then Days = 1
+                Return CInt(Days)
 
         End Select
 
