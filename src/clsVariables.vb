@@ -58,13 +58,13 @@ Public Class clsVariables
 
             ' VarID 56 only shows a notice here; nothing in this routine applies the change, which
             ' the message says needs a restart.
-            Case 56
+            Case kNum_Format
 
                 Message = "You must restart application for this change to take effect"
                 MsgBox(Message, MsgBoxStyle.Information, "Change Format")
 
 
-            Case 101  'Updates project name on status bar
+            Case kProj_Name  'Updates project name on status bar
 
                 ' The name is read back from storage instead of taken from the edit control, so
                 ' the status bar shows the text that was actually saved after validation and
@@ -74,19 +74,19 @@ Public Class clsVariables
 
             ' These three cases only pass a key to Refresh_Forms; which forms that key redraws is
             ' decided there, not in this routine.
-            Case 126, 127
+            Case kWater_Density, kGravity
                 cForm_Action.Refresh_Forms("Water", 0)
 
-            Case 141, 142
+            Case kDrain_Diam, kDrain_Zone
                 cForm_Action.Refresh_Forms("Drainage", 0)
 
-            Case 137
+            Case kTime_Scale
                 cForm_Action.Refresh_Forms("Time_Scale", 0)
 
             '--------------------------------------------------------------------
             ' LAYER FORM
             '--------------------------------------------------------------------
-            Case 201   'Updates layer name on frmSoil
+            Case kLayer_Name   'Updates layer name on frmSoil
                 ' The stored name for this group and array entry is pushed to both the tree node
                 ' and the frmLayer caption, so the two always show the same text after an edit.
                 Layer_Label = cVariables.Get_Base_Variable(VarID, GroupID, ArrayID)
@@ -96,86 +96,86 @@ Public Class clsVariables
             ' A full redraw is needed after 206 changes because xValidate_Label reads 206 to
             ' choose the wording that fills the "<x:1>" and "<x:2>" placeholders in text labels,
             ' so every label on the layer form can change.
-            Case 206
+            Case kLayer_Display
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(206, 0)
+                frmLayer.Set_Focus(kLayer_Display, 0)
 
-            Case 701
+            Case kLayer_Method
                 'Refresh if not DEFAULT layer
                 If GroupID > 1 Then
                     frmLayer.Refresh_Form(True)
-                    frmLayer.Set_Focus(701, 0)
+                    frmLayer.Set_Focus(kLayer_Method, 0)
                 End If
 
             ' 703, 704, 765 and 751 follow the same pattern as 206: the whole of frmLayer is
             ' redrawn and focus is handed back to the edited variable.
-            Case 703
+            Case kLayer_Response
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(703, 0)
+                frmLayer.Set_Focus(kLayer_Response, 0)
 
-            Case 704
+            Case kLayer_Preconsolidation
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(704, 0)
+                frmLayer.Set_Focus(kLayer_Preconsolidation, 0)
 
-            Case 765
+            Case kLayer_Drainage_Type
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(765, 0)
+                frmLayer.Set_Focus(kLayer_Drainage_Type, 0)
 
-            Case 751
+            Case kLayer_Drainage_Hdr
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(751, 0)
+                frmLayer.Set_Focus(kLayer_Drainage_Hdr, 0)
 
             '--------------------------------------------------------------------
             ' PORE PRESSURE FORM
             '--------------------------------------------------------------------
-            Case 503, 501  'Updates pressure name on frmPore
+            Case kPore_Name, kPore_Name_Initial  'Updates pressure name on frmPore
                 ' 503 and 501 both rename the pore-pressure node and caption from stored text;
                 ' xValidate_String caps both at 50 characters before they are stored.
                 Pore_Label = cVariables.Get_Base_Variable(VarID, GroupID, ArrayID)
                 frmTreeGrid.Update_Node_Text(GroupID, Pore_Label)
                 frmPore.Text = "Pore Pressure: " & Pore_Label
 
-            Case 507  'Any of the elevation points, locations change
+            Case kPore_Type  'Any of the elevation points, locations change
                 frmPore.Refresh_Form(True)
-                frmPore.Set_Focus(507, 0)
+                frmPore.Set_Focus(kPore_Type, 0)
 
-            Case 517
+            Case kPore_Depth
                 ' Sort_Profile_By_Depth reorders this group's profile and returns a position; only
                 ' a positive result causes a redraw, and that same number is passed to Set_Focus
                 ' as its second argument.
                 New_ArrayID = cPore_Action.Sort_Profile_By_Depth(ArrayID, GroupID)
                 If New_ArrayID > 0 Then
                     frmPore.Refresh_Form(True)
-                    frmPore.Set_Focus(517, New_ArrayID)
+                    frmPore.Set_Focus(kPore_Depth, New_ArrayID)
                 End If
 
             '--------------------------------------------------------------
             'If pore pressure array has one blank entry,
             'determine other from variable listed.
             '--------------------------------------------------------------
-            Case 518
+            Case kPore_Height
                 ' 518 and 519 form a pair: after one is edited, Calculate_Equivalent_Pressure
                 ' derives the other, and only the opposite field is refreshed, because the edited
                 ' field already shows the user's entry.
                 cPore_Action.Calculate_Equivalent_Pressure(VarID, GroupID, ArrayID)
                 '--------------------------------------------------------------
                 'Get validated data and replace form display entry
-                Pressure_Label = cVariables.Get_Validated_Variable(519, GroupID, ArrayID, 1)
+                Pressure_Label = cVariables.Get_Validated_Variable(kPore_Pressure, GroupID, ArrayID, 1)
                 ' The derived value is read from the current data (DatasetID 1) through the full
                 ' validation chain, so it is clamped, converted and formatted like any other
                 ' numeric field before display.
-                frmPore.Refresh_Value(Pressure_Label, 519, ArrayID)
-            Case 519
+                frmPore.Refresh_Value(Pressure_Label, kPore_Pressure, ArrayID)
+            Case kPore_Pressure
                 cPore_Action.Calculate_Equivalent_Pressure(VarID, GroupID, ArrayID)
                 '--------------------------------------------------------------
                 'Get validated data and replace form display entry
-                Height_Label = cVariables.Get_Validated_Variable(518, GroupID, ArrayID, 1)
-                frmPore.Refresh_Value(Height_Label, 518, ArrayID)
+                Height_Label = cVariables.Get_Validated_Variable(kPore_Height, GroupID, ArrayID, 1)
+                frmPore.Refresh_Value(Height_Label, kPore_Height, ArrayID)
 
             '--------------------------------------------------------------------
             ' EXCAVATION FORM
             '--------------------------------------------------------------------
-            Case 601  'Updates excavation name on frmExcv
+            Case kExcv_Name  'Updates excavation name on frmExcv
                 ' Unlike the layer and pore cases, the name is read with the default ArrayID of 0.
                 Excv_Label = cVariables.Get_Base_Variable(VarID, GroupID)
                 frmTreeGrid.Update_Node_Text(GroupID, Excv_Label)
@@ -184,48 +184,48 @@ Public Class clsVariables
             '--------------------------------------------------------------------
             ' LOAD FORM
             '--------------------------------------------------------------------
-            Case 602 'Updates load name on frmLoad
+            Case kLoad_Name 'Updates load name on frmLoad
                 Load_Label = cVariables.Get_Base_Variable(VarID, GroupID)
                 frmTreeGrid.Update_Node_Text(GroupID, Load_Label)
                 frmLoad.Text = "Load: " & Load_Label
 
-            Case 605 'Enabled changed by user (checkbox toggled)
+            Case kLoad_Status 'Enabled changed by user (checkbox toggled)
                 ' The stored option text is handed straight to Enable_Disable_Node; it is not
                 ' turned into a Boolean here the way Get_Option_Variable does it.
-                Load_Enabled = cVariables.Get_Base_Variable(605, GroupID)
+                Load_Enabled = cVariables.Get_Base_Variable(kLoad_Status, GroupID)
                 frmTreeGrid.Enable_Disable_Node(GroupID, Load_Enabled)
 
             ' 606 redraws frmExcv and 607 redraws frmLoad, each returning focus to the edited
             ' variable.
-            Case 606
+            Case kExcv_Shape
                 frmExcv.Refresh_Form(True)
-                frmExcv.Set_Focus(606, 0)
+                frmExcv.Set_Focus(kExcv_Shape, 0)
 
-            Case 607
+            Case kLoad_Shape
                 frmLoad.Refresh_Form(True)
-                frmLoad.Set_Focus(607, 0)
+                frmLoad.Set_Focus(kLoad_Shape, 0)
 
 
             '-------------------------------------------------------------------------
             ' Excavation and Load Forms
             ' Reset polygon coordinates and zoom back to initial coordinate system
             '-------------------------------------------------------------------------
-            Case 645, 646, 632
+            Case kLoad_Surface_X, kLoad_Surface_Y, kLoad_Ppr
                 ' Corner_ArrayID starts at 0 so the refresh below is skipped when FormID is not 10
                 ' or no corner is added.
                 Corner_ArrayID = 0
 
                 ' Corner generation runs only for FormID 10; these three IDs arriving from any
                 ' other form change nothing in this Select.
-                If FormID = 10 Then
+                If FormID = kfrmLoad Then
                     'Generate the 4th corner.
                     Corner_ArrayID = cLoad_Action.Update_Polygon_4th_Corner(VarID, GroupID, ArrayID)
 
                     'If 4th point is successfully added
                     If Corner_ArrayID > 0 Then
                         'Get validated area and replace form display entry
-                        Load_DesignLoad_Label = cVariables.Get_Validated_Variable(632, GroupID, Corner_ArrayID, 1)
-                        frmLoad.Refresh_Value(Load_DesignLoad_Label, 632, Corner_ArrayID)
+                        Load_DesignLoad_Label = cVariables.Get_Validated_Variable(kLoad_Ppr, GroupID, Corner_ArrayID, 1)
+                        frmLoad.Refresh_Value(Load_DesignLoad_Label, kLoad_Ppr, Corner_ArrayID)
                     End If
 
                 End If
@@ -235,17 +235,17 @@ Public Class clsVariables
         '------------------------------------------------------------------------
         ' GENERAL 
         '------------------------------------------------------------------------
-        If FormID = 10 Then
+        If FormID = kfrmLoad Then
             ' FormIDs 10, 9 and 12 all set the shared Site_Plan_Marker flag; nothing in this class
             ' clears it.
             Site_Plan_Marker = True
         End If
 
-        If FormID = 9 Then  'water
+        If FormID = kfrmExcv Then
             Site_Plan_Marker = True
         End If
 
-        If FormID = 12 Then
+        If FormID = kfrmMeshXY Then
             Site_Plan_Marker = True
         End If
 
@@ -253,7 +253,7 @@ Public Class clsVariables
         ' Layer Form
         ' Adjust layer values when thickness values change
         '------------------------------------------------------------------------
-        If FormID = 6 Then
+        If FormID = kfrmLayer Then
             ' Both strings are reset before the call; if Index_ID is still empty afterwards, no
             ' layer field is redrawn.
             Index_ID = ""
