@@ -306,7 +306,7 @@ Public Class clsVariables
         '-------------------------------------------------------------------------
         Select Case VarID
 
-            Case 11
+            Case kProj_Folder
                 ' The browser opens at the current folder and may create a new one; only an OK
                 ' result replaces the path.
                 PrjFolderBrowser = New FolderBrowserDialog
@@ -345,13 +345,13 @@ Public Class clsVariables
 
         Select Case DatasetID
             'Use Defaults Data
-            Case 0
+            Case kDefaults_Dataset
                 ' Dataset 0 reads from cUser_Defaults and dataset 1 from cUser_Data, both keyed by
                 ' VarID, GroupID and ArrayID.
                 Get_Base_Variable = cUser_Defaults.Get_Data_From_tData(VarID, GroupID, ArrayID)
 
             'Use Values Identified as Current
-            Case 1
+            Case kData_Dataset
                 Get_Base_Variable = cUser_Data.Get_Data_From_tData(VarID, GroupID, ArrayID)
         End Select
 
@@ -374,11 +374,11 @@ Public Class clsVariables
 
         Select Case DatasetID
             'Use Defaults Data
-            Case 0
+            Case kDefaults_Dataset
                 Set_Base_Variable = cUser_Defaults.Set_Data_To_tData(Value, VarID, GroupID, ArrayID)
 
             'Use Values Identified as Current
-            Case 1
+            Case kData_Dataset
                 Set_Base_Variable = cUser_Data.Set_Data_To_tData(Value, VarID, GroupID, ArrayID)
 
         End Select
@@ -418,7 +418,7 @@ Public Class clsVariables
                 '----------------------------------------------------------------
                 'Text Variables
                 '----------------------------------------------------------------
-                Case 0
+                Case kType_Label
                     ' Text variables ignore stored data: the label comes from the variable's
                     ' Definition, gets its unit suffix from xConvert_Label, and then has its
                     ' placeholders filled for this group by xValidate_Label.
@@ -429,7 +429,7 @@ Public Class clsVariables
                 '----------------------------------------------------------------
                 ' Group 4 Mix Designs - Numerical Values
                 '----------------------------------------------------------------
-                Case 3, 4
+                Case kType_String, kType_Memo
                     ' Types 3 and 4 skip clamping and unit conversion and only go through the
                     ' special formatter in output mode.
                     Raw_Value = Get_Base_Variable(VarID, GroupID, ArrayID, DatasetID)
@@ -441,7 +441,7 @@ Public Class clsVariables
                 '-----------------------------------------------------------------
                 'Normal Numerical Data Variables
                 '-----------------------------------------------------------------
-                Case 1, 2
+                Case kType_Int32, kType_Double
                     ' Clamping happens before conversion because UnitsInfo limits are base-unit
                     ' values; only after that is the number converted to display units and given
                     ' its special output format.
@@ -563,7 +563,7 @@ Public Class clsVariables
             '------------------------------------------------------------------------
             ' Group 4 Mix - Text Units
             '------------------------------------------------------------------------
-            Case 3
+            Case kType_String
 
                 '--------------------------------------------------------------
                 'Validate special or partial entries (string)
@@ -584,7 +584,7 @@ Public Class clsVariables
             '--------------------------------------------------------------------
             ' Numerical Values
             '--------------------------------------------------------------------
-            Case 1, 2
+            Case kType_Int32, kType_Double
 
                 '--------------------------------------------------------------
                 'Validate special or partial entries (string)
@@ -615,11 +615,11 @@ Public Class clsVariables
             '--------------------------------------------------------------------
             ' Printed Text and Options - Assigned at Runtime
             '--------------------------------------------------------------------
-            Case 0
+            Case kType_Label
 
             ' Types 0 and 4 store nothing; since Assign_Variable keeps its initial True, the
             ' function returns the empty Unit_Value for them.
-            Case 4
+            Case kType_Memo
 
         End Select
 
@@ -716,7 +716,7 @@ Public Class clsVariables
             '----------------------------------------------------------------
             'Apply the unit conversion factor
             '----------------------------------------------------------------
-            If ConvertTo = 2 Then
+            If ConvertTo = kConvert_To_User Then
                 ' Conversion to display (2) divides by the factor and every other ConvertTo value
                 ' multiplies, so the two directions undo each other: with a factor of 0.5, a base
                 ' value of 3 displays as 6, and entering 6 stores 3.
@@ -729,7 +729,7 @@ Public Class clsVariables
             ' Assign Value to String Variable
             '----------------------------------------------------------------
             xConvert_Double = ""
-            If ConvertTo = 1 Then
+            If ConvertTo = kConvert_To_Base Then
                 ' Only ConvertTo 1 formats at base precision; any other value, 0 included, uses
                 ' the precision of the current unit system.
                 xConvert_Double = yFormat_Double(CStr(Double_Value), VarID, "Base")
@@ -838,7 +838,7 @@ Public Class clsVariables
         Select Case VarID
             ' These IDs are the names that AfterEdit_Action copies to tree nodes and captions;
             ' they are capped at 50 characters, and every other text value at 75.
-            Case 201, 501, 503, 601, 602
+            Case kLayer_Name, kPore_Name_Initial, kPore_Name, kExcv_Name, kLoad_Name
                 If Len(Value) > 50 Then
                     ' Trimming first stops leading blanks from using up the limit, and the second
                     ' trim removes a blank left at the cut: a 60-character name starting with
@@ -880,46 +880,46 @@ Public Class clsVariables
         Select Case VarID
 
             'Pre-check for special cases where input is not allowed
-            Case 143, 525, 604
+            Case kDrain_Period, kPore_Period_Ini, kLoad_Period
                 ' Time periods share one handler, with the VarID passed along because 525 is
                 ' treated differently inside it.
                 xValidate_Special = yValidate_Time_Period(Value, VarID, Format)
 
-            Case 702
+            Case kLayer_Janbu_j
                 xValidate_Special = yValidate_Janbu_j(Value, Format)
 
             'Output messages for project folder
-            Case 11
+            Case kProj_Folder
                 ' The folder check runs in both directions, since the Format flag is not passed to
                 ' it.
                 xValidate_Special = yValidate_Project_Folder(Value)
 
-            Case 921,
-                 906,
-                 907
+            Case kMesh_Z_Step,
+                 kMesh_X_Step,
+                 kMesh_Y_Step
                 xValidate_Special = yValidate_Mesh_Spacing(Value, VarID, Format)
 
             ' From 960 upward the passed value is ignored: these display-only labels are rebuilt
             ' each time from stored settings 350 to 356 and the coordinate and method tables.
-            Case 971
+            Case kCalc_Method
                 xValidate_Special = Build_Calc_Method()
 
-            Case 972
+            Case kCalc_Layer_Method_XY1
                 xValidate_Special = Build_Calc_Method_Layer_XY()
 
-            Case 961,
-                 963
+            Case kCalc_Method_XY1,
+                 kCalc_Method_XY2
                 xValidate_Special = Build_Calc_Method_XY(VarID)
 
-            Case 964,
-                 965
+            Case kCalc_T1_Long,
+                 kCalc_T2_Long
                 xValidate_Special = Build_Period_Long(VarID)
 
-            Case 968 : xValidate_Special = Build_Calc_Group_XY()
-            Case 960, 962
+            Case kCalc_Group_XY1 : xValidate_Special = Build_Calc_Group_XY()
+            Case kCalc_XY1, kCalc_XY2
                 xValidate_Special = Build_Calc_Coord_XY(VarID)
 
-            Case 969, 970
+            Case kCalc_Stress_Comp_XY1, kCalc_Settl_Comp_XY1
                 xValidate_Special = Build_Calc_Comp_XY(VarID)
 
         End Select
@@ -1026,7 +1026,7 @@ Public Class clsVariables
             ' The wording depends on the exact stored text of variable 206 for this group: with
             ' "Interpolate between top and bottom", "Value<x:1>" becomes "Value (top)"; with any
             ' other text "<x:1>" is removed and "<x:2>" becomes " averaged over layer".
-            If cVariables.Get_Base_Variable(206, GroupID) = "Interpolate between top and bottom" Then
+            If cVariables.Get_Base_Variable(kLayer_Display, GroupID) = "Interpolate between top and bottom" Then
                 Text_New(1) = " (top)"
                 Text_New(2) = " at the top of the layer"
 
@@ -1122,7 +1122,7 @@ Public Class clsVariables
         If Month = "initial" Then Month = "0"
         If Month = "final" Then Month = "1200"
 
-        If VarID = 525 Then Month = "0"
+        If VarID = kPore_Period_Ini Then Month = "0"
 
         ' Text that cannot be parsed becomes 0, which shows as "Initial" on output.
         Try
@@ -1213,7 +1213,7 @@ Public Class clsVariables
     Friend Function Build_Calc_Method() As String
         ' Setting 351 of group 0 holds the index into Method_Info; the stored text is converted
         ' implicitly to Integer.
-        Dim MethodID As Integer = cVariables.Get_Base_Variable(351, 0)
+        Dim MethodID As Integer = cVariables.Get_Base_Variable(kOpt_Method, 0)
         Build_Calc_Method = Method_Info(MethodID)
     End Function
 
@@ -1226,16 +1226,16 @@ Public Class clsVariables
         Dim Y_Label As String
         Dim Coord_Label As String
 
-        Dim MethodID As Integer = cVariables.Get_Base_Variable(351, 0)
+        Dim MethodID As Integer = cVariables.Get_Base_Variable(kOpt_Method, 0)
         Dim Method_Label As String = Method_Info(MethodID)
 
         ' 961 takes its coordinate index from setting 353 and 963 from 354; any other VarID leaves
         ' CoordID at 0.
         Select Case VarID
-            Case 961
-                CoordID = cVariables.Get_Base_Variable(353, 0)
-            Case 963
-                CoordID = cVariables.Get_Base_Variable(354, 0)
+            Case kCalc_Method_XY1
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
+            Case kCalc_Method_XY2
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY2, 0)
         End Select
 
         X_Label = Coord_X(CoordID)
@@ -1243,8 +1243,8 @@ Public Class clsVariables
 
         ' Both axes are converted with the unit rules of variable 950, whatever the caller's
         ' VarID, so they share one unit and precision.
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         ' The name gets a separating space only when it is longer than one character, so an empty
@@ -1269,20 +1269,20 @@ Public Class clsVariables
         Dim Y_Label As String
         Dim Coord_Label As String
 
-        Dim MethodID As Integer = cVariables.Get_Base_Variable(351, 0)
+        Dim MethodID As Integer = cVariables.Get_Base_Variable(kOpt_Method, 0)
         Dim Method_Label As String = Method_Info(MethodID)
 
         ' The layer comes from group setting 350 and its text from GroupInfo, while the coordinate
         ' always comes from setting 353.
-        Dim GroupID As Integer = cVariables.Get_Base_Variable(350, 0)
+        Dim GroupID As Integer = cVariables.Get_Base_Variable(kOpt_Layer, 0)
         Layer = GroupInfo(GroupID).Text
 
-        CoordID = cVariables.Get_Base_Variable(353, 0)
+        CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1305,13 +1305,13 @@ Public Class clsVariables
         Dim CoordID As Integer
 
         ' VarID does not affect the result here: both 969 and 970 use coordinate setting 353.
-        CoordID = cVariables.Get_Base_Variable(353, 0)
+        CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
 
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1337,17 +1337,17 @@ Public Class clsVariables
         ' 960 takes its coordinate index from setting 353 and 962 from 354; any other VarID leaves
         ' CoordID at 0.
         Select Case VarID
-            Case 960
-                CoordID = cVariables.Get_Base_Variable(353, 0)
-            Case 962
-                CoordID = cVariables.Get_Base_Variable(354, 0)
+            Case kCalc_XY1
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
+            Case kCalc_XY2
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY2, 0)
         End Select
 
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1369,10 +1369,10 @@ Public Class clsVariables
 
         ' 964 reads setting 355 and 965 reads 356, and that stored value indexes Coord_T1.
         Select Case VarID
-            Case 964
-                Period_ID = 355
-            Case 965
-                Period_ID = 356
+            Case kCalc_T1_Long
+                Period_ID = kOpt_T1
+            Case kCalc_T2_Long
+                Period_ID = kOpt_T2
         End Select
 
         PeriodInitial = cVariables.Get_Base_Variable(Period_ID, 0)
@@ -1381,10 +1381,10 @@ Public Class clsVariables
         ' "FINAL".
         Select Case Coord_T1(PeriodInitial)
 
-            Case 0
+            Case kTime_Initial
                 Build_Period_Long = "Initial Condition"
 
-            Case 3650001
+            Case kTime_Final
                 Build_Period_Long = "Final Condition"
 
             Case Else
@@ -1392,7 +1392,7 @@ Public Class clsVariables
                 ' Other values are converted with the unit rules of variable 19, and the plural is
                 ' chosen from the converted number: a value that displays as "1.00" or less gets
                 ' "month", anything larger gets "months".
-                Build_Period_Long = cVariables.xConvert_Double(PeriodLabel, 19, 2)
+                Build_Period_Long = cVariables.xConvert_Double(PeriodLabel, kPeriod_Validation, 2)
 
                 If CDbl(Build_Period_Long) > 1 Then
                     Build_Period_Long = Build_Period_Long & " months"
@@ -1416,14 +1416,14 @@ Public Class clsVariables
 
         ' The group comes from setting 352 and the coordinate from setting 353, and the label puts
         ' the group text before the location.
-        GroupID = cVariables.Get_Base_Variable(352, 0)
-        CoordID = cVariables.Get_Base_Variable(353, 0)
+        GroupID = cVariables.Get_Base_Variable(kOpt_Group, 0)
+        CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
 
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1472,10 +1472,10 @@ Public Class clsVariables
         ' that is neither keyword nor number throws from CDbl.
         Select Case Period.ToUpperInvariant
             Case "INITIAL"
-                Return 0
+                Return kTime_Initial
 
             Case "FINAL"
-                Return 3650001
+                Return kTime_Final
 
             Case Else
                 Dim Days As Double = CDbl(Period) * 365 / 12
@@ -1494,22 +1494,22 @@ Public Class clsVariables
 
         ' Clamping into the range 0 to 3650001 makes every value past the final code print as
         ' "Final", and every negative value as "Initial".
-        If Period_Days < 0 Then Period_Days = 0
-        If Period_Days > 3650001 Then Period_Days = 3650001
+        If Period_Days < kTime_Initial Then Period_Days = kTime_Initial
+        If Period_Days > kTime_Final Then Period_Days = kTime_Final
 
         Select Case Period_Days
 
-            Case 0
+            Case kTime_Initial
                 Period_String = "Initial"
 
-            Case 3650001
+            Case kTime_Final
                 Period_String = "Final"
 
             Case Else
                 ' The Double is passed where a String is expected and converted implicitly; the
                 ' unit rules of variable 19 give the display number, and the month or months
                 ' suffix follows it as in Build_Period_Long.
-                Period_String = cVariables.xConvert_Double(Period_Days, 19, 2)
+                Period_String = cVariables.xConvert_Double(Period_Days, kPeriod_Validation, 2)
                 If CDbl(Period_String) > 1 Then
                     Period_String = Period_String & " months"
                 Else
