@@ -144,10 +144,8 @@ Public Class clsUser_Results
         Dim Value As Object
         Try
             Dim fVarRev As Integer
-            Dim iVarType As Integer
-            ' Converts the variable id into the index used for the VariableInfo lookups below.
+            ' Converts the variable id into the index used for the VariableInfo lookup below.
             fVarRev = RevVarID(fVarID)
-            iVarType = VariableInfo(fVarRev).VarType
             '
             Dim TableName As String
             Dim TableID As Integer
@@ -267,16 +265,14 @@ Public Class clsUser_Results
     End Function
     '
     Private Function Get_TableID(ByVal VarID As Integer, ByRef TableName As String) As Integer
-        Dim i As Integer
         Dim VarRev As Integer
         Dim iVarType As Integer
         VarRev = RevVarID(VarID)
         ' The variable type alone decides the table.
         iVarType = VariableInfo(VarRev).VarType
-        i = iVarType
         ' Only type 3 is mapped, to slot 1. For any other type the function returns the default 0
         ' and leaves the caller's TableName unchanged.
-        Select Case i
+        Select Case iVarType
             Case 3
                 Get_TableID = 1
                 TableName = "tData_String"
@@ -353,10 +349,10 @@ Public Class clsUser_Results
         strSQL = strSQL & "fXYID = " & XYID.ToString
         strSQL = strSQL & " AND fMeshZ = " & MeshZ.ToString
         strSQL = strSQL & " AND fMeshT = " & MeshT.ToString
-        Dim Columns() As DataRow
-        Columns = ds.Tables("tExcavations").[Select](strSQL)
-        If Columns.Count > 0 Then
-            Value = CInt(Columns(0)("fDepth"))
+        Dim aRows() As DataRow
+        aRows = ds.Tables("tExcavations").[Select](strSQL)
+        If aRows.Count > 0 Then
+            Value = CInt(aRows(0)("fDepth"))
         End If
         '
         Get_Data_From_tExcavations = Value
@@ -371,10 +367,10 @@ Public Class clsUser_Results
         strSQL = ""
         strSQL = strSQL & "fGroupID = " & GroupID
         strSQL = strSQL & " AND fXYID = " & XYID
-        Dim Columns() As DataRow
-        Columns = ds.Tables("tFootprint").[Select](strSQL)
-        If Columns.Count > 0 Then
-            Value = CBool(Columns(0)("fInside"))
+        Dim aRows() As DataRow
+        aRows = ds.Tables("tFootprint").[Select](strSQL)
+        If aRows.Count > 0 Then
+            Value = CBool(aRows(0)("fInside"))
         End If
         '
         Get_Data_From_tFootprint = Value
@@ -1162,9 +1158,9 @@ Public Class clsUser_Results
         Dim dResults(7) As Double
         Dim n3 As Integer
         Dim i As Integer
-        Dim Results_Restraints() As DataRow
-        Dim ld1 As Double
-        Dim n1 As Integer
+        Dim Result_Rows() As DataRow
+        Dim dValue As Double
+        Dim iCalcID As Integer
         '
         Try
             For nLayer = 1 To LayerLabel(0).Count
@@ -1185,25 +1181,25 @@ Public Class clsUser_Results
                 strSQL = strSQL & " OR fCalcID = " & 320 & ")"
                 ' A layer can have up to three rows, one for each of CalcID 318, 319 and 320.
                 ' Sorting by CalcID only orders them, since each goes to its own column.
-                Results_Restraints = ds.Tables("tResults").[Select](strSQL, "fCalcID ASC")
-                For i = 0 To Results_Restraints.Count - 1
-                    ld1 = CDbl(Results_Restraints(i)("fValue"))
-                    n1 = CInt(Results_Restraints(i)("fCalcID"))
-                    Select Case n1
-                        Case 318 : Results(nLayer, 4) = CStr(ld1)
-                        Case 319 : Results(nLayer, 5) = CStr(ld1)
-                        Case 320 : Results(nLayer, 6) = CStr(ld1)
+                Result_Rows = ds.Tables("tResults").[Select](strSQL, "fCalcID ASC")
+                For i = 0 To Result_Rows.Count - 1
+                    dValue = CDbl(Result_Rows(i)("fValue"))
+                    iCalcID = CInt(Result_Rows(i)("fCalcID"))
+                    Select Case iCalcID
+                        Case 318 : Results(nLayer, 4) = CStr(dValue)
+                        Case 319 : Results(nLayer, 5) = CStr(dValue)
+                        Case 320 : Results(nLayer, 6) = CStr(dValue)
                     End Select
                     ' Every matched row is added. If a CalcID appears twice, both values count in
                     ' the sum while only the last stays in its column.
-                    dSum_CompStrain = dSum_CompStrain + ld1
+                    dSum_CompStrain = dSum_CompStrain + dValue
                 Next i
                 Results(nLayer, 7) = CStr(dSum_CompStrain)
                 '
                 If LayerLabel(nLayer).Thickness > 0 Then
                     ' Summed compression divided by thickness and by 1000. For example, a sum of
                     ' 25 over a thickness of 5 gives 25 / 5 / 1000 = 0.005.
-                    ldComp = CDbl(dSum_CompStrain / LayerLabel(nLayer).Thickness / 1000)
+                    ldComp = dSum_CompStrain / LayerLabel(nLayer).Thickness / 1000
                 Else
                     ' A thickness of 0 or less gives the fixed value 100, which avoids a division
                     ' by zero.
@@ -1229,7 +1225,7 @@ Public Class clsUser_Results
             If dResults(3) > 0 Then
                 ' The total row uses summed compression over summed thickness, the same formula as
                 ' a single layer, rather than averaging the layer ratios.
-                ldComp = CDbl(dResults(7) / dResults(3) / 1000)
+                ldComp = dResults(7) / dResults(3) / 1000
             Else
                 ldComp = 100
             End If
@@ -1263,15 +1259,16 @@ Public Class clsUser_Results
     '
     Friend Function Get_Results_Settl_Time() As Integer()
         Dim strSQL As String = ""
-        Dim strResults() As DataRow
+        Dim Result_Rows() As DataRow
         Dim iTime As Integer
         Dim iCalcID As Integer
+        Dim iMethodID As Integer
         Dim sValue As String
         Dim nGroupID As Integer
         Dim i As Integer
-        Dim nDepth As Integer
-        Dim iVarID As Integer
-        Dim iMeshX As Integer
+        Dim nTime As Integer
+        Dim iLayer As Integer
+        Dim iXYID As Integer
         Dim j As Integer
         Dim k As Integer
         Dim strUnit As String
@@ -1279,18 +1276,16 @@ Public Class clsUser_Results
         Try
             ' Rows follow time steps, with Coord_T2(0) holding the count and Coord_T2(1..n) the
             ' fMeshT values in ascending order.
-            nDepth = Coord_T2(0)
-            ReDim Results(nDepth, 8)
+            nTime = Coord_T2(0)
+            ReDim Results(nTime, 8)
             '
-            iVarID = CInt(cVariables.Get_Base_Variable(350, 0, 0, 1))
-            nGroupID = GroupInfo(iVarID).GroupID
-            ' Despite the name, this holds a method id used in the filter below. The variable is
-            ' then reused for each row's CalcID inside the loop.
-            iCalcID = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
-            iMeshX = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
+            iLayer = CInt(cVariables.Get_Base_Variable(350, 0, 0, 1))
+            nGroupID = GroupInfo(iLayer).GroupID
+            iMethodID = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
+            iXYID = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
             strSQL = strSQL & "fGroupID = " & nGroupID
-            strSQL = strSQL & " AND fMethodID = " & iCalcID
-            strSQL = strSQL & " AND fXYID = " & iMeshX
+            strSQL = strSQL & " AND fMethodID = " & iMethodID
+            strSQL = strSQL & " AND fXYID = " & iXYID
             strSQL = strSQL & " AND (fCalcID = " & 321
             strSQL = strSQL & " OR fCalcID = " & 322
             strSQL = strSQL & " OR fCalcID = " & 323
@@ -1298,11 +1293,11 @@ Public Class clsUser_Results
             strSQL = strSQL & " OR fCalcID = " & 325 & ")"
             ' Sorted by fMeshT so the same forward alignment can walk Coord_T2 in place of
             ' Coord_Z.
-            strResults = ds.Tables("tResults").[Select](strSQL, "fMeshT ASC")
+            Result_Rows = ds.Tables("tResults").[Select](strSQL, "fMeshT ASC")
             '
             j = 1
-            For k = 0 To strResults.Count - 1
-                iTime = CInt(strResults(k)("fMeshT"))
+            For k = 0 To Result_Rows.Count - 1
+                iTime = CInt(Result_Rows(k)("fMeshT"))
                 If iTime > Coord_T2(j) Then
                     Do
                         Results(j, 1) = CStr(Coord_T2(j))
@@ -1310,8 +1305,8 @@ Public Class clsUser_Results
                     Loop Until iTime = Coord_T2(j)
                 End If
                 Results(j, 1) = CStr(iTime)
-                iCalcID = CInt(strResults(k)("fCalcID"))
-                sValue = CStr(strResults(k)("fValue"))
+                iCalcID = CInt(Result_Rows(k)("fCalcID"))
+                sValue = CStr(Result_Rows(k)("fValue"))
                 ' CalcID 325 goes to column 2 and CalcIDs 321 to 324 go to columns 3 to 6. Column
                 ' 7 and 8 stay empty.
                 Select Case iCalcID
@@ -1328,7 +1323,7 @@ Public Class clsUser_Results
                 End Select
             Next k
             '
-            For i = j To nDepth
+            For i = j To nTime
                 Results(i, 1) = CStr(Coord_T2(i))
             Next i
             '
@@ -1339,20 +1334,20 @@ Public Class clsUser_Results
             Select Case strUnit
                 Case "Days"                'Do nothing
                 Case "Months"
-                    For i = 1 To nDepth
+                    For i = 1 To nTime
                         dTime = CDbl(Results(i, 1)) / 365 * 12
                         ' The N format uses the current culture's group and decimal separators, so
                         ' large values gain separators such as 1,200.00.
                         Results(i, 1) = dTime.ToString("N2")
                     Next i
                 Case Else
-                    For i = 1 To nDepth
+                    For i = 1 To nTime
                         dTime = CDbl(Results(i, 1)) / 365
                         Results(i, 1) = dTime.ToString("N3")
                     Next i
             End Select
             '
-            For i = 1 To nDepth
+            For i = 1 To nTime
                 ' Column 2 uses code 958 and columns 3 to 6 use code 956.
                 Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 958, 2)
                 Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 956, 2)
@@ -1361,7 +1356,7 @@ Public Class clsUser_Results
                 Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 956, 2)
             Next i
             '
-            Results(0, 0) = CStr(nDepth)
+            Results(0, 0) = CStr(nTime)
         Catch ex1 As Exception
             cAdmin.AppLog.Add("Error in Get_Results_Settl_Time()...")
             cAdmin.AppLog.Add("...Query: " & strSQL)
