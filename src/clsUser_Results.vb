@@ -204,13 +204,13 @@ Public Class clsUser_Results
             TableID = Get_TableID(VarID, TableName)
             '
             Select Case VarType
-                Case 1  'integer
+                Case kType_Int32
                     Value = CLng(Value)
-                Case 2  'double
+                Case kType_Double
                     Value = CDbl(Value)
-                Case 3  'string
+                Case kType_String
                     Value = CStr(Value)
-                Case 4  'date
+                Case kType_Memo
                     Value = CStr(Value)
             End Select
             '
@@ -273,7 +273,7 @@ Public Class clsUser_Results
         ' Only type 3 is mapped, to slot 1. For any other type the function returns the default 0
         ' and leaves the caller's TableName unchanged.
         Select Case iVarType
-            Case 3
+            Case kType_String
                 Get_TableID = 1
                 TableName = "tData_String"
         End Select
@@ -389,8 +389,8 @@ Public Class clsUser_Results
         strSQL = strSQL & " AND (fXYID = " & 0
         strSQL = strSQL & " OR fXYID = " & fXYID & ")"
         ' Both bounds are inclusive, so CalcIDs 100 through 104 are returned.
-        strSQL = strSQL & " AND fCalcID >= " & 100
-        strSQL = strSQL & " AND fCalcID <= " & 104
+        strSQL = strSQL & " AND fCalcID >= " & kCalc_Layer_Stress
+        strSQL = strSQL & " AND fCalcID <= " & kCalc_Excv_Stress
         ' No sort order is given, so rows come back in table order.
         Results = ds.Tables("tResults").[Select](strSQL)
         nRecord = Results.Count
@@ -425,8 +425,8 @@ Public Class clsUser_Results
         ' If MeshT1 and MeshT2 are equal, each row matches once and is not duplicated.
         strSQL = strSQL & " AND (fMeshT = " & MeshT1
         strSQL = strSQL & " OR fMeshT = " & MeshT2 & ")"
-        strSQL = strSQL & " AND (fCalcID = " & 202
-        strSQL = strSQL & " OR fCalcID = " & 203 & ")"
+        strSQL = strSQL & " AND (fCalcID = " & kCalc_Effective_Stress
+        strSQL = strSQL & " OR fCalcID = " & kCalc_Preconsolidation_Stress & ")"
         Results = ds.Tables("tResults").[Select](strSQL)
         nRecord = Results.Count
         '
@@ -517,23 +517,23 @@ Public Class clsUser_Results
             ' Results(0,0), which receives the row count at the end.
             ReDim Results(nDepth, 7)
             '
-            MethodID_YZ = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
-            XYID_YZ = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
-            VarID_MeshT1 = CInt(cVariables.Get_Base_Variable(355, 0, 0, 1))
-            VarID_MeshT2 = CInt(cVariables.Get_Base_Variable(356, 0, 0, 1))
+            MethodID_YZ = CInt(cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1))
+            XYID_YZ = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
+            VarID_MeshT1 = CInt(cVariables.Get_Base_Variable(kOpt_T1, 0, 0, 1))
+            VarID_MeshT2 = CInt(cVariables.Get_Base_Variable(kOpt_T2, 0, 0, 1))
             ' Coord_T1 turns the two selected indices into the fMeshT values stored in tResults.
             Times(1) = Coord_T1(VarID_MeshT1)
             Times(2) = Coord_T1(VarID_MeshT2)
             strSQL = strSQL & "fXYID = " & XYID_YZ
             ' Rows with method 123 are accepted along with the selected method. At the same depth,
             ' time and CalcID, whichever of the two Select returns later overwrites the other.
-            strSQL = strSQL & " AND (fMethodID = " & 123
+            strSQL = strSQL & " AND (fMethodID = " & kCalc_All_Methods
             strSQL = strSQL & " OR fMethodID = " & MethodID_YZ & ")"
             strSQL = strSQL & " AND (fMeshT = " & Times(1)
             strSQL = strSQL & " OR fMeshT = " & Times(2) & ")"
-            strSQL = strSQL & " AND (fCalcID = " & 200
-            strSQL = strSQL & " OR fCalcID = " & 201
-            strSQL = strSQL & " OR fCalcID = " & 202 & ")"
+            strSQL = strSQL & " AND (fCalcID = " & kCalc_Total_Stress
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Pore_Pressure
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Effective_Stress & ")"
             ' Sorting by fMeshZ ascending is what lets the single forward pass over Coord_Z line
             ' each row up with its depth step.
             Result_Rows = ds.Tables("tResults").[Select](strSQL, "fMeshZ ASC")
@@ -556,21 +556,21 @@ Public Class clsUser_Results
                 ' Columns 2 to 4 hold CalcIDs 200, 201 and 202 at the first time, and columns 5 to
                 ' 7 hold the same at the second. A row at neither time is ignored.
                 Select Case iCalcID
-                    Case 200
+                    Case kCalc_Total_Stress
                         If iMeshT = Times(1) Then
                             Results(k, 2) = sValue
                         End If
                         If iMeshT = Times(2) Then
                             Results(k, 5) = sValue
                         End If
-                    Case 201
+                    Case kCalc_Pore_Pressure
                         If iMeshT = Times(1) Then
                             Results(k, 3) = sValue
                         End If
                         If iMeshT = Times(2) Then
                             Results(k, 6) = sValue
                         End If
-                    Case 202
+                    Case kCalc_Effective_Stress
                         If iMeshT = Times(1) Then
                             Results(k, 4) = sValue
                         End If
@@ -591,13 +591,13 @@ Public Class clsUser_Results
                 ' Each cell is passed through xConvert_Double with a code and 2. Column 1 uses
                 ' code 951 and columns 2 to 7 use 955, so the same conversion applies to all
                 ' values.
-                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), 951, 2)
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 955, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 955, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 955, 2)
-                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), 955, 2)
-                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 955, 2)
-                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), 955, 2)
+                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), kCalc_MeshZ, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Stress, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Stress, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Stress, 2)
+                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), kCalc_Stress, 2)
+                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), kCalc_Stress, 2)
+                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), kCalc_Stress, 2)
             Next i
             '
             Results(0, 0) = CStr(nDepth)
@@ -635,15 +635,15 @@ Public Class clsUser_Results
             nDepth = Coord_Z(0)
             ReDim Results(nDepth, 7)
             '
-            XYID_YZ = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
-            VarID_MeshT1 = CInt(cVariables.Get_Base_Variable(355, 0, 0, 1))
-            VarID_MeshT2 = CInt(cVariables.Get_Base_Variable(356, 0, 0, 1))
+            XYID_YZ = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
+            VarID_MeshT1 = CInt(cVariables.Get_Base_Variable(kOpt_T1, 0, 0, 1))
+            VarID_MeshT2 = CInt(cVariables.Get_Base_Variable(kOpt_T2, 0, 0, 1))
             Times(1) = Coord_T1(VarID_MeshT1)
             Times(2) = Coord_T1(VarID_MeshT2)
             strSQL = strSQL & "fXYID = " & XYID_YZ
             ' Only CalcID 202 is read. Methods 1 to 3 become the column groups, in place of the
             ' CalcIDs used by Get_Results_Stress_Eff.
-            strSQL = strSQL & " AND fCalcID = " & 202
+            strSQL = strSQL & " AND fCalcID = " & kCalc_Effective_Stress
             strSQL = strSQL & " AND (fMeshT = " & Times(1)
             strSQL = strSQL & " OR fMeshT = " & Times(2) & ")"
             ' Sorted by depth for the same forward alignment against Coord_Z as in
@@ -666,21 +666,21 @@ Public Class clsUser_Results
                 ' Method 1, 2 or 3 selects columns 2, 3 or 4 at the first time and 5, 6 or 7 at
                 ' the second. Rows with any other method are skipped.
                 Select Case iMethodID
-                    Case 1
+                    Case kCalc_Boussinesq
                         If iMeshT = Times(1) Then
                             Results(k, 2) = sValue
                         End If
                         If iMeshT = Times(2) Then
                             Results(k, 5) = sValue
                         End If
-                    Case 2
+                    Case kCalc_Westergaard
                         If iMeshT = Times(1) Then
                             Results(k, 3) = sValue
                         End If
                         If iMeshT = Times(2) Then
                             Results(k, 6) = sValue
                         End If
-                    Case 3
+                    Case kCalc_2To1
                         If iMeshT = Times(1) Then
                             Results(k, 4) = sValue
                         End If
@@ -698,13 +698,13 @@ Public Class clsUser_Results
             For i = 1 To nDepth
                 ' Uses the same conversion codes as Get_Results_Stress_Eff: 951 for depth and 955
                 ' for the six value columns.
-                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), 951, 2)
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 955, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 955, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 955, 2)
-                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), 955, 2)
-                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 955, 2)
-                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), 955, 2)
+                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), kCalc_MeshZ, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Stress, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Stress, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Stress, 2)
+                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), kCalc_Stress, 2)
+                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), kCalc_Stress, 2)
+                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), kCalc_Stress, 2)
             Next i
             '
             Results(0, 0) = CStr(nDepth)
@@ -743,21 +743,21 @@ Public Class clsUser_Results
             ' Four columns: depth, then one column per method.
             ReDim Results(nDepth, 4)
             '
-            nVar = cVariables.Get_Base_Variable(352, 0, 0, 1)
+            nVar = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)
             nGroupID = GroupInfo(nVar).GroupID
             nCalcID = GroupInfo(nVar).CalcID
-            nXYID = cVariables.Get_Base_Variable(353, 0, 0, 1)
+            nXYID = cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1)
             nPeriod = GroupInfo(nVar).Period
             '
             Select Case nCalcID
                 ' For CalcIDs 100 to 102, the filter is group plus CalcID for every point. nXYID
                 ' is set to 0, so method 1 to 3 rows count only when stored with fXYID 0.
-                Case 100, 101, 102
+                Case kCalc_Layer_Stress, kCalc_Soil_Stress, kCalc_Pore_Stress
                     strSQL = strSQL & "fGroupID = " & nGroupID
                     strSQL = strSQL & " AND fCalcID = " & nCalcID
                     nXYID = 0
                 ' CalcID 104 adds the point and restricts to the group's period as the fMeshT.
-                Case 104
+                Case kCalc_Excv_Stress
                     strSQL = strSQL & "fGroupID = " & nGroupID
                     strSQL = strSQL & " AND fXYID = " & nXYID
                     strSQL = strSQL & " AND fMeshT = " & nPeriod
@@ -785,21 +785,21 @@ Public Class clsUser_Results
                 Select Case iMethodID
                     ' A method 123 row fills all three method columns with the same value, and a
                     ' later method 1 to 3 row at that depth overrides its own column.
-                    Case 123
+                    Case kCalc_All_Methods
                         Results(k, 2) = sValue
                         Results(k, 3) = sValue
                         Results(k, 4) = sValue
                     ' Rows for methods 1 to 3 are used only when they belong to nXYID, which is 0
                     ' in the CalcID 100 to 102 case.
-                    Case 1
+                    Case kCalc_Boussinesq
                         If iXY = nXYID Then
                             Results(k, 2) = sValue
                         End If
-                    Case 2
+                    Case kCalc_Westergaard
                         If iXY = nXYID Then
                             Results(k, 3) = sValue
                         End If
-                    Case 3
+                    Case kCalc_2To1
                         If iXY = nXYID Then
                             Results(k, 4) = sValue
                         End If
@@ -813,10 +813,10 @@ Public Class clsUser_Results
             For i = 1 To nDepth
                 ' Column 1 uses code 951 and columns 2 to 4 use 955, the same codes as the other
                 ' stress tables.
-                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), 951, 2)
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 955, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 955, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 955, 2)
+                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), kCalc_MeshZ, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Stress, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Stress, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Stress, 2)
             Next i
             '
             Results(0, 0) = CStr(nDepth)
@@ -854,21 +854,21 @@ Public Class clsUser_Results
             ' Sized to 8 columns, but only columns 1 to 7 are filled and converted.
             ReDim Results(nDepth, 8)
             '
-            iMethodID = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
-            nXYID = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
+            iMethodID = CInt(cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1))
+            nXYID = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
             ' These two fMeshT values pick which CalcID 202 rows fill columns 2 and 3. CalcID 202
             ' rows at any other time are ignored.
-            iTime_Empty = 0
-            iTime_Full = 3650001
+            iTime_Empty = kTime_Initial
+            iTime_Full = kTime_Final
             strSQL = strSQL & "fXYID = " & nXYID
             ' Unlike the stress tables, only the selected method is read here, with no method 123
             ' rows.
             strSQL = strSQL & " AND fMethodID = " & iMethodID
-            strSQL = strSQL & " AND (fCalcID = " & 308
-            strSQL = strSQL & " OR fCalcID = " & 309
-            strSQL = strSQL & " OR fCalcID = " & 310
-            strSQL = strSQL & " OR fCalcID = " & 311
-            strSQL = strSQL & " OR fCalcID = " & 202 & ")"
+            strSQL = strSQL & " AND (fCalcID = " & kCalc_Final_si
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Final_sc
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Final_ss
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Final_S
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Effective_Stress & ")"
             Result_Rows = ds.Tables("tResults").[Select](strSQL, "fMeshZ ASC")
             '
             k = 1
@@ -887,15 +887,15 @@ Public Class clsUser_Results
                 ' CalcIDs 308 to 311 go to columns 4 to 7 whatever their time step. If several
                 ' times exist at one depth, the last row Select returns wins.
                 Select Case iCalcID
-                    Case 308
+                    Case kCalc_Final_si
                         Results(k, 4) = sValue
-                    Case 309
+                    Case kCalc_Final_sc
                         Results(k, 5) = sValue
-                    Case 310
+                    Case kCalc_Final_ss
                         Results(k, 6) = sValue
-                    Case 311
+                    Case kCalc_Final_S
                         Results(k, 7) = sValue
-                    Case 202
+                    Case kCalc_Effective_Stress
                         If iMeshT = iTime_Empty Then
                             Results(k, 2) = sValue
                         End If
@@ -913,13 +913,13 @@ Public Class clsUser_Results
             For i = 1 To nDepth
                 ' Columns 2 and 3 use code 955, like the stress tables, and columns 4 to 7 use
                 ' code 957.
-                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), 951, 2)
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 955, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 955, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 957, 2)
-                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), 957, 2)
-                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 957, 2)
-                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), 957, 2)
+                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), kCalc_MeshZ, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Stress, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Stress, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Settl_Total, 2)
+                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), kCalc_Settl_Total, 2)
+                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), kCalc_Settl_Total, 2)
+                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), kCalc_Settl_Total, 2)
             Next i
             '
             Results(0, 0) = CStr(nDepth)
@@ -955,16 +955,16 @@ Public Class clsUser_Results
             nDepth = Coord_Z(0)
             ReDim Results(nDepth, 8)
             '
-            iMethodID = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
+            iMethodID = CInt(cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1))
             ' The two selected points are compared. Point 353 fills columns 2 and 3, point 354
             ' fills columns 4 and 5, and columns 6 and 7 hold their differences.
-            nXYID_YZ = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
-            nXYID_YZ_Comp = CInt(cVariables.Get_Base_Variable(354, 0, 0, 1))
+            nXYID_YZ = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
+            nXYID_YZ_Comp = CInt(cVariables.Get_Base_Variable(kOpt_XY2, 0, 0, 1))
             strSQL = strSQL & "fMethodID = " & iMethodID
             strSQL = strSQL & " AND (fXYID = " & nXYID_YZ
             strSQL = strSQL & " OR fXYID = " & nXYID_YZ_Comp & ")"
-            strSQL = strSQL & " AND (fCalcID = " & 306
-            strSQL = strSQL & " OR fCalcID = " & 311 & ")"
+            strSQL = strSQL & " AND (fCalcID = " & kCalc_Total_Incr
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Final_S & ")"
             ' Sorted by depth. Rows from both points are mixed at each depth and aligned to
             ' Coord_Z in one pass.
             Result_Rows = ds.Tables("tResults").[Select](strSQL, "fMeshZ ASC")
@@ -983,7 +983,7 @@ Public Class clsUser_Results
                 iCalcID = CInt(Result_Rows(j)("fCalcID"))
                 nXYID = CInt(Result_Rows(j)("fXYID"))
                 Select Case iCalcID
-                    Case 306
+                    Case kCalc_Total_Incr
                         ' When both selections name the same point, each row fills both sides, so
                         ' the differences below come out 0.
                         If nXYID_YZ = nXYID_YZ_Comp Then
@@ -998,7 +998,7 @@ Public Class clsUser_Results
                                 Results(k, 4) = sValue
                             End If
                         End If
-                    Case 311
+                    Case kCalc_Final_S
                         If nXYID_YZ = nXYID_YZ_Comp Then
                             Results(k, 3) = sValue
                             Results(k, 5) = sValue
@@ -1023,15 +1023,15 @@ Public Class clsUser_Results
             Next i
             '
             For i = 1 To nDepth
-                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), 951, 2)
+                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), kCalc_MeshZ, 2)
                 ' CalcID 306 columns (2, 4 and 6) use code 956, and CalcID 311 columns (3, 5 and
                 ' 7) use code 957.
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 956, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 957, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 956, 2)
-                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), 957, 2)
-                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 956, 2)
-                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), 957, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Settl_Incr, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Settl_Total, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Settl_Incr, 2)
+                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), kCalc_Settl_Total, 2)
+                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), kCalc_Settl_Incr, 2)
+                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), kCalc_Settl_Total, 2)
             Next i
             '
             Results(0, 0) = CStr(nDepth)
@@ -1065,12 +1065,12 @@ Public Class clsUser_Results
             nDepth = Coord_Z(0)
             ReDim Results(nDepth, 8)
             '
-            nXYID_YZ = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
+            nXYID_YZ = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
             ' Filters only on the point and CalcIDs 306 and 311. All methods are returned and
             ' spread across the column pairs.
             strSQL = strSQL & "fXYID = " & nXYID_YZ
-            strSQL = strSQL & " AND (fCalcID = " & 306
-            strSQL = strSQL & " OR fCalcID = " & 311 & ")"
+            strSQL = strSQL & " AND (fCalcID = " & kCalc_Total_Incr
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Final_S & ")"
             Result_Rows = ds.Tables("tResults").[Select](strSQL, "fMeshZ ASC")
             '
             k = 1
@@ -1089,15 +1089,15 @@ Public Class clsUser_Results
                 ' Methods 1, 2 and 3 each own a column pair, with CalcID 306 on the left and 311
                 ' on the right. Other methods are skipped.
                 Select Case iMethodID
-                    Case 1
-                        If iCalcID = 306 Then Results(k, 2) = sValue
-                        If iCalcID = 311 Then Results(k, 3) = sValue
-                    Case 2
-                        If iCalcID = 306 Then Results(k, 4) = sValue
-                        If iCalcID = 311 Then Results(k, 5) = sValue
-                    Case 3
-                        If iCalcID = 306 Then Results(k, 6) = sValue
-                        If iCalcID = 311 Then Results(k, 7) = sValue
+                    Case kCalc_Boussinesq
+                        If iCalcID = kCalc_Total_Incr Then Results(k, 2) = sValue
+                        If iCalcID = kCalc_Final_S Then Results(k, 3) = sValue
+                    Case kCalc_Westergaard
+                        If iCalcID = kCalc_Total_Incr Then Results(k, 4) = sValue
+                        If iCalcID = kCalc_Final_S Then Results(k, 5) = sValue
+                    Case kCalc_2To1
+                        If iCalcID = kCalc_Total_Incr Then Results(k, 6) = sValue
+                        If iCalcID = kCalc_Final_S Then Results(k, 7) = sValue
                 End Select
             Next j
             '
@@ -1109,13 +1109,13 @@ Public Class clsUser_Results
             For i = 1 To nDepth
                 ' Uses the same codes as Get_Results_Settl_Diff: 956 for the 306 columns and 957
                 ' for the 311 columns.
-                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), 951, 2)
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 956, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 957, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 956, 2)
-                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), 957, 2)
-                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 956, 2)
-                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), 957, 2)
+                Results(i, 1) = cVariables.xConvert_Double(Results(i, 1), kCalc_MeshZ, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Settl_Incr, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Settl_Total, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Settl_Incr, 2)
+                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), kCalc_Settl_Total, 2)
+                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), kCalc_Settl_Incr, 2)
+                Results(i, 7) = cVariables.xConvert_Double(Results(i, 7), kCalc_Settl_Total, 2)
             Next i
             '
             Results(0, 0) = CStr(nDepth)
@@ -1139,8 +1139,8 @@ Public Class clsUser_Results
         Dim Value As Integer() = Nothing
         ' These base variables are read before the Try block, so an exception here reaches the
         ' caller instead of the logging below.
-        Dim iMethodID As Integer = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
-        Dim iXYID As Integer = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
+        Dim iMethodID As Integer = CInt(cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1))
+        Dim iXYID As Integer = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
         Dim strSQL As String = ""
         Dim nLayer As Integer
         Dim nTotal As Integer
@@ -1176,9 +1176,9 @@ Public Class clsUser_Results
                 strSQL = strSQL & "fXYID = " & iXYID
                 strSQL = strSQL & " AND fGroupID = " & iGroupID
                 strSQL = strSQL & " AND fMethodID = " & iMethodID
-                strSQL = strSQL & " AND (fCalcID = " & 318
-                strSQL = strSQL & " OR fCalcID = " & 319
-                strSQL = strSQL & " OR fCalcID = " & 320 & ")"
+                strSQL = strSQL & " AND (fCalcID = " & kCalc_TotLayer_si
+                strSQL = strSQL & " OR fCalcID = " & kCalc_TotLayer_sc
+                strSQL = strSQL & " OR fCalcID = " & kCalc_TotLayer_ss & ")"
                 ' A layer can have up to three rows, one for each of CalcID 318, 319 and 320.
                 ' Sorting by CalcID only orders them, since each goes to its own column.
                 Result_Rows = ds.Tables("tResults").[Select](strSQL, "fCalcID ASC")
@@ -1186,9 +1186,9 @@ Public Class clsUser_Results
                     dValue = CDbl(Result_Rows(i)("fValue"))
                     iCalcID = CInt(Result_Rows(i)("fCalcID"))
                     Select Case iCalcID
-                        Case 318 : Results(nLayer, 4) = CStr(dValue)
-                        Case 319 : Results(nLayer, 5) = CStr(dValue)
-                        Case 320 : Results(nLayer, 6) = CStr(dValue)
+                        Case kCalc_TotLayer_si : Results(nLayer, 4) = CStr(dValue)
+                        Case kCalc_TotLayer_sc : Results(nLayer, 5) = CStr(dValue)
+                        Case kCalc_TotLayer_ss : Results(nLayer, 6) = CStr(dValue)
                     End Select
                     ' Every matched row is added. If a CalcID appears twice, both values count in
                     ' the sum while only the last stays in its column.
@@ -1234,12 +1234,12 @@ Public Class clsUser_Results
             For n3 = 1 To nTotal
                 ' Thickness uses code 203, compressions code 956 and the ratio code 959. The rule
                 ' covers every row, including the total row.
-                Results(n3, 3) = cVariables.xConvert_Double(Results(n3, 3), 203, 2)
-                Results(n3, 4) = cVariables.xConvert_Double(Results(n3, 4), 956, 2)
-                Results(n3, 5) = cVariables.xConvert_Double(Results(n3, 5), 956, 2)
-                Results(n3, 6) = cVariables.xConvert_Double(Results(n3, 6), 956, 2)
-                Results(n3, 7) = cVariables.xConvert_Double(Results(n3, 7), 956, 2)
-                Results(n3, 8) = cVariables.xConvert_Double(Results(n3, 8), 959, 2)
+                Results(n3, 3) = cVariables.xConvert_Double(Results(n3, 3), kLayer_Thickness, 2)
+                Results(n3, 4) = cVariables.xConvert_Double(Results(n3, 4), kCalc_Settl_Incr, 2)
+                Results(n3, 5) = cVariables.xConvert_Double(Results(n3, 5), kCalc_Settl_Incr, 2)
+                Results(n3, 6) = cVariables.xConvert_Double(Results(n3, 6), kCalc_Settl_Incr, 2)
+                Results(n3, 7) = cVariables.xConvert_Double(Results(n3, 7), kCalc_Settl_Incr, 2)
+                Results(n3, 8) = cVariables.xConvert_Double(Results(n3, 8), kCalc_Comp_Ratio, 2)
             Next n3
             Results(0, 0) = CStr(nTotal)
         Catch ex1 As Exception
@@ -1279,18 +1279,18 @@ Public Class clsUser_Results
             nTime = Coord_T2(0)
             ReDim Results(nTime, 8)
             '
-            iLayer = CInt(cVariables.Get_Base_Variable(350, 0, 0, 1))
+            iLayer = CInt(cVariables.Get_Base_Variable(kOpt_Layer, 0, 0, 1))
             nGroupID = GroupInfo(iLayer).GroupID
-            iMethodID = CInt(cVariables.Get_Base_Variable(351, 0, 0, 1))
-            iXYID = CInt(cVariables.Get_Base_Variable(353, 0, 0, 1))
+            iMethodID = CInt(cVariables.Get_Base_Variable(kOpt_Method, 0, 0, 1))
+            iXYID = CInt(cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1))
             strSQL = strSQL & "fGroupID = " & nGroupID
             strSQL = strSQL & " AND fMethodID = " & iMethodID
             strSQL = strSQL & " AND fXYID = " & iXYID
-            strSQL = strSQL & " AND (fCalcID = " & 321
-            strSQL = strSQL & " OR fCalcID = " & 322
-            strSQL = strSQL & " OR fCalcID = " & 323
-            strSQL = strSQL & " OR fCalcID = " & 324
-            strSQL = strSQL & " OR fCalcID = " & 325 & ")"
+            strSQL = strSQL & " AND (fCalcID = " & kCalc_Layer_Comp_si
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Layer_Comp_sc
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Layer_Comp_ss
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Layer_Comp_st
+            strSQL = strSQL & " OR fCalcID = " & kCalc_Layer_Comp_Uavg & ")"
             ' Sorted by fMeshT so the same forward alignment can walk Coord_T2 in place of
             ' Coord_Z.
             Result_Rows = ds.Tables("tResults").[Select](strSQL, "fMeshT ASC")
@@ -1310,15 +1310,15 @@ Public Class clsUser_Results
                 ' CalcID 325 goes to column 2 and CalcIDs 321 to 324 go to columns 3 to 6. Column
                 ' 7 and 8 stay empty.
                 Select Case iCalcID
-                    Case 325
+                    Case kCalc_Layer_Comp_Uavg
                         Results(j, 2) = sValue
-                    Case 321
+                    Case kCalc_Layer_Comp_si
                         Results(j, 3) = sValue
-                    Case 322
+                    Case kCalc_Layer_Comp_sc
                         Results(j, 4) = sValue
-                    Case 323
+                    Case kCalc_Layer_Comp_ss
                         Results(j, 5) = sValue
-                    Case 324
+                    Case kCalc_Layer_Comp_st
                         Results(j, 6) = sValue
                 End Select
             Next k
@@ -1327,7 +1327,7 @@ Public Class clsUser_Results
                 Results(i, 1) = CStr(Coord_T2(i))
             Next i
             '
-            strUnit = cVariables.Get_Base_Variable(137, 110, 0, 1)
+            strUnit = cVariables.Get_Base_Variable(kTime_Scale, kGroup_Settings, 0, 1)
             ' Days are left unchanged. Months are days / 365 * 12 to 2 decimals, and anything else
             ' is treated as years, days / 365 to 3 decimals. For example, 730 days gives 24.00
             ' months or 2.000 years.
@@ -1349,11 +1349,11 @@ Public Class clsUser_Results
             '
             For i = 1 To nTime
                 ' Column 2 uses code 958 and columns 3 to 6 use code 956.
-                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), 958, 2)
-                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), 956, 2)
-                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), 956, 2)
-                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), 956, 2)
-                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), 956, 2)
+                Results(i, 2) = cVariables.xConvert_Double(Results(i, 2), kCalc_Settl_Uavg, 2)
+                Results(i, 3) = cVariables.xConvert_Double(Results(i, 3), kCalc_Settl_Incr, 2)
+                Results(i, 4) = cVariables.xConvert_Double(Results(i, 4), kCalc_Settl_Incr, 2)
+                Results(i, 5) = cVariables.xConvert_Double(Results(i, 5), kCalc_Settl_Incr, 2)
+                Results(i, 6) = cVariables.xConvert_Double(Results(i, 6), kCalc_Settl_Incr, 2)
             Next i
             '
             Results(0, 0) = CStr(nTime)
