@@ -730,7 +730,7 @@ Public Class clsUser_Results
         Dim iXY As Integer
         Dim iDepth As Integer
         Dim nDepth As Integer
-        Dim nVar As Integer
+        Dim iGroup As Integer
         Dim nGroupID As Integer
         Dim nCalcID As Integer
         Dim nXYID As Integer
@@ -743,11 +743,11 @@ Public Class clsUser_Results
             ' Four columns: depth, then one column per method.
             ReDim Results(nDepth, 4)
             '
-            nVar = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)
-            nGroupID = GroupInfo(nVar).GroupID
-            nCalcID = GroupInfo(nVar).CalcID
+            iGroup = cVariables.Get_Base_Variable(kOpt_Group, 0, 0, 1)
+            nGroupID = GroupInfo(iGroup).GroupID
+            nCalcID = GroupInfo(iGroup).CalcID
             nXYID = cVariables.Get_Base_Variable(kOpt_XY1, 0, 0, 1)
-            nPeriod = GroupInfo(nVar).Period
+            nPeriod = GroupInfo(iGroup).Period
             '
             Select Case nCalcID
                 ' For CalcIDs 100 to 102, the filter is group plus CalcID for every point. nXYID
