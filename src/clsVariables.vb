@@ -36,14 +36,14 @@ Public Class clsVariables
         Dim Index_Array() As String
         Dim New_Value_Array() As String
         Dim Idummy As Integer
-        Dim Dummy_Integer As Integer
+        Dim Field_VarID As Integer
         Dim New_Value_String As String
 
         'PORE
         Dim Pore_Label As String
-        Dim Itemp_Val As Integer
-        Dim Dummy_String As String
-        Dim Dummy_String2 As String
+        Dim New_ArrayID As Integer
+        Dim Height_Label As String
+        Dim Pressure_Label As String
 
         'EXCAVATION 
         Dim Excv_Label As String
@@ -51,20 +51,20 @@ Public Class clsVariables
         'LOADS 
         Dim Load_Label As String
         Dim Load_Enabled, Load_DesignLoad_Label As String
-        Dim Dempty As Integer
+        Dim Corner_ArrayID As Integer
 
         '----------------------------------------------------------------------
         Select Case VarID
 
             ' VarID 56 only shows a notice here; nothing in this routine applies the change, which
             ' the message says needs a restart.
-            Case 56
+            Case kNum_Format
 
                 Message = "You must restart application for this change to take effect"
                 MsgBox(Message, MsgBoxStyle.Information, "Change Format")
 
 
-            Case 101  'Updates project name on status bar
+            Case kProj_Name  'Updates project name on status bar
 
                 ' The name is read back from storage instead of taken from the edit control, so
                 ' the status bar shows the text that was actually saved after validation and
@@ -74,19 +74,19 @@ Public Class clsVariables
 
             ' These three cases only pass a key to Refresh_Forms; which forms that key redraws is
             ' decided there, not in this routine.
-            Case 126, 127
+            Case kWater_Density, kGravity
                 cForm_Action.Refresh_Forms("Water", 0)
 
-            Case 141, 142
+            Case kDrain_Diam, kDrain_Zone
                 cForm_Action.Refresh_Forms("Drainage", 0)
 
-            Case 137
+            Case kTime_Scale
                 cForm_Action.Refresh_Forms("Time_Scale", 0)
 
             '--------------------------------------------------------------------
             ' LAYER FORM
             '--------------------------------------------------------------------
-            Case 201   'Updates layer name on frmSoil
+            Case kLayer_Name   'Updates layer name on frmSoil
                 ' The stored name for this group and array entry is pushed to both the tree node
                 ' and the frmLayer caption, so the two always show the same text after an edit.
                 Layer_Label = cVariables.Get_Base_Variable(VarID, GroupID, ArrayID)
@@ -96,86 +96,86 @@ Public Class clsVariables
             ' A full redraw is needed after 206 changes because xValidate_Label reads 206 to
             ' choose the wording that fills the "<x:1>" and "<x:2>" placeholders in text labels,
             ' so every label on the layer form can change.
-            Case 206
+            Case kLayer_Display
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(206, 0)
+                frmLayer.Set_Focus(kLayer_Display, 0)
 
-            Case 701
+            Case kLayer_Method
                 'Refresh if not DEFAULT layer
                 If GroupID > 1 Then
                     frmLayer.Refresh_Form(True)
-                    frmLayer.Set_Focus(701, 0)
+                    frmLayer.Set_Focus(kLayer_Method, 0)
                 End If
 
             ' 703, 704, 765 and 751 follow the same pattern as 206: the whole of frmLayer is
             ' redrawn and focus is handed back to the edited variable.
-            Case 703
+            Case kLayer_Response
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(703, 0)
+                frmLayer.Set_Focus(kLayer_Response, 0)
 
-            Case 704
+            Case kLayer_Preconsolidation
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(704, 0)
+                frmLayer.Set_Focus(kLayer_Preconsolidation, 0)
 
-            Case 765
+            Case kLayer_Drainage_Type
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(765, 0)
+                frmLayer.Set_Focus(kLayer_Drainage_Type, 0)
 
-            Case 751
+            Case kLayer_Drainage_Hdr
                 frmLayer.Refresh_Form(True)
-                frmLayer.Set_Focus(751, 0)
+                frmLayer.Set_Focus(kLayer_Drainage_Hdr, 0)
 
             '--------------------------------------------------------------------
             ' PORE PRESSURE FORM
             '--------------------------------------------------------------------
-            Case 503, 501  'Updates pressure name on frmPore
+            Case kPore_Name, kPore_Name_Initial  'Updates pressure name on frmPore
                 ' 503 and 501 both rename the pore-pressure node and caption from stored text;
                 ' xValidate_String caps both at 50 characters before they are stored.
                 Pore_Label = cVariables.Get_Base_Variable(VarID, GroupID, ArrayID)
                 frmTreeGrid.Update_Node_Text(GroupID, Pore_Label)
                 frmPore.Text = "Pore Pressure: " & Pore_Label
 
-            Case 507  'Any of the elevation points, locations change
+            Case kPore_Type  'Any of the elevation points, locations change
                 frmPore.Refresh_Form(True)
-                frmPore.Set_Focus(507, 0)
+                frmPore.Set_Focus(kPore_Type, 0)
 
-            Case 517
+            Case kPore_Depth
                 ' Sort_Profile_By_Depth reorders this group's profile and returns a position; only
                 ' a positive result causes a redraw, and that same number is passed to Set_Focus
                 ' as its second argument.
-                Itemp_Val = cPore_Action.Sort_Profile_By_Depth(ArrayID, GroupID)
-                If Itemp_Val > 0 Then
+                New_ArrayID = cPore_Action.Sort_Profile_By_Depth(ArrayID, GroupID)
+                If New_ArrayID > 0 Then
                     frmPore.Refresh_Form(True)
-                    frmPore.Set_Focus(517, Itemp_Val)
+                    frmPore.Set_Focus(kPore_Depth, New_ArrayID)
                 End If
 
             '--------------------------------------------------------------
             'If pore pressure array has one blank entry,
             'determine other from variable listed.
             '--------------------------------------------------------------
-            Case 518
+            Case kPore_Height
                 ' 518 and 519 form a pair: after one is edited, Calculate_Equivalent_Pressure
                 ' derives the other, and only the opposite field is refreshed, because the edited
                 ' field already shows the user's entry.
                 cPore_Action.Calculate_Equivalent_Pressure(VarID, GroupID, ArrayID)
                 '--------------------------------------------------------------
                 'Get validated data and replace form display entry
-                Dummy_String2 = cVariables.Get_Validated_Variable(519, GroupID, ArrayID, 1)
+                Pressure_Label = cVariables.Get_Validated_Variable(kPore_Pressure, GroupID, ArrayID, 1)
                 ' The derived value is read from the current data (DatasetID 1) through the full
                 ' validation chain, so it is clamped, converted and formatted like any other
                 ' numeric field before display.
-                frmPore.Refresh_Value(Dummy_String2, 519, ArrayID)
-            Case 519
+                frmPore.Refresh_Value(Pressure_Label, kPore_Pressure, ArrayID)
+            Case kPore_Pressure
                 cPore_Action.Calculate_Equivalent_Pressure(VarID, GroupID, ArrayID)
                 '--------------------------------------------------------------
                 'Get validated data and replace form display entry
-                Dummy_String = cVariables.Get_Validated_Variable(518, GroupID, ArrayID, 1)
-                frmPore.Refresh_Value(Dummy_String, 518, ArrayID)
+                Height_Label = cVariables.Get_Validated_Variable(kPore_Height, GroupID, ArrayID, 1)
+                frmPore.Refresh_Value(Height_Label, kPore_Height, ArrayID)
 
             '--------------------------------------------------------------------
             ' EXCAVATION FORM
             '--------------------------------------------------------------------
-            Case 601  'Updates excavation name on frmExcv
+            Case kExcv_Name  'Updates excavation name on frmExcv
                 ' Unlike the layer and pore cases, the name is read with the default ArrayID of 0.
                 Excv_Label = cVariables.Get_Base_Variable(VarID, GroupID)
                 frmTreeGrid.Update_Node_Text(GroupID, Excv_Label)
@@ -184,48 +184,48 @@ Public Class clsVariables
             '--------------------------------------------------------------------
             ' LOAD FORM
             '--------------------------------------------------------------------
-            Case 602 'Updates load name on frmLoad
+            Case kLoad_Name 'Updates load name on frmLoad
                 Load_Label = cVariables.Get_Base_Variable(VarID, GroupID)
                 frmTreeGrid.Update_Node_Text(GroupID, Load_Label)
                 frmLoad.Text = "Load: " & Load_Label
 
-            Case 605 'Enabled changed by user (checkbox toggled)
+            Case kLoad_Status 'Enabled changed by user (checkbox toggled)
                 ' The stored option text is handed straight to Enable_Disable_Node; it is not
                 ' turned into a Boolean here the way Get_Option_Variable does it.
-                Load_Enabled = cVariables.Get_Base_Variable(605, GroupID)
+                Load_Enabled = cVariables.Get_Base_Variable(kLoad_Status, GroupID)
                 frmTreeGrid.Enable_Disable_Node(GroupID, Load_Enabled)
 
             ' 606 redraws frmExcv and 607 redraws frmLoad, each returning focus to the edited
             ' variable.
-            Case 606
+            Case kExcv_Shape
                 frmExcv.Refresh_Form(True)
-                frmExcv.Set_Focus(606, 0)
+                frmExcv.Set_Focus(kExcv_Shape, 0)
 
-            Case 607
+            Case kLoad_Shape
                 frmLoad.Refresh_Form(True)
-                frmLoad.Set_Focus(607, 0)
+                frmLoad.Set_Focus(kLoad_Shape, 0)
 
 
             '-------------------------------------------------------------------------
             ' Excavation and Load Forms
             ' Reset polygon coordinates and zoom back to initial coordinate system
             '-------------------------------------------------------------------------
-            Case 645, 646, 632
-                ' Dempty starts at 0 so the refresh below is skipped when FormID is not 10 or no
-                ' corner is added.
-                Dempty = 0
+            Case kLoad_Surface_X, kLoad_Surface_Y, kLoad_Ppr
+                ' Corner_ArrayID starts at 0 so the refresh below is skipped when FormID is not 10
+                ' or no corner is added.
+                Corner_ArrayID = 0
 
                 ' Corner generation runs only for FormID 10; these three IDs arriving from any
                 ' other form change nothing in this Select.
-                If FormID = 10 Then
+                If FormID = kfrmLoad Then
                     'Generate the 4th corner.
-                    Dempty = cLoad_Action.Update_Polygon_4th_Corner(VarID, GroupID, ArrayID)
+                    Corner_ArrayID = cLoad_Action.Update_Polygon_4th_Corner(VarID, GroupID, ArrayID)
 
                     'If 4th point is successfully added
-                    If Dempty > 0 Then
+                    If Corner_ArrayID > 0 Then
                         'Get validated area and replace form display entry
-                        Load_DesignLoad_Label = cVariables.Get_Validated_Variable(632, GroupID, Dempty, 1)
-                        frmLoad.Refresh_Value(Load_DesignLoad_Label, 632, Dempty)
+                        Load_DesignLoad_Label = cVariables.Get_Validated_Variable(kLoad_Ppr, GroupID, Corner_ArrayID, 1)
+                        frmLoad.Refresh_Value(Load_DesignLoad_Label, kLoad_Ppr, Corner_ArrayID)
                     End If
 
                 End If
@@ -235,17 +235,17 @@ Public Class clsVariables
         '------------------------------------------------------------------------
         ' GENERAL 
         '------------------------------------------------------------------------
-        If FormID = 10 Then
+        If FormID = kfrmLoad Then
             ' FormIDs 10, 9 and 12 all set the shared Site_Plan_Marker flag; nothing in this class
             ' clears it.
             Site_Plan_Marker = True
         End If
 
-        If FormID = 9 Then  'water
+        If FormID = kfrmExcv Then
             Site_Plan_Marker = True
         End If
 
-        If FormID = 12 Then
+        If FormID = kfrmMeshXY Then
             Site_Plan_Marker = True
         End If
 
@@ -253,7 +253,7 @@ Public Class clsVariables
         ' Layer Form
         ' Adjust layer values when thickness values change
         '------------------------------------------------------------------------
-        If FormID = 6 Then
+        If FormID = kfrmLayer Then
             ' Both strings are reset before the call; if Index_ID is still empty afterwards, no
             ' layer field is redrawn.
             Index_ID = ""
@@ -270,12 +270,12 @@ Public Class clsVariables
 
                 For Idummy = 0 To Index_Array.Count - 1
                     If Len(Index_Array(Idummy)) > 0 Then
-                        Dummy_Integer = CInt(Index_Array(Idummy))
+                        Field_VarID = CInt(Index_Array(Idummy))
                         ' Each new value is treated as a base-unit number and converted to display
                         ' units with the rules of its own variable ID, then written to the form
                         ' with ArrayID 0.
-                        New_Value_String = cVariables.xConvert_Double(New_Value_Array(Idummy), Dummy_Integer, 2)
-                        frmLayer.Refresh_Value(New_Value_String, Dummy_Integer, 0)
+                        New_Value_String = cVariables.xConvert_Double(New_Value_Array(Idummy), Field_VarID, 2)
+                        frmLayer.Refresh_Value(New_Value_String, Field_VarID, 0)
                     End If
                 Next
             End If
@@ -306,7 +306,7 @@ Public Class clsVariables
         '-------------------------------------------------------------------------
         Select Case VarID
 
-            Case 11
+            Case kProj_Folder
                 ' The browser opens at the current folder and may create a new one; only an OK
                 ' result replaces the path.
                 PrjFolderBrowser = New FolderBrowserDialog
@@ -345,13 +345,13 @@ Public Class clsVariables
 
         Select Case DatasetID
             'Use Defaults Data
-            Case 0
+            Case kDefaults_Dataset
                 ' Dataset 0 reads from cUser_Defaults and dataset 1 from cUser_Data, both keyed by
                 ' VarID, GroupID and ArrayID.
                 Get_Base_Variable = cUser_Defaults.Get_Data_From_tData(VarID, GroupID, ArrayID)
 
             'Use Values Identified as Current
-            Case 1
+            Case kData_Dataset
                 Get_Base_Variable = cUser_Data.Get_Data_From_tData(VarID, GroupID, ArrayID)
         End Select
 
@@ -374,11 +374,11 @@ Public Class clsVariables
 
         Select Case DatasetID
             'Use Defaults Data
-            Case 0
+            Case kDefaults_Dataset
                 Set_Base_Variable = cUser_Defaults.Set_Data_To_tData(Value, VarID, GroupID, ArrayID)
 
             'Use Values Identified as Current
-            Case 1
+            Case kData_Dataset
                 Set_Base_Variable = cUser_Data.Set_Data_To_tData(Value, VarID, GroupID, ArrayID)
 
         End Select
@@ -418,7 +418,7 @@ Public Class clsVariables
                 '----------------------------------------------------------------
                 'Text Variables
                 '----------------------------------------------------------------
-                Case 0
+                Case kType_Label
                     ' Text variables ignore stored data: the label comes from the variable's
                     ' Definition, gets its unit suffix from xConvert_Label, and then has its
                     ' placeholders filled for this group by xValidate_Label.
@@ -429,7 +429,7 @@ Public Class clsVariables
                 '----------------------------------------------------------------
                 ' Group 4 Mix Designs - Numerical Values
                 '----------------------------------------------------------------
-                Case 3, 4
+                Case kType_String, kType_Memo
                     ' Types 3 and 4 skip clamping and unit conversion and only go through the
                     ' special formatter in output mode.
                     Raw_Value = Get_Base_Variable(VarID, GroupID, ArrayID, DatasetID)
@@ -441,7 +441,7 @@ Public Class clsVariables
                 '-----------------------------------------------------------------
                 'Normal Numerical Data Variables
                 '-----------------------------------------------------------------
-                Case 1, 2
+                Case kType_Int32, kType_Double
                     ' Clamping happens before conversion because UnitsInfo limits are base-unit
                     ' values; only after that is the number converted to display units and given
                     ' its special output format.
@@ -563,7 +563,7 @@ Public Class clsVariables
             '------------------------------------------------------------------------
             ' Group 4 Mix - Text Units
             '------------------------------------------------------------------------
-            Case 3
+            Case kType_String
 
                 '--------------------------------------------------------------
                 'Validate special or partial entries (string)
@@ -584,7 +584,7 @@ Public Class clsVariables
             '--------------------------------------------------------------------
             ' Numerical Values
             '--------------------------------------------------------------------
-            Case 1, 2
+            Case kType_Int32, kType_Double
 
                 '--------------------------------------------------------------
                 'Validate special or partial entries (string)
@@ -615,11 +615,11 @@ Public Class clsVariables
             '--------------------------------------------------------------------
             ' Printed Text and Options - Assigned at Runtime
             '--------------------------------------------------------------------
-            Case 0
+            Case kType_Label
 
             ' Types 0 and 4 store nothing; since Assign_Variable keeps its initial True, the
             ' function returns the empty Unit_Value for them.
-            Case 4
+            Case kType_Memo
 
         End Select
 
@@ -716,7 +716,7 @@ Public Class clsVariables
             '----------------------------------------------------------------
             'Apply the unit conversion factor
             '----------------------------------------------------------------
-            If ConvertTo = 2 Then
+            If ConvertTo = kConvert_To_User Then
                 ' Conversion to display (2) divides by the factor and every other ConvertTo value
                 ' multiplies, so the two directions undo each other: with a factor of 0.5, a base
                 ' value of 3 displays as 6, and entering 6 stores 3.
@@ -729,7 +729,7 @@ Public Class clsVariables
             ' Assign Value to String Variable
             '----------------------------------------------------------------
             xConvert_Double = ""
-            If ConvertTo = 1 Then
+            If ConvertTo = kConvert_To_Base Then
                 ' Only ConvertTo 1 formats at base precision; any other value, 0 included, uses
                 ' the precision of the current unit system.
                 xConvert_Double = yFormat_Double(CStr(Double_Value), VarID, "Base")
@@ -838,7 +838,7 @@ Public Class clsVariables
         Select Case VarID
             ' These IDs are the names that AfterEdit_Action copies to tree nodes and captions;
             ' they are capped at 50 characters, and every other text value at 75.
-            Case 201, 501, 503, 601, 602
+            Case kLayer_Name, kPore_Name_Initial, kPore_Name, kExcv_Name, kLoad_Name
                 If Len(Value) > 50 Then
                     ' Trimming first stops leading blanks from using up the limit, and the second
                     ' trim removes a blank left at the cut: a 60-character name starting with
@@ -880,47 +880,46 @@ Public Class clsVariables
         Select Case VarID
 
             'Pre-check for special cases where input is not allowed
-            Case 143, 525, 604
+            Case kDrain_Period, kPore_Period_Ini, kLoad_Period
                 ' Time periods share one handler, with the VarID passed along because 525 is
                 ' treated differently inside it.
                 xValidate_Special = yValidate_Time_Period(Value, VarID, Format)
 
-            Case 702
-                Dim SpecialJanbu As Single = 1  'For IF condition only
+            Case kLayer_Janbu_j
                 xValidate_Special = yValidate_Janbu_j(Value, Format)
 
             'Output messages for project folder
-            Case 11
+            Case kProj_Folder
                 ' The folder check runs in both directions, since the Format flag is not passed to
                 ' it.
                 xValidate_Special = yValidate_Project_Folder(Value)
 
-            Case 921,
-                 906,
-                 907
+            Case kMesh_Z_Step,
+                 kMesh_X_Step,
+                 kMesh_Y_Step
                 xValidate_Special = yValidate_Mesh_Spacing(Value, VarID, Format)
 
             ' From 960 upward the passed value is ignored: these display-only labels are rebuilt
             ' each time from stored settings 350 to 356 and the coordinate and method tables.
-            Case 971
+            Case kCalc_Method
                 xValidate_Special = Build_Calc_Method()
 
-            Case 972
+            Case kCalc_Layer_Method_XY1
                 xValidate_Special = Build_Calc_Method_Layer_XY()
 
-            Case 961,
-                 963
+            Case kCalc_Method_XY1,
+                 kCalc_Method_XY2
                 xValidate_Special = Build_Calc_Method_XY(VarID)
 
-            Case 964,
-                 965
+            Case kCalc_T1_Long,
+                 kCalc_T2_Long
                 xValidate_Special = Build_Period_Long(VarID)
 
-            Case 968 : xValidate_Special = Build_Calc_Group_XY()
-            Case 960, 962
+            Case kCalc_Group_XY1 : xValidate_Special = Build_Calc_Group_XY()
+            Case kCalc_XY1, kCalc_XY2
                 xValidate_Special = Build_Calc_Coord_XY(VarID)
 
-            Case 969, 970
+            Case kCalc_Stress_Comp_XY1, kCalc_Settl_Comp_XY1
                 xValidate_Special = Build_Calc_Comp_XY(VarID)
 
         End Select
@@ -1027,7 +1026,7 @@ Public Class clsVariables
             ' The wording depends on the exact stored text of variable 206 for this group: with
             ' "Interpolate between top and bottom", "Value<x:1>" becomes "Value (top)"; with any
             ' other text "<x:1>" is removed and "<x:2>" becomes " averaged over layer".
-            If cVariables.Get_Base_Variable(206, GroupID) = "Interpolate between top and bottom" Then
+            If cVariables.Get_Base_Variable(kLayer_Display, GroupID) = "Interpolate between top and bottom" Then
                 Text_New(1) = " (top)"
                 Text_New(2) = " at the top of the layer"
 
@@ -1123,7 +1122,7 @@ Public Class clsVariables
         If Month = "initial" Then Month = "0"
         If Month = "final" Then Month = "1200"
 
-        If VarID = 525 Then Month = "0"
+        If VarID = kPore_Period_Ini Then Month = "0"
 
         ' Text that cannot be parsed becomes 0, which shows as "Initial" on output.
         Try
@@ -1161,8 +1160,7 @@ Public Class clsVariables
         ' A folder that does not exist is replaced by the user's Documents folder, both when shown
         ' and when stored.
         If Not IO.Directory.Exists(Project_Folder) Then
-            Dim Default_Folder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
-            yValidate_Project_Folder = Default_Folder
+            yValidate_Project_Folder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         End If
     End Function
 
@@ -1180,7 +1178,7 @@ Public Class clsVariables
             ' Only the first space-separated token is parsed, so the formatted text "0.50 -
             ' Intermediate soils" read back from the form gives 0.5; a first token that is not a
             ' number gives 0.
-            Dim JanbuSplit() As String = Janbu_j.Split(CChar(" "))
+            Dim JanbuSplit() As String = Janbu_j.Split(" "c)
             Double_Janbu = JanbuSplit(0)
 
         Catch
@@ -1215,7 +1213,7 @@ Public Class clsVariables
     Friend Function Build_Calc_Method() As String
         ' Setting 351 of group 0 holds the index into Method_Info; the stored text is converted
         ' implicitly to Integer.
-        Dim MethodID As Integer = cVariables.Get_Base_Variable(351, 0)
+        Dim MethodID As Integer = cVariables.Get_Base_Variable(kOpt_Method, 0)
         Build_Calc_Method = Method_Info(MethodID)
     End Function
 
@@ -1228,16 +1226,16 @@ Public Class clsVariables
         Dim Y_Label As String
         Dim Coord_Label As String
 
-        Dim MethodID As Integer = cVariables.Get_Base_Variable(351, 0)
+        Dim MethodID As Integer = cVariables.Get_Base_Variable(kOpt_Method, 0)
         Dim Method_Label As String = Method_Info(MethodID)
 
         ' 961 takes its coordinate index from setting 353 and 963 from 354; any other VarID leaves
         ' CoordID at 0.
         Select Case VarID
-            Case 961
-                CoordID = cVariables.Get_Base_Variable(353, 0)
-            Case 963
-                CoordID = cVariables.Get_Base_Variable(354, 0)
+            Case kCalc_Method_XY1
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
+            Case kCalc_Method_XY2
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY2, 0)
         End Select
 
         X_Label = Coord_X(CoordID)
@@ -1245,8 +1243,8 @@ Public Class clsVariables
 
         ' Both axes are converted with the unit rules of variable 950, whatever the caller's
         ' VarID, so they share one unit and precision.
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         ' The name gets a separating space only when it is longer than one character, so an empty
@@ -1271,20 +1269,20 @@ Public Class clsVariables
         Dim Y_Label As String
         Dim Coord_Label As String
 
-        Dim MethodID As Integer = cVariables.Get_Base_Variable(351, 0)
+        Dim MethodID As Integer = cVariables.Get_Base_Variable(kOpt_Method, 0)
         Dim Method_Label As String = Method_Info(MethodID)
 
         ' The layer comes from group setting 350 and its text from GroupInfo, while the coordinate
         ' always comes from setting 353.
-        Dim GroupID As Integer = cVariables.Get_Base_Variable(350, 0)
+        Dim GroupID As Integer = cVariables.Get_Base_Variable(kOpt_Layer, 0)
         Layer = GroupInfo(GroupID).Text
 
-        CoordID = cVariables.Get_Base_Variable(353, 0)
+        CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1307,13 +1305,13 @@ Public Class clsVariables
         Dim CoordID As Integer
 
         ' VarID does not affect the result here: both 969 and 970 use coordinate setting 353.
-        CoordID = cVariables.Get_Base_Variable(353, 0)
+        CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
 
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1339,17 +1337,17 @@ Public Class clsVariables
         ' 960 takes its coordinate index from setting 353 and 962 from 354; any other VarID leaves
         ' CoordID at 0.
         Select Case VarID
-            Case 960
-                CoordID = cVariables.Get_Base_Variable(353, 0)
-            Case 962
-                CoordID = cVariables.Get_Base_Variable(354, 0)
+            Case kCalc_XY1
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
+            Case kCalc_XY2
+                CoordID = cVariables.Get_Base_Variable(kOpt_XY2, 0)
         End Select
 
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1371,10 +1369,10 @@ Public Class clsVariables
 
         ' 964 reads setting 355 and 965 reads 356, and that stored value indexes Coord_T1.
         Select Case VarID
-            Case 964
-                Period_ID = 355
-            Case 965
-                Period_ID = 356
+            Case kCalc_T1_Long
+                Period_ID = kOpt_T1
+            Case kCalc_T2_Long
+                Period_ID = kOpt_T2
         End Select
 
         PeriodInitial = cVariables.Get_Base_Variable(Period_ID, 0)
@@ -1383,10 +1381,10 @@ Public Class clsVariables
         ' "FINAL".
         Select Case Coord_T1(PeriodInitial)
 
-            Case 0
+            Case kTime_Initial
                 Build_Period_Long = "Initial Condition"
 
-            Case 3650001
+            Case kTime_Final
                 Build_Period_Long = "Final Condition"
 
             Case Else
@@ -1394,7 +1392,7 @@ Public Class clsVariables
                 ' Other values are converted with the unit rules of variable 19, and the plural is
                 ' chosen from the converted number: a value that displays as "1.00" or less gets
                 ' "month", anything larger gets "months".
-                Build_Period_Long = cVariables.xConvert_Double(PeriodLabel, 19, 2)
+                Build_Period_Long = cVariables.xConvert_Double(PeriodLabel, kPeriod_Validation, 2)
 
                 If CDbl(Build_Period_Long) > 1 Then
                     Build_Period_Long = Build_Period_Long & " months"
@@ -1418,14 +1416,14 @@ Public Class clsVariables
 
         ' The group comes from setting 352 and the coordinate from setting 353, and the label puts
         ' the group text before the location.
-        GroupID = cVariables.Get_Base_Variable(352, 0)
-        CoordID = cVariables.Get_Base_Variable(353, 0)
+        GroupID = cVariables.Get_Base_Variable(kOpt_Group, 0)
+        CoordID = cVariables.Get_Base_Variable(kOpt_XY1, 0)
 
         X_Label = Coord_X(CoordID)
         Y_Label = Coord_Y(CoordID)
 
-        X_Label = cVariables.xConvert_Double(X_Label, 950, 2)
-        Y_Label = cVariables.xConvert_Double(Y_Label, 950, 2)
+        X_Label = cVariables.xConvert_Double(X_Label, kCalc_MeshXY, 2)
+        Y_Label = cVariables.xConvert_Double(Y_Label, kCalc_MeshXY, 2)
 
         Coord_Label = Coord_L(CoordID)
         If Len(Coord_Label) > 1 Then
@@ -1474,15 +1472,15 @@ Public Class clsVariables
         ' that is neither keyword nor number throws from CDbl.
         Select Case Period.ToUpperInvariant
             Case "INITIAL"
-                Return 0
+                Return kTime_Initial
 
             Case "FINAL"
-                Return 3650001
+                Return kTime_Final
 
             Case Else
-                Dim Dummy As Double = CDbl(Period) * 365 / 12
-                If Dummy < 1 Then Dummy = 1
-                Return CInt(Dummy)
+                Dim Days As Double = CDbl(Period) * 365 / 12
+                If Days < 1 Then Days = 1
+                Return CInt(Days)
 
         End Select
 
@@ -1496,22 +1494,22 @@ Public Class clsVariables
 
         ' Clamping into the range 0 to 3650001 makes every value past the final code print as
         ' "Final", and every negative value as "Initial".
-        If Period_Days < 0 Then Period_Days = 0
-        If Period_Days > 3650001 Then Period_Days = 3650001
+        If Period_Days < kTime_Initial Then Period_Days = kTime_Initial
+        If Period_Days > kTime_Final Then Period_Days = kTime_Final
 
         Select Case Period_Days
 
-            Case 0
+            Case kTime_Initial
                 Period_String = "Initial"
 
-            Case 3650001
+            Case kTime_Final
                 Period_String = "Final"
 
             Case Else
                 ' The Double is passed where a String is expected and converted implicitly; the
                 ' unit rules of variable 19 give the display number, and the month or months
                 ' suffix follows it as in Build_Period_Long.
-                Period_String = cVariables.xConvert_Double(Period_Days, 19, 2)
+                Period_String = cVariables.xConvert_Double(Period_Days, kPeriod_Validation, 2)
                 If CDbl(Period_String) > 1 Then
                     Period_String = Period_String & " months"
                 Else
