@@ -15,8 +15,7 @@ Public Class clsAnalysis
 #Region " Constants "
    ''' <summary>
    ''' Values of strDataInfo.Type. Build_DataInfo_Array assigns them from the tree node name (Soil
-   ''' 0, frmLayer 1, frmPore 2, frmExcv 3, frmLoad 4) using literal numbers, so a change here must
-   ''' also be made there and in the Select in Integrate_Load_Excv.
+   ''' 0, frmLayer 1, frmPore 2, frmExcv 3, frmLoad 4).
    ''' </summary>
    Private Const kgrp_Soil = 0
    Private Const kgrp_Layer = 1
@@ -26,8 +25,7 @@ Public Class clsAnalysis
 
    ''' <summary>
    ''' Compared with the stored enable flag of each individual mesh point and with the load or
-   ''' excavation state read in Integrate_Load_Excv. The disabled state is tested there with its own
-   ''' literal, not with kDisable.
+   ''' excavation state read in Integrate_Load_Excv.
    ''' </summary>
    Private Const kEnable = "Enable"
    Private Const kDisable = "Disable"
@@ -782,20 +780,19 @@ Exit_Sub:
 
       'Add Type and Time
       DataInfo(0).Count = DataInfo_Count
-      ' The Type numbers here match the kgrp_ constants. The pore group with GroupID 131 reads its
-      ' period from a different variable than the other pore groups, while loads and excavations
-      ' share one period variable.
+      ' The pore group with GroupID 131 reads its period from a different variable than the other
+      ' pore groups, while loads and excavations share one period variable.
       For i = 1 To DataInfo(0).Count
          GroupID = DataInfo(i).GroupID
          Select Case DataInfo(i).Name
             Case "Soil"
-               DataInfo(i).Type = 0
+               DataInfo(i).Type = kgrp_Soil
                DataInfo(i).Time = 0
             Case "frmLayer"
-               DataInfo(i).Type = 1
+               DataInfo(i).Type = kgrp_Layer
                DataInfo(i).Time = 0
             Case "frmPore"
-               DataInfo(i).Type = 2
+               DataInfo(i).Type = kgrp_Pore
                Dim Period As String = ""
                Select Case GroupID
                   Case 131
@@ -805,12 +802,12 @@ Exit_Sub:
                End Select
                DataInfo(i).Time = xDeclare.cVariables.yPeriod_To_Numerical(Period)
             Case "frmExcv"
-               DataInfo(i).Type = 3
+               DataInfo(i).Type = kgrp_Excv
                Dim Period As String
                Period = xDeclare.cVariables.Get_Validated_Variable(604, GroupID, 0, 1)
                DataInfo(i).Time = xDeclare.cVariables.yPeriod_To_Numerical(Period)
             Case "frmLoad"
-               DataInfo(i).Type = 4
+               DataInfo(i).Type = kgrp_Load
                Dim Period As String
                Period = xDeclare.cVariables.Get_Validated_Variable(604, GroupID, 0, 1)
                DataInfo(i).Time = xDeclare.cVariables.yPeriod_To_Numerical(Period)
@@ -3199,21 +3196,21 @@ Exit_Sub:
 
       Type = xDeclare.cVariables.Get_Base_Variable(605, GroupID, 0, 1)
       Select Case Type
-         Case "Disable"
+         Case kDisable
             Exit Function
          Case kEnable
             Child_T = 0
             Active = True
             Strength_ = ""
-            ' DataInfo type 3 (excavation) or 4 (load) selects the shape variable and the level,
+            ' DataInfo type kgrp_Excv or kgrp_Load selects the shape variable and the level,
             ' which is scaled by 100000 like mesh depths. Any other type leaves Active False and
             ' returns an empty shape.
             Select Case DataInfo(DataInfoID).Type
-               Case 3
+               Case kgrp_Excv
                   Child_T = 606
                   Depth_ = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(622, GroupID, 0, 1)) * 100000)
                   Strength_ = xDeclare.cVariables.Get_Base_Variable(601, GroupID, 0, 1)
-               Case 4
+               Case kgrp_Load
                   Child_T = 607
                   Depth_ = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(623, GroupID, 0, 1)) * 100000)
                   Strength_ = xDeclare.cVariables.Get_Base_Variable(602, GroupID, 0, 1)
