@@ -480,11 +480,10 @@ Public Class clsAnalysis
       ' The limit applies to the sum of individual points and grid points. For example, nMaxMesh 2
       ' rejects even a single 2 by 2 grid.
       If nMeshs > nMaxMesh Then
-         Dim msg1 As String
-         msg1 = ""
-         msg1 &= "This version of the software is limited to " & nMaxMesh & " enabled mesh points.  "
-         msg1 &= "Reduce site area, X and Y mesh steps, or disable individual mesh points."
-         MsgBox(msg1, MsgBoxStyle.Information, "Limits Exceeded")
+         msg = ""
+         msg &= "This version of the software is limited to " & nMaxMesh & " enabled mesh points.  "
+         msg &= "Reduce site area, X and Y mesh steps, or disable individual mesh points."
+         MsgBox(msg, MsgBoxStyle.Information, "Limits Exceeded")
          ok = False
          GoTo Exit_Sub
       End If
@@ -500,12 +499,11 @@ Public Class clsAnalysis
                If DataInfo(j).Name = "frmPore" Then
                   If i <> j Then
                      If DataInfo(i).Time = DataInfo(j).Time Then
-                        Dim msg1 As String
-                        msg1 = ""
-                        msg1 &= "Pore pressure profiles " & DataInfo(i).Text & " and "
-                        msg1 &= DataInfo(j).Text & " have conflicting time periods.  "
-                        msg1 &= "Revise Pore Pressure data before proceeding."
-                        MsgBox(msg1, MsgBoxStyle.Information, "Invalid Data")
+                        msg = ""
+                        msg &= "Pore pressure profiles " & DataInfo(i).Text & " and "
+                        msg &= DataInfo(j).Text & " have conflicting time periods.  "
+                        msg &= "Revise Pore Pressure data before proceeding."
+                        MsgBox(msg, MsgBoxStyle.Information, "Invalid Data")
                         ok = False
                         GoTo Exit_Sub
                      End If
@@ -557,25 +555,23 @@ Public Class clsAnalysis
          End If
       Next i
       If Found Then
-         Dim D As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1)) 'Diameter of influence
-         Dim d_drain As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1)) 'Diameter of vertical drains
+         Dim Drain_Diam As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1)) 'Diameter of vertical drains
+         Dim Drain_Zone As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1)) 'Diameter of influence
          ' A product of zero or less rejects either value being zero, and also rejects exactly one
          ' of them being negative.
-         If D * d_drain <= 0 Then
-            Dim msg3 As String
-            msg3 = ""
-            msg3 &= "Horizontal drainage is specified in layer " & xDeclare.LayerInfo(Layer_Num).Text & ".  "
-            msg3 &= "Revise vertical drains configuration in Settings window before continuing."
-            MsgBox(msg3, MsgBoxStyle.Information, "Revise Input")
+         If Drain_Diam * Drain_Zone <= 0 Then
+            msg = ""
+            msg &= "Horizontal drainage is specified in layer " & xDeclare.LayerInfo(Layer_Num).Text & ".  "
+            msg &= "Revise vertical drains configuration in Settings window before continuing."
+            MsgBox(msg, MsgBoxStyle.Information, "Revise Input")
             ok = False
             GoTo Exit_Sub
          End If
-         If d_drain / D < 2.117! Then
-            Dim msg3 As String
-            msg3 = ""
-            msg3 &= "Invalid vertical drains configuration.  D/d must be larger than 2.17.  "
-            msg3 &= "Revise vertical drains configuration in Settings window before continuing."
-            MsgBox(msg3, MsgBoxStyle.Information, "Revise Input")
+         If Drain_Zone / Drain_Diam < 2.117! Then
+            msg = ""
+            msg &= "Invalid vertical drains configuration.  D/d must be larger than 2.17.  "
+            msg &= "Revise vertical drains configuration in Settings window before continuing."
+            MsgBox(msg, MsgBoxStyle.Information, "Revise Input")
             ok = False
             GoTo Exit_Sub
          End If
