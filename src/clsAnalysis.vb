@@ -846,7 +846,7 @@ Exit_Sub:
 
       Dim GroupID As Integer
       Dim nMeshs As Integer
-      Dim Type As String
+      Dim Drainage As String
       Dim Value As String
       Dim i, n, ff, K, Counter As Integer
 
@@ -981,16 +981,16 @@ Exit_Sub:
       For i = 1 To DataInfo(0).Count
          If DataInfo(i).Type = kgrp_Excv Or DataInfo(i).Type = kgrp_Load Then
             GroupID = DataInfo(i).GroupID
-            Dim Shape As String
-            Shape = xDeclare.cVariables.Get_Base_Variable(608, GroupID, 0, 1)
-            Dim strT As String
-            strT = "_" & DataInfo(i).Text
+            Dim Add_XY As String
+            Add_XY = xDeclare.cVariables.Get_Base_Variable(608, GroupID, 0, 1)
+            Dim sLabel As String
+            sLabel = "_" & DataInfo(i).Text
 
             intT = CInt(DataInfo(i).Time)
             T1_List.Add(intT)   'To be stored in Coordinates Table T1 column
             T2_List.Add(intT)   'To be stored in Mesh Time Steps 2
-            Dim resultLastField As String
-            resultLastField = Integrate_Load_Excv(GroupID, i, False, 0)
+            Dim Shape As String
+            Shape = Integrate_Load_Excv(GroupID, i, False, 0)
 
             'Create Z Coordinate list for load or excavations
             Zc_List.Add(xDeclare.IntgInfo(0, 0).Z) 'Add at layer boundary
@@ -1000,70 +1000,70 @@ Exit_Sub:
                Zc_List.Add(xDeclare.IntgInfo(0, 0).Z - 1) 'Extend full-load stress
             End If
 
-            Select Case resultLastField
+            Select Case Shape
                Case "Rectangle", "Circle", "Entire Site"
                Case Else
                   Shape_Warning = True
             End Select
 
-            ' When the value read into Shape is "Yes", the shape's defining points become plan
+            ' When the value read into Add_XY is "Yes", the shape's defining points become plan
             ' points. Points, rectangles and circles add their reference point, lines and
             ' embankments add 2 points, triangles 3 and polygons 4.
-            Select Case resultLastField
+            Select Case Shape
                Case "Point"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      Dim X As String = xDeclare.IntgInfo(0, 0).X.ToString("+0;-0")
                      Dim Y As String = xDeclare.IntgInfo(0, 0).Y.ToString("+0;-0")
-                     Xc_List.Add("00002_" & X & "_" & Y & strT)
+                     Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                   End If
 
                Case "Line"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 2
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
                Case "Rectangle"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      Dim X As String = xDeclare.IntgInfo(0, 0).X.ToString("+0;-0")
                      Dim Y As String = xDeclare.IntgInfo(0, 0).Y.ToString("+0;-0")
-                     Xc_List.Add("00002_" & X & "_" & Y & strT)
+                     Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                   End If
 
                Case "Triangle"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 3
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
                Case "Circle"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      Dim X As String = xDeclare.IntgInfo(0, 0).X.ToString("+0;-0")
                      Dim Y As String = xDeclare.IntgInfo(0, 0).Y.ToString("+0;-0")
-                     Xc_List.Add("00002_" & X & "_" & Y & strT)
+                     Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                   End If
 
                Case "Polygon"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 4
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
                Case "Embankment - Symmetrical", "Embankment - Half"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 2
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
@@ -1082,8 +1082,8 @@ Exit_Sub:
       For i = 1 To xDeclare.LayerInfo(0).Count
          If xDeclare.LayerInfo(i).Thickness > 0 Then  'Soil layer has a real thickness
             GroupID = xDeclare.LayerInfo(i).GroupID
-            Type = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
-            Select Case Type
+            Drainage = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
+            Select Case Drainage
                Case "Horizontal only", "Combined" 'Horizontal drainage is included
                   T2_List.Add(Tlaps_Time)
             End Select
@@ -1094,25 +1094,24 @@ Exit_Sub:
       For i = 1 To xDeclare.LayerInfo(0).Count
          If xDeclare.LayerInfo(i).Thickness > 0 Then
             GroupID = xDeclare.LayerInfo(i).GroupID
-            Dim Layer_N_Xst As Integer
-            Dim Layer_Z_Top As Integer
-            Dim Layer_Z_Bot As Integer
+            Dim t_Start As Integer
+            Dim t_Ref As Integer
+            Dim t_Start_Ref As Integer
             ' Three time values of each layer go into T2. The second one added is the sum of the
             ' first two values read.
-            Layer_N_Xst = CInt(xDeclare.cVariables.Get_Base_Variable(755, GroupID, 0, 1))
-            Layer_Z_Top = CInt(xDeclare.cVariables.Get_Base_Variable(757, GroupID, 0, 1))
-            Layer_Z_Bot = Layer_N_Xst + Layer_Z_Top
-            Dim Layer_N_Xnd As Integer = CInt(xDeclare.cVariables.Get_Base_Variable(758, GroupID, 0, 1))
-            T2_List.Add(Layer_N_Xst)
-            T2_List.Add(Layer_Z_Bot)
-            T2_List.Add(Layer_N_Xnd)
+            t_Start = CInt(xDeclare.cVariables.Get_Base_Variable(755, GroupID, 0, 1))
+            t_Ref = CInt(xDeclare.cVariables.Get_Base_Variable(757, GroupID, 0, 1))
+            t_Start_Ref = t_Start + t_Ref
+            Dim t_End As Integer = CInt(xDeclare.cVariables.Get_Base_Variable(758, GroupID, 0, 1))
+            T2_List.Add(t_Start)
+            T2_List.Add(t_Start_Ref)
+            T2_List.Add(t_End)
          End If
       Next i
 
       'Determine the longest consolidation time of all layers
-      Dim Layer_N_Top As Integer
-      Dim Layer_H_Top As Integer
-      Dim Layer_Cv_Top As String
+      Dim tv90 As Integer
+      Dim th90 As Integer
       Dim N_init, N_max As Integer
 
       N_max = 0
@@ -1120,24 +1119,24 @@ Exit_Sub:
          If xDeclare.LayerInfo(i).Thickness > 0 Then
             GroupID = xDeclare.LayerInfo(i).GroupID
 
-            Layer_N_Top = CInt(xDeclare.cVariables.Get_Base_Variable(753, GroupID, 0, 1))
-            Layer_H_Top = CInt(xDeclare.cVariables.Get_Base_Variable(764, GroupID, 0, 1))
-            Layer_Cv_Top = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
+            tv90 = CInt(xDeclare.cVariables.Get_Base_Variable(753, GroupID, 0, 1))
+            th90 = CInt(xDeclare.cVariables.Get_Base_Variable(764, GroupID, 0, 1))
+            Drainage = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
 
             ' Each layer's consolidation times go into T2: the vertical time, the horizontal time,
             ' or both for combined drainage. Immediate drainage adds none.
-            Select Case Layer_Cv_Top
+            Select Case Drainage
                Case "Vertical only"
-                  N_init = Layer_N_Top
-                  T2_List.Add(Layer_N_Top)
+                  N_init = tv90
+                  T2_List.Add(tv90)
                Case "Horizontal only"
-                  N_init = Layer_H_Top
-                  T2_List.Add(Layer_H_Top)
+                  N_init = th90
+                  T2_List.Add(th90)
                Case "Combined"
-                  N_init = Layer_N_Top
-                  If N_init > Layer_H_Top Then N_init = Layer_H_Top
-                  T2_List.Add(Layer_N_Top)
-                  T2_List.Add(Layer_H_Top)
+                  N_init = tv90
+                  If N_init > th90 Then N_init = th90
+                  T2_List.Add(tv90)
+                  T2_List.Add(th90)
                Case "Immediate"
                   N_init = 0
             End Select
@@ -1162,62 +1161,62 @@ Exit_Sub:
       ' add 5, 31 to 40 add 10, 41 to 46 add 30, 47 to 61 add 90, 62 adds 115, 63 to 72 add 182.5,
       ' 73 to 77 add 365 and 78 to 94 add 1825. Summed from an event, the offsets reach 10, 30,
       ' 80, 180, 360, 1710, 1825, 3650, 5475 and 36500 days.
-      Dim i_dblArray(94) As Double
+      Dim Day_Steps(94) As Double
       For i_new = 1 To 94
          If i_new <= 10 Then
             'Add 1 day each
-            i_dblArray(i_new) = 1
+            Day_Steps(i_new) = 1
          ElseIf i_new > 10 And i_new <= 20 Then
             'Add 2 day each
-            i_dblArray(i_new) = 2
+            Day_Steps(i_new) = 2
          ElseIf i_new > 20 And i_new <= 30 Then
             'Add 5 day each
-            i_dblArray(i_new) = 5
+            Day_Steps(i_new) = 5
          ElseIf i_new > 30 And i_new <= 40 Then
             'Add 10 day each
-            i_dblArray(i_new) = 10
+            Day_Steps(i_new) = 10
          ElseIf i_new > 40 And i_new <= 46 Then
             'Add 30 day each
-            i_dblArray(i_new) = 30
+            Day_Steps(i_new) = 30
          ElseIf i_new > 46 And i_new <= 61 Then
             'Add 90 day each
-            i_dblArray(i_new) = 90
+            Day_Steps(i_new) = 90
          ElseIf i_new = 62 Then
             'Add 115 day
-            i_dblArray(i_new) = 115
+            Day_Steps(i_new) = 115
          ElseIf i_new > 62 And i_new <= 72 Then
             'Add 182.5 day each
-            i_dblArray(i_new) = 182.5
+            Day_Steps(i_new) = 182.5
          ElseIf i_new > 72 And i_new <= 77 Then
             'Add 365 day each
-            i_dblArray(i_new) = 365
+            Day_Steps(i_new) = 365
          Else
             'Add 1825 day each
-            i_dblArray(i_new) = 1825
+            Day_Steps(i_new) = 1825
          End If
       Next
 
       'Combine T1_list with time dependent settlement intervals
-      Dim T1_Sort_Max, new_T, i_old, i_tempArray As Integer
-      Dim altered_T1_List As New ArrayList
+      Dim Last_T, new_T, i_old, i_Step As Integer
+      Dim Unique_T1_List As New ArrayList
       'Remove duplicate T value
       T1_List.Sort()
-      T1_Sort_Max = -1
+      Last_T = -1
       For Each temp_T As Object In T1_List
          new_T = CInt(temp_T)
-         If new_T > T1_Sort_Max Then altered_T1_List.Add(new_T)
-         T1_Sort_Max = new_T
+         If new_T > Last_T Then Unique_T1_List.Add(new_T)
+         Last_T = new_T
       Next
 
       'Combine T1_list with settlement intervals
-      For i_old = 1 To altered_T1_List.Count - 1
-         Dim temp_time As Double = CDbl(altered_T1_List.Item(i_old - 1))
-         For i_tempArray = 0 To 94
-            temp_time += i_dblArray(i_tempArray)
-            If temp_time > CDbl(altered_T1_List.Item(i_old)) Then Exit For
+      For i_old = 1 To Unique_T1_List.Count - 1
+         Dim temp_time As Double = CDbl(Unique_T1_List.Item(i_old - 1))
+         For i_Step = 0 To 94
+            temp_time += Day_Steps(i_Step)
+            If temp_time > CDbl(Unique_T1_List.Item(i_old)) Then Exit For
             If temp_time >= 36500 Then Exit For
             T2_List.Add(CInt(temp_time))
-         Next i_tempArray
+         Next i_Step
       Next i_old
 
       ' 36500 always closes the T2 axis, whatever events exist.
@@ -1268,12 +1267,12 @@ Exit_Sub:
                   dy_grid = Y(2)
                   Exit_Loop2 = True
                End If
-               Dim Y1 As String = dy_grid.ToString("+0;-0")
+               Dim sY As String = dy_grid.ToString("+0;-0")
                Counter += 1
                ' The counter starts at 3 and is padded to five digits, so grid points sort after
                ' individual and shape points.
                Dim Label As String = Format(Counter, "0000#")
-               Xc_List.Add(Label & "_" & sX & "_" & Y1 & "_Mesh")
+               Xc_List.Add(Label & "_" & sX & "_" & sY & "_Mesh")
                dy_grid = dy_grid + DeltaY
                If DeltaY < 30 Then Exit_Loop2 = True
                If Exit_Loop2 = True Then Exit Do
