@@ -1446,11 +1446,7 @@ Exit_Sub:
    Private Sub Build_Coordinates_Table()
       cAdmin.AppLog.Add("...Build_Coordinates_Table()")
 
-      Dim nCoord, i As Integer
-      nCoord = 0
-      For i = 1 To DataInfo(0).Count
-         If DataInfo(i).Type = kgrp_Excv Then nCoord += 1
-      Next i
+      Dim i As Integer
 
       Dim nTotalTime As Integer
       nTotalTime = 1
@@ -1479,7 +1475,7 @@ Exit_Sub:
    Private Sub Build_Excavations_Table()
       cAdmin.AppLog.Add("...Build_Excavations_Table()")
 
-      Dim s_Expression0 As String
+      Dim Shape As String
       Dim iexcv, k, j, i As Integer
       Dim dT_Integration As Double
 
@@ -1492,8 +1488,8 @@ Exit_Sub:
             dT_Integration = DataInfo(i).Time
             ' Integration without full stresses only refreshes IntgInfo with the excavation
             ' geometry. An empty result means the excavation is disabled and is skipped.
-            s_Expression0 = Integrate_Load_Excv(iexcv, i, False, 0)
-            If s_Expression0 <> "" Then
+            Shape = Integrate_Load_Excv(iexcv, i, False, 0)
+            If Shape <> "" Then
                'j is the T1 time coordinate
                For j = 1 To MeshInfo(0).T1
                   If MeshInfo(j).T1 >= dT_Integration Then
@@ -1501,8 +1497,8 @@ Exit_Sub:
                         Dim tCoord(2) As Integer
                         tCoord = xDeclare.cUser_Results.Get_Data_From_tCoordinates(k)
 
-                        Dim Join1 As Boolean
-                        Join1 = False
+                        Dim Inside As Boolean
+                        Inside = False
                         ' nXY selects the inside test. 0 means the entire site. 2 is treated as a
                         ' circle with its centre at point 1 and its radius in point 2's X. Any
                         ' other value is treated as a polygon with that many vertices. A return of
@@ -1511,14 +1507,11 @@ Exit_Sub:
 
                            Case 0 'Entire Site
 
-                              Join1 = True
+                              Inside = True
 
                            Case 2
 
-                              Dim ii As Integer
-                              ii = xDeclare.cMath.Check_XY_Inside_Circle(tCoord(1), tCoord(2), xDeclare.IntgInfo(0, 1).X, xDeclare.IntgInfo(0, 1).Y, xDeclare.IntgInfo(0, 2).X)
-
-                              If ii >= 0 Then Join1 = True
+                              If xDeclare.cMath.Check_XY_Inside_Circle(tCoord(1), tCoord(2), xDeclare.IntgInfo(0, 1).X, xDeclare.IntgInfo(0, 1).Y, xDeclare.IntgInfo(0, 2).X) >= 0 Then Inside = True
 
                            Case Else
                               Dim k1 As Integer
@@ -1530,13 +1523,10 @@ Exit_Sub:
                                  iX(i1) = xDeclare.IntgInfo(0, i1).X
                                  iY(i1) = xDeclare.IntgInfo(0, i1).Y
                               Next
-                              Dim m As Integer
-                              m = xDeclare.cMath.Check_XY_Inside_Polygon(tCoord(1), tCoord(2), iX, iY)
-
-                              If m >= 0 Then Join1 = True
+                              If xDeclare.cMath.Check_XY_Inside_Polygon(tCoord(1), tCoord(2), iX, iY) >= 0 Then Inside = True
                         End Select
 
-                        If Join1 = True Then
+                        If Inside = True Then
                            Dim iz As Integer
                            For iz = 1 To MeshInfo(0).Z
                               ' The excavation level is stored for every mesh depth of the point,
@@ -2009,11 +1999,11 @@ Exit_Sub:
                nLoadT = CInt(DataInfo(i).Time)
                If nLoadT <= MeshInfo(k).T1 Then
                   'Function accepts ID and returns SHAPE
-                  Dim Class_Label As String
+                  Dim Shape As String
                   ' Full integration receives the T1 index k, so Integrate_Load_Excv can read
                   ' PoreT(k) and Soil_Stress at the excavation level to set the unloading stress.
-                  Class_Label = Integrate_Load_Excv(GroupID, i, True, k)
-                  If Class_Label <> "" Then
+                  Shape = Integrate_Load_Excv(GroupID, i, True, k)
+                  If Shape <> "" Then
                      Cancel = frmProgress.Update_Progress(False)
                      ReDim xDeclare.CalculationInfo(1)
                      xDeclare.CalculationInfo(1).MeshT = MeshInfo(k).T1
@@ -2105,9 +2095,9 @@ Exit_Sub:
             Cancel = frmProgress.Update_Progress(False)
             GroupID = DataInfo(i).GroupID
             'Function accepts ID and returns SHAPE
-            Dim Class_Label As String
-            Class_Label = Integrate_Load_Excv(GroupID, i, True, 0)
-            If Class_Label <> "" Then
+            Dim Shape As String
+            Shape = Integrate_Load_Excv(GroupID, i, True, 0)
+            If Shape <> "" Then
                ReDim xDeclare.CalculationInfo(1)
                xDeclare.CalculationInfo(1).CalcID = 103
                xDeclare.CalculationInfo(1).GroupID = GroupID
