@@ -1613,8 +1613,8 @@ Exit_Sub:
       xDeclare.Progress(1).Process = "Soil Layers Stresses..."
 
       Dim i, j, iz, GroupID As Integer
-      Dim D1, D2, Thickness, Slope, Z, SigmaZ_Offset, SigmaZ_H, Z_u, dZ As Double
-      Dim K0 As Double
+      Dim D1, D2, Thickness, Slope, Z, SigmaZ_Offset, SigmaZ_H, Z_Bot, dZ As Double
+      Dim Z_Top As Double
       Dim Interpolate As Boolean
 
       ReDim Soil_Stress(MeshInfo(0).Z)
@@ -1658,8 +1658,8 @@ Exit_Sub:
                   Slope = 0
                End If
 
-               K0 = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
-               Z_u = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
+               Z_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
+               Z_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
                For iz = 1 To MeshInfo(0).Z
                   Z = MeshInfo(iz).Z / 100000
                   ' Example using the layer above with its top at 3, at depth 4: dZ is 1, the unit
@@ -1667,12 +1667,12 @@ Exit_Sub:
                   ' A depth equal to the top gives 0. A uniform layer adds dZ / Thickness of its
                   ' full weight.
                   Select Case Z
-                     Case Is <= K0 'z_above_top
+                     Case Is <= Z_Top 'z_above_top
                         SigmaZ_Offset = 0
-                     Case Is > Z_u   'z_below_bottom
+                     Case Is > Z_Bot   'z_below_bottom
                         SigmaZ_Offset = SigmaZ_H
                      Case Else   'Contained inside soil layer
-                        dZ = Z - K0
+                        dZ = Z - Z_Top
                         If Interpolate = True Then
                            D2 = D1 + dZ * Slope  'Unit weight at dZ depth
                            SigmaZ_Offset = (D1 + D2) * dZ / 2 * Gravity
@@ -1723,10 +1723,10 @@ Exit_Sub:
       xDeclare.Progress(1).Process = "Soil Layers Stresses..."
 
       Dim iz, GroupID, i As Integer
-      Dim Z, Z_K0, Z_u As Double
-      Dim PCF_both_constant, OCF_both_constant, PCF_slope, OCF_slope As Double
+      Dim Z, Z_Top, Z_Bot As Double
+      Dim PCF_Top, OCF_Top, PCF_Bot, OCF_Bot As Double
       Dim PCF_Rate, OCF_Rate As Double
-      Dim D2 As Double
+      Dim Thickness As Double
       Dim Inclusion_flag, Use_OCF, Use_PreCF, Interpolate As Boolean
 
       ReDim Pre_Consolidation_Factors(1, MeshInfo(0).Z)
@@ -1735,8 +1735,8 @@ Exit_Sub:
          If DataInfo(i).Type = kgrp_Layer Then
             Cancel = frmProgress.Update_Progress(True)
             GroupID = DataInfo(i).GroupID
-            D2 = CDbl(xDeclare.cVariables.Get_Base_Variable(203, GroupID, 0, 1))
-            If D2 >= 0 Then  'Soil layer has a real thickness
+            Thickness = CDbl(xDeclare.cVariables.Get_Base_Variable(203, GroupID, 0, 1))
+            If Thickness >= 0 Then  'Soil layer has a real thickness
                Inclusion_flag = False
                Dim PreC_selectFlag As String = xDeclare.cVariables.Get_Base_Variable(704, GroupID, 0, 1)
                ' Only the exact text "Use overconsolidation ratio, OCR" selects the multiplier;
@@ -1757,50 +1757,50 @@ Exit_Sub:
 
                'Read input pre-consolidation/over-consolidation ratios
                If Use_PreCF = True Then
-                  PCF_both_constant = CDbl(xDeclare.cVariables.Get_Base_Variable(705, GroupID, 0, 1))
+                  PCF_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(705, GroupID, 0, 1))
                   If Interpolate = True Then
-                     PCF_slope = CDbl(xDeclare.cVariables.Get_Base_Variable(706, GroupID, 0, 1))
+                     PCF_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(706, GroupID, 0, 1))
                      ' The rate is per unit of depth. For example, a first value of 2.0, a second
                      ' of 1.5 and thickness 5 give -0.1, so 2 below the top the factor is 1.8.
-                     PCF_Rate = (PCF_slope - PCF_both_constant) / D2
+                     PCF_Rate = (PCF_Bot - PCF_Top) / Thickness
                   Else
-                     PCF_slope = PCF_both_constant
+                     PCF_Bot = PCF_Top
                      PCF_Rate = 0
                   End If
                   'Declare Inclusion_flag true if the pre-consolidation factor is larger than 1.
-                  If PCF_both_constant > 1 Then Inclusion_flag = True
-                  If PCF_slope > 1 Then Inclusion_flag = True
+                  If PCF_Top > 1 Then Inclusion_flag = True
+                  If PCF_Bot > 1 Then Inclusion_flag = True
                Else
-                  PCF_both_constant = 1
-                  PCF_slope = 1
+                  PCF_Top = 1
+                  PCF_Bot = 1
                End If
                If Use_OCF = True Then
-                  OCF_both_constant = CDbl(xDeclare.cVariables.Get_Base_Variable(707, GroupID, 0, 1))
+                  OCF_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(707, GroupID, 0, 1))
                   If Interpolate = True Then
-                     OCF_slope = CDbl(xDeclare.cVariables.Get_Base_Variable(708, GroupID, 0, 1))
-                     OCF_Rate = (OCF_slope - OCF_both_constant) / D2
+                     OCF_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(708, GroupID, 0, 1))
+                     OCF_Rate = (OCF_Bot - OCF_Top) / Thickness
                   Else
-                     OCF_slope = OCF_both_constant
+                     OCF_Bot = OCF_Top
                      OCF_Rate = 0
                   End If
                   'Turn on Inclusion flag if over-consolidation factor > 0
-                  If OCF_both_constant > 0 Then Inclusion_flag = True
-                  If OCF_slope > 0 Then Inclusion_flag = True
+                  If OCF_Top > 0 Then Inclusion_flag = True
+                  If OCF_Bot > 0 Then Inclusion_flag = True
                Else
-                  OCF_both_constant = 0
-                  OCF_slope = 0
+                  OCF_Top = 0
+                  OCF_Bot = 0
                End If
 
-               Z_K0 = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
-               Z_u = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
+               Z_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
+               Z_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
                ' Moving a nonzero top down by one depth unit leaves the top depth itself to the
                ' layer above. This matches how ZLID assigns boundary depths.
-               If Z_K0 <> 0 Then Z_K0 += 0.00001 'Add 10-mu to avoid Z = K0 conflict
+               If Z_Top <> 0 Then Z_Top += 0.00001 'Add 10-mu to avoid Z = Z_Top conflict
                For iz = 1 To MeshInfo(0).Z
                   Z = MeshInfo(iz).Z / 100000
                   Select Case Z
-                     Case Is < Z_K0 'z_above_top
-                     Case Is > Z_u   'z_below_bottom
+                     Case Is < Z_Top 'z_above_top
+                     Case Is > Z_Bot   'z_below_bottom
                         ' Depths are ascending, so the first depth below the bottom ends this
                         ' layer's scan.
                         Exit For
@@ -1810,13 +1810,13 @@ Exit_Sub:
                            Pre_Consolidation_Factors(1, iz) = 0
                         Else
                            'Get distance from the top of the layer
-                           Dim dZ As Double = Z - Z_K0
+                           Dim dZ As Double = Z - Z_Top
                            If Use_PreCF = True Then
                               Pre_Consolidation_Factors(1, iz) = 0
-                              Pre_Consolidation_Factors(0, iz) = dZ * PCF_Rate + PCF_both_constant
+                              Pre_Consolidation_Factors(0, iz) = dZ * PCF_Rate + PCF_Top
                            Else
                               Pre_Consolidation_Factors(0, iz) = 1
-                              Pre_Consolidation_Factors(1, iz) = dZ * OCF_Rate + OCF_both_constant
+                              Pre_Consolidation_Factors(1, iz) = dZ * OCF_Rate + OCF_Top
                            End If
                         End If
                   End Select
