@@ -2176,12 +2176,12 @@ Exit_Sub:
       frmProgress.Reset_Progress()
 
       Dim t, Z, k1, zm As Integer
-      Dim Flag_Max As Integer = 0
-      Dim Sum_All(3) As Double
+      Dim nRows As Integer = 0
+      Dim Effective_Stress(3) As Double
       Dim Pre_Cons_State(3) As Double
-      Dim I1, P, Pro, Flag, Flag_CurrentGroupID As Integer
-      Dim Flag_Crack, Flag_Crack_Flag As Boolean
-      Dim pV(), pW(), Pore_Stress(), Load_Stress(), Sum_Load(), Result() As Double
+      Dim Row_GroupID, P, Row_T, Excv_Level As Integer
+      Dim Below_Excv, In_Footprint As Boolean
+      Dim pV(), pW(), Pore_Stress(), Load_Stress(), Excv_Stress(), Total_Stress() As Double
 
       ReDim xDeclare.CalculationInfo(1)
       For i = 1 To XYID_Count
@@ -2195,7 +2195,7 @@ Exit_Sub:
             xDeclare.CalculationInfo(1).GroupID = MeshInfo(Z).ZLID
             xDeclare.CalculationInfo(1).MeshZ = MeshInfo(Z).Z
             'Get length of array
-            Flag_Max = xDeclare.cUser_Results.Get_Stresses_From_tResults(i, MeshInfo(Z).Z)
+            nRows = xDeclare.cUser_Results.Get_Stresses_From_tResults(i, MeshInfo(Z).Z)
             ' Pre_Cons carries each method's preconsolidation stress from one T1 time to the next
             ' at this depth. It starts over at every depth.
             Dim Pre_Cons() As Double = {0, 0, 0, 0}
@@ -2203,32 +2203,31 @@ Exit_Sub:
             For t = 1 To MeshInfo(0).T1
                Cancel = frmProgress.Update_Progress(False)
                xDeclare.CalculationInfo(1).MeshT = MeshInfo(t).T1
-               Flag_Crack = False
-               ' Flag is the excavation level in force at this point and time; a value of 0 or
+               Below_Excv = False
+               ' Excv_Level is the excavation level in force at this point and time; a value of 0 or
                ' less means no excavation.
-               Flag = xDeclare.cUser_Results.Get_Data_From_tExcavations(i, MeshInfo(Z).Z, MeshInfo(t).T1)
+               Excv_Level = xDeclare.cUser_Results.Get_Data_From_tExcavations(i, MeshInfo(Z).Z, MeshInfo(t).T1)
 
                'Check if point is below an excavation
-               If Flag > 0 Then Flag_Crack = True
+               If Excv_Level > 0 Then Below_Excv = True
 
-               ReDim Result(3)
+               ReDim Total_Stress(3)
                xDeclare.CalculationInfo(1).CalcID = 200
                ReDim pV(0), Pore_Stress(0)
-               ReDim Load_Stress(3), Sum_Load(3)
+               ReDim Load_Stress(3), Excv_Stress(3)
                Cancel = frmProgress.Update_Progress(False)
 
                'DETERMINE TOTAL STRESS AT ELEMENT: STRESS FROM LOADS AND PORE PRESSURES
-               For k1 = 1 To Flag_Max
+               For k1 = 1 To nRows
                   P = xDeclare.ResultsInfo(k1).MethodID 'Method of analysis
-                  Pro = xDeclare.ResultsInfo(k1).MeshT
-                  I1 = xDeclare.ResultsInfo(k1).GroupID
-                  Flag_CurrentGroupID = xDeclare.ResultsInfo(k1).MeshT
+                  Row_T = xDeclare.ResultsInfo(k1).MeshT
+                  Row_GroupID = xDeclare.ResultsInfo(k1).GroupID
 
                   Select Case xDeclare.ResultsInfo(k1).CalcID
                      ' Soil stress at or above the excavation level is removed.
                      Case 101 'Soil stress
                         pV(0) = xDeclare.ResultsInfo(k1).Value
-                        If MeshInfo(Z).Z <= Flag Then
+                        If MeshInfo(Z).Z <= Excv_Level Then
                            pV(0) = 0
                         End If
 
@@ -2236,15 +2235,15 @@ Exit_Sub:
                      ' only below the excavation level, or at that level when the plan point lies
                      ' in the load's footprint.
                      Case 103 'Load
-                        If MeshInfo(t).T1 >= Pro Then
-                           If Flag_Crack = False Then
+                        If MeshInfo(t).T1 >= Row_T Then
+                           If Below_Excv = False Then
                               Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
                            Else
-                              If MeshInfo(Z).Z >= Flag Then
-                                 If MeshInfo(Z).Z = Flag Then
+                              If MeshInfo(Z).Z >= Excv_Level Then
+                                 If MeshInfo(Z).Z = Excv_Level Then
                                     'Soil interface with footprint element
-                                    Flag_Crack_Flag = xDeclare.cUser_Results.Get_Data_From_tFootprint(I1, i)
-                                    If Flag_Crack_Flag = True Then Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
+                                    In_Footprint = xDeclare.cUser_Results.Get_Data_From_tFootprint(Row_GroupID, i)
+                                    If In_Footprint = True Then Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
                                  Else
                                     'Soil below the footprint level
                                     Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
@@ -2256,9 +2255,9 @@ Exit_Sub:
                      ' Excavation stresses are stored per T1 time, so only the rows of the current
                      ' time are added. At or above the excavation level the sum is cleared.
                      Case 104 'Excavation
-                        If MeshInfo(t).T1 = Flag_CurrentGroupID Then
-                           Sum_Load(P) += xDeclare.ResultsInfo(k1).Value
-                           If MeshInfo(Z).Z <= Flag Then Sum_Load(P) = 0
+                        If MeshInfo(t).T1 = Row_T Then
+                           Excv_Stress(P) += xDeclare.ResultsInfo(k1).Value
+                           If MeshInfo(Z).Z <= Excv_Level Then Excv_Stress(P) = 0
                         End If
 
                   End Select
@@ -2268,10 +2267,10 @@ Exit_Sub:
 
                ' The depth passed to the pore lookup is the point's own depth only when it lies at
                ' or above an excavation level; otherwise 0 is passed.
-               If Flag <= 0 Then
+               If Excv_Level <= 0 Then
                   Pore_Stress(0) = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(t), 0)
                Else
-                  If MeshInfo(Z).Z <= Flag Then
+                  If MeshInfo(Z).Z <= Excv_Level Then
                      Pore_Stress(0) = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(t), MeshInfo(Z).Z)
                   Else
                      Pore_Stress(0) = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(t), 0)
@@ -2281,10 +2280,10 @@ Exit_Sub:
                   Cancel = frmProgress.Update_Progress(False)
                   ' Total stress per method is soil plus pore plus load plus excavation stress.
                   ' For example, soil 100, pore 0, load 20 and excavation -30 give 90.
-                  Result(zm) = pV(0) + Pore_Stress(0) + Load_Stress(zm) + Sum_Load(zm)
-                  If Result(zm) <> 0 Then
+                  Total_Stress(zm) = pV(0) + Pore_Stress(0) + Load_Stress(zm) + Excv_Stress(zm)
+                  If Total_Stress(zm) <> 0 Then
                      xDeclare.CalculationInfo(1).MethodID = zm
-                     xDeclare.CalculationInfo(1).Value = Result(zm)
+                     xDeclare.CalculationInfo(1).Value = Total_Stress(zm)
                      xDeclare.cUser_Results.Set_Data_To_tResults(1)
                   End If
                Next zm
@@ -2296,7 +2295,7 @@ Exit_Sub:
                xDeclare.CalculationInfo(1).MethodID = 123
 
                'Extract pore pressure per layer (with GroupID)
-               For k1 = 1 To Flag_Max
+               For k1 = 1 To nRows
                   If xDeclare.ResultsInfo(k1).CalcID = 102 Then
                      If xDeclare.ResultsInfo(k1).GroupID = PoreT(t) Then
                         pW(0) = xDeclare.ResultsInfo(k1).Value
@@ -2316,11 +2315,11 @@ Exit_Sub:
                   Cancel = frmProgress.Update_Progress(False)
                   ' For example, a total of 90 with a pore value of 29.43 gives an effective
                   ' stress of 60.57.
-                  Sum_All(zm) = Result(zm) - pW(0)  'Effective stress
+                  Effective_Stress(zm) = Total_Stress(zm) - pW(0)  'Effective stress
 
-                  If Sum_All(zm) <> 0 Then
+                  If Effective_Stress(zm) <> 0 Then
                      xDeclare.CalculationInfo(1).MethodID = zm
-                     xDeclare.CalculationInfo(1).Value = Sum_All(zm)
+                     xDeclare.CalculationInfo(1).Value = Effective_Stress(zm)
                      xDeclare.cUser_Results.Set_Data_To_tResults(1)
                   End If
 
@@ -2338,12 +2337,12 @@ Exit_Sub:
                   ' keeps the highest value reached.
                   If t = 1 Then
                      'Pre-consolidation stress as effective stress multiplied by Pre_Consolidation_Factor
-                     Pre_Cons_State(zm) = Sum_All(zm) * Pre_Consolidation_Factors(0, Z) + Pre_Consolidation_Factors(1, Z)
+                     Pre_Cons_State(zm) = Effective_Stress(zm) * Pre_Consolidation_Factors(0, Z) + Pre_Consolidation_Factors(1, Z)
                   Else
                      Pre_Cons_State(zm) = Pre_Cons(zm)
 
                      'Pre-consolidation stress is never lower than the effective stress
-                     If Pre_Cons_State(zm) < Sum_All(zm) Then Pre_Cons_State(zm) = Sum_All(zm)
+                     If Pre_Cons_State(zm) < Effective_Stress(zm) Then Pre_Cons_State(zm) = Effective_Stress(zm)
 
                   End If
 
@@ -2351,7 +2350,7 @@ Exit_Sub:
 
                   ' Stored only when above the effective stress. Compute_Settlements replaces a
                   ' missing 203 row by the starting effective stress.
-                  If Pre_Cons_State(zm) > Sum_All(zm) Then
+                  If Pre_Cons_State(zm) > Effective_Stress(zm) Then
                      xDeclare.CalculationInfo(1).MethodID = zm
                      xDeclare.CalculationInfo(1).Value = Pre_Cons_State(zm)
                      xDeclare.cUser_Results.Set_Data_To_tResults(1)
