@@ -2395,19 +2395,17 @@ Exit_Sub:
       xDeclare.Progress(1).Maximum = nTotalTime
       frmProgress.Reset_Progress()
 
-      Dim jj1 As Boolean = True
-      Dim Load_Program As String
-      Load_Program = xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1)
+      Dim Limit_Ss As Boolean = True
       ' When this setting is "No", the third component is not capped by the second component
       ' accumulated at the same element.
-      If Load_Program = "No" Then jj1 = False
+      If xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1) = "No" Then Limit_Ss = False
 
-      Dim nn1 As Integer = 0
+      Dim nRows As Integer = 0
 
       ReDim xDeclare.CalculationInfo(1) 'Clear storage array
 
-      Dim t, Z, Z1, k1, p, B, Pro, nMZ As Integer
-      Dim dz, the_Layer, Z1_Avg, Depth, Method, Pro1, CalcID As Integer
+      Dim t, Z, Z1, k1, p, B, nMZ As Integer
+      Dim dz, the_Layer, Z1_Avg, Depth, Method, Row_T, CalcID As Integer
       Dim STH, SP, SP1, z_max As Double
       Dim myS() As Double
 
@@ -2437,13 +2435,13 @@ Exit_Sub:
                ' Rows at the earlier time give the starting effective stress (202) and the
                ' preconsolidation stress (203). 202 rows at the later time give the end stress.
                ' Missing rows leave 0.
-               nn1 = xDeclare.cUser_Results.Get_Effective_Stresses_From_tResults(i, MeshInfo(t - 1).T1, MeshInfo(t).T1, MeshInfo(Z).Z)
-               For k1 = 1 To nn1
+               nRows = xDeclare.cUser_Results.Get_Effective_Stresses_From_tResults(i, MeshInfo(t - 1).T1, MeshInfo(t).T1, MeshInfo(Z).Z)
+               For k1 = 1 To nRows
                   Method = xDeclare.ResultsInfo(k1).MethodID
-                  Pro1 = xDeclare.ResultsInfo(k1).MeshT
+                  Row_T = xDeclare.ResultsInfo(k1).MeshT
                   CalcID = xDeclare.ResultsInfo(k1).CalcID
 
-                  If Pro1 = MeshInfo(t - 1).T1 Then
+                  If Row_T = MeshInfo(t - 1).T1 Then
                      If CalcID = 202 Then sigZt_lL(Method, Z) = xDeclare.ResultsInfo(k1).Value
                      If CalcID = 203 Then sigmaZ_o(Method, Z) = xDeclare.ResultsInfo(k1).Value
                   ElseIf CalcID = 202 Then
@@ -2507,7 +2505,7 @@ Exit_Sub:
                   ' With the cap on, the third component never exceeds the second component
                   ' accumulated at this element over all intervals so far, and is never negative.
                   ' For example, an accumulated 0.02 clips a third component of 0.03 to 0.02.
-                  If jj1 = True Then
+                  If Limit_Ss = True Then
                      temp_Set(p, Z) += myS(2)
                      If myS(3) > temp_Set(p, Z) Then myS(3) = temp_Set(p, Z)
                      If myS(3) < 0 Then myS(3) = 0
@@ -2584,9 +2582,9 @@ Exit_Sub:
             Depth = xDeclare.cUser_Results.Get_Data_From_tExcavations(i, MeshInfo(Z).Z, 3650001)
             If MeshInfo(Z1).Z <= Depth Then
                For p = M1 To M2
-                  For Pro = 1 To 4
-                     Settlement(p, Pro, Z) = 0
-                  Next Pro
+                  For B = 1 To 4
+                     Settlement(p, B, Z) = 0
+                  Next B
                   Settlement_Total(p, Z) = Settlement_Total(p, Z1)
                Next p
 
@@ -2800,19 +2798,19 @@ Exit_Sub:
       xDeclare.Progress(1).Maximum = nTotalTime
       frmProgress.Reset_Progress()
 
-      Dim Hdrain, Hverti As Double
-      Hdrain = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1))
-      Hverti = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1))
+      Dim Drain_Diam, Drain_Zone As Double
+      Drain_Diam = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1))
+      Drain_Zone = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1))
       ' Values of 0 or less fall back to 1, so the logarithm and the division in the horizontal
       ' drainage formula stay defined.
-      If Hdrain <= 0 Then Hdrain = 1
-      If Hverti <= 0 Then Hverti = 1
+      If Drain_Diam <= 0 Then Drain_Diam = 1
+      If Drain_Zone <= 0 Then Drain_Zone = 1
       Dim Tlaps As String = xDeclare.cVariables.Get_Base_Variable(143, 110, 0, 1)
 
-      Dim Tlaps_Temp As Double = xDeclare.cVariables.yPeriod_To_Numerical(Tlaps)
+      Dim Tlaps_Time As Double = xDeclare.cVariables.yPeriod_To_Numerical(Tlaps)
 
-      Dim jjj As Boolean = True
-      If xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1) = "No" Then jjj = False
+      Dim Limit_Ss As Boolean = True
+      If xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1) = "No" Then Limit_Ss = False
 
       'Read layer parameters
       Dim j1, GroupID, Drain_Sides As Integer
@@ -2947,7 +2945,7 @@ Exit_Sub:
                               If Uv < 0 Then Uv = 0
 
                               'Horizontal drainage after installation of vertical drains
-                              Time_After_Drains = MeshInfo(mst).T2 - Tlaps_Temp
+                              Time_After_Drains = MeshInfo(mst).T2 - Tlaps_Time
                               If Time_After_Drains >= 0 Then
                                  Drain_Time = Time_After_Drains
                                  If Drain_Time > ordt Then Drain_Time = ordt
@@ -2958,7 +2956,7 @@ Exit_Sub:
                                  ' keeps this ratio at 2.117 or more, where ln is at least 0.75,
                                  ' so the factor is not negative. For example, 1.5 and 0.1 give
                                  ' 2.25 * 1.958 = 4.41.
-                                 Drain_Factor = Hverti ^ 2 * (Math.Log(Hverti / Hdrain) - 0.75)
+                                 Drain_Factor = Drain_Zone ^ 2 * (Math.Log(Drain_Zone / Drain_Diam) - 0.75)
                                  Uh = 1 - Math.Exp(Ch_Term * 86400 / 100 / Drain_Factor)
                                  If Uh < 0 Then Uh = 0
                               End If
@@ -3028,7 +3026,7 @@ Exit_Sub:
                      ' t_Start 0, t_End 1000 and t_Ref 10 give a strain of 0.02 / 1.8 * 2 = 0.0222
                      ' times Layer_Thickness. A stored amount half of that gives a factor of 0.5.
                      Creep_Factor = 1
-                     If jjj Then
+                     If Limit_Ss Then
                         Creep_Time = t_End(j1) - t_Start(j1)
                         If Creep_Time > t_Ref(j1) Then
                            Creep_Final = 0
@@ -3045,7 +3043,7 @@ Exit_Sub:
                            Creep_Strain = C_Alpha(j1) / One_Plus_e(j1) * Math.Log10(Creep_Time / t_Ref(j1))
                            Creep_Strain *= Creep_Factor
                            Creep_T(j1, tm, ord1) = Creep_Strain * Layer_Thickness(j1)
-                           If jjj AndAlso Creep_T(j1, tm, ord1) > Consolidation_T(j1, tm, ord1) Then
+                           If Limit_Ss AndAlso Creep_T(j1, tm, ord1) > Consolidation_T(j1, tm, ord1) Then
                               Creep_T(j1, tm, ord1) = Consolidation_T(j1, tm, ord1)
                            End If
                         End If
