@@ -3164,38 +3164,38 @@ Exit_Sub:
    ''' or its state text is neither value. Callers read IntgInfo immediately afterwards, because the
    ''' next call replaces it.
    ''' </summary>
-   Private Function Integrate_Load_Excv(ByVal GroupID As Integer, ByVal DataInfoID As Integer, ByVal Full_Intg As Boolean, Optional ByVal Period As Integer = 0) As String
+   Private Function Integrate_Load_Excv(ByVal GroupID As Integer, ByVal DataInfoID As Integer, ByVal Full_Intg As Boolean, Optional ByVal T1_ID As Integer = 0) As String
       'Purpose: Return information pertaining to SURFACE load or excavation
 
-      Dim Type As String
+      Dim Status As String
       Dim Shape As String = ""
       Integrate_Load_Excv = ""
 
       Dim Active As Boolean
-      Dim Child_T As Integer
-      Dim Strength, Strength_ As String
-      Dim Depth_ As Integer
+      Dim Shape_VarID As Integer
+      Dim Strength, Item_Name As String
+      Dim Depth As Integer
 
-      Type = xDeclare.cVariables.Get_Base_Variable(605, GroupID, 0, 1)
-      Select Case Type
+      Status = xDeclare.cVariables.Get_Base_Variable(605, GroupID, 0, 1)
+      Select Case Status
          Case kDisable
             Exit Function
          Case kEnable
-            Child_T = 0
+            Shape_VarID = 0
             Active = True
-            Strength_ = ""
+            Item_Name = ""
             ' DataInfo type kgrp_Excv or kgrp_Load selects the shape variable and the level,
             ' which is scaled by 100000 like mesh depths. Any other type leaves Active False and
             ' returns an empty shape.
             Select Case DataInfo(DataInfoID).Type
                Case kgrp_Excv
-                  Child_T = 606
-                  Depth_ = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(622, GroupID, 0, 1)) * 100000)
-                  Strength_ = xDeclare.cVariables.Get_Base_Variable(601, GroupID, 0, 1)
+                  Shape_VarID = 606
+                  Depth = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(622, GroupID, 0, 1)) * 100000)
+                  Item_Name = xDeclare.cVariables.Get_Base_Variable(601, GroupID, 0, 1)
                Case kgrp_Load
-                  Child_T = 607
-                  Depth_ = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(623, GroupID, 0, 1)) * 100000)
-                  Strength_ = xDeclare.cVariables.Get_Base_Variable(602, GroupID, 0, 1)
+                  Shape_VarID = 607
+                  Depth = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(623, GroupID, 0, 1)) * 100000)
+                  Item_Name = xDeclare.cVariables.Get_Base_Variable(602, GroupID, 0, 1)
                Case Else
                   Active = False
             End Select
@@ -3206,19 +3206,17 @@ Exit_Sub:
             ' then negated. For example, soil stress 90 and pore 40 at depth 3, with hydrostatic
             ' 29.43, give -(90 - 29.43) = -60.57. Strength is set only when the level matches a
             ' mesh depth exactly.
-            If Active And Child_T = 606 Then
+            If Active And Shape_VarID = 606 Then
                If Full_Intg = True Then
-                  Dim i2, iz As Integer
-                  Dim u, s, T As Double
-                  i2 = Period
+                  Dim iz As Integer
+                  Dim u, s As Double
                   'Find Z slice at the excavation depth to compute the stress removed
                   For iz = 1 To MeshInfo(0).Z
-                     If MeshInfo(iz).Z = Depth_ Then
-                        u = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(i2), MeshInfo(iz).Z)
+                     If MeshInfo(iz).Z = Depth Then
+                        u = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(T1_ID), MeshInfo(iz).Z)
                         s = MeshInfo(iz).Z * Water_Density * Gravity / 100000
                         If u > s Then u = s
-                        T = Soil_Stress(iz)
-                        s = T - u
+                        s = Soil_Stress(iz) - u
                         If s < 0 Then s = 0
                         s = -s
                         Strength = CStr(s)
@@ -3230,29 +3228,28 @@ Exit_Sub:
 
             If Active = True Then
                GroupID = DataInfo(DataInfoID).GroupID
-               ' Entire Site returns no value into T1. Any unknown shape name resizes IntgInfo to
-               ' indices (0..1, 0..4), which clears it, and the name is still returned.
-               Shape = xDeclare.cVariables.Get_Base_Variable(Child_T, GroupID, 0, 1)
-               Dim T1 As Double
+               ' Any unknown shape name resizes IntgInfo to indices (0..1, 0..4), which clears it,
+               ' and the name is still returned.
+               Shape = xDeclare.cVariables.Get_Base_Variable(Shape_VarID, GroupID, 0, 1)
                Select Case Shape
                   Case "Point"
-                     T1 = xDeclare.cMath.Integrate_Point(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Point(GroupID, Depth, Full_Intg)
                   Case "Line"
-                     T1 = xDeclare.cMath.Integrate_Line(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Line(GroupID, Depth, Full_Intg)
                   Case "Rectangle"
-                     T1 = xDeclare.cMath.Integrate_Rectangle(GroupID, Depth_, Strength, Full_Intg)
+                     xDeclare.cMath.Integrate_Rectangle(GroupID, Depth, Strength, Full_Intg)
                   Case "Triangle"
-                     T1 = xDeclare.cMath.Integrate_Polygon(GroupID, Depth_, Strength, Full_Intg, 3)
+                     xDeclare.cMath.Integrate_Polygon(GroupID, Depth, Strength, Full_Intg, 3)
                   Case "Circle"
-                     T1 = xDeclare.cMath.Integrate_Circle(GroupID, Depth_, Strength, Full_Intg)
+                     xDeclare.cMath.Integrate_Circle(GroupID, Depth, Strength, Full_Intg)
                   Case "Polygon"
-                     T1 = xDeclare.cMath.Integrate_Polygon(GroupID, Depth_, Strength, Full_Intg, 4)
+                     xDeclare.cMath.Integrate_Polygon(GroupID, Depth, Strength, Full_Intg, 4)
                   Case "Embankment - Symmetrical"
-                     T1 = xDeclare.cMath.Integrate_Embankment_Full(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Embankment_Full(GroupID, Depth, Full_Intg)
                   Case "Embankment - Half"
-                     T1 = xDeclare.cMath.Integrate_Embankment_Half(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Embankment_Half(GroupID, Depth, Full_Intg)
                   Case "Entire Site"
-                     xDeclare.cMath.Integrate_Entire_Site(GroupID, Depth_, Strength, Full_Intg)
+                     xDeclare.cMath.Integrate_Entire_Site(GroupID, Depth, Strength, Full_Intg)
                   Case Else
                      ReDim xDeclare.IntgInfo(1, 4)
                End Select
