@@ -3275,19 +3275,19 @@ Exit_Sub:
 
       Dim ij As Integer
       Dim Sx, Sy, x1, y1, k As Integer
-      Dim qx, qy, q5, v5, qtot As Double
+      Dim qx, qy, Q_Boussinesq, Q_Westergaard, Q_2to1 As Double
       Footprint = False
       ' ij is the depth below the level of IntgInfo(1,0), in mesh units. For loads, points above
       ' that level return all zeros. Excavations, marked by iz greater than 0, are always
       ' evaluated.
       ij = Z - xDeclare.IntgInfo(1, 0).Z
-      Dim exceeds_footprint As Boolean = False
-      Dim within_footprint As Boolean = True
+      Dim Is_Excavation As Boolean = False
+      Dim Not_Below_Level As Boolean = True
       'iz is nonzero only when called for excavations
 
-      If iz > 0 Then exceeds_footprint = True
-      If ij > 0 Then within_footprint = False
-      If ((exceeds_footprint = False) And (ij < 0)) Then
+      If iz > 0 Then Is_Excavation = True
+      If ij > 0 Then Not_Below_Level = False
+      If ((Is_Excavation = False) And (ij < 0)) Then
       Else
          ' Integer division by 100 turns hundred-thousandths into thousandths, the scale of X and
          ' Y; for example, 250000 becomes 2500.
@@ -3362,16 +3362,16 @@ Exit_Sub:
                   ' For an excavation at a depth not below its level, the sub-area intensity in
                   ' row 1 is cleared. Inside the footprint the depth becomes 0; outside it, the
                   ' depth becomes half the point's depth in thousandths.
-                  If exceeds_footprint = True Then
+                  If Is_Excavation = True Then
                      'If within footprint, do not calculate influence of footprint itself
                      If Footprint = True Then
-                        If within_footprint = True Then
+                        If Not_Below_Level = True Then
                            xDeclare.IntgInfo(nInt, 1).Qo = 0
                            ij = 0
                         End If
                      Else
                         'For points outside footprint set ij to half of depth
-                        If within_footprint = True Then
+                        If Not_Below_Level = True Then
                            xDeclare.IntgInfo(nInt, 1).Qo = 0
                            ij = Z \ 2 \ 100
                         End If
@@ -3395,22 +3395,22 @@ Exit_Sub:
                            y2 = y2 + qy * S(k)
                         Next k
                      End If
-                     q5 += xDeclare.IntgInfo(nInt, 1).Qo * x2
-                     v5 += xDeclare.IntgInfo(nInt, 1).Qo * y2
+                     Q_Boussinesq += xDeclare.IntgInfo(nInt, 1).Qo * x2
+                     Q_Westergaard += xDeclare.IntgInfo(nInt, 1).Qo * y2
 
                      x2 = 0
                      ' The 2:1 value is computed once, for the first sub-area, using the intensity
                      ' in IntgInfo(0,0).
                      If Include_2to1 And nInt = 1 Then
                         Call xDeclare.cMath.zCalc_Influence_Factor_2To1(0, X, Y, ij, x2)
-                        qtot = xDeclare.IntgInfo(0, 0).Qo * x2
+                        Q_2to1 = xDeclare.IntgInfo(0, 0).Qo * x2
                      End If
                   ElseIf (ij = 0) Then
                      'Stress due to surface load
                      If Footprint = True Then
-                        If Include_Boussinesq = True Then q5 = xDeclare.IntgInfo(nInt, 1).Qo
-                        If Include_Westergaard = True Then v5 = xDeclare.IntgInfo(nInt, 1).Qo
-                        If Include_2to1 = True Then qtot = xDeclare.IntgInfo(nInt, 1).Qo
+                        If Include_Boussinesq = True Then Q_Boussinesq = xDeclare.IntgInfo(nInt, 1).Qo
+                        If Include_Westergaard = True Then Q_Westergaard = xDeclare.IntgInfo(nInt, 1).Qo
+                        If Include_2to1 = True Then Q_2to1 = xDeclare.IntgInfo(nInt, 1).Qo
                         Exit For
                      End If
                   End If
@@ -3425,22 +3425,22 @@ Exit_Sub:
             q = xDeclare.IntgInfo(1, 0).Qo
             If q <> 0 Then
                Footprint = True
-               If exceeds_footprint = True Then
-                  If within_footprint = True Then
+               If Is_Excavation = True Then
+                  If Not_Below_Level = True Then
                      q = 0
                   End If
                End If
 
-               If Include_Boussinesq = True Then q5 = q
-               If Include_Westergaard = True Then v5 = q
-               If Include_2to1 = True Then qtot = q
+               If Include_Boussinesq = True Then Q_Boussinesq = q
+               If Include_Westergaard = True Then Q_Westergaard = q
+               If Include_2to1 = True Then Q_2to1 = q
             End If
 
          End If
 
-         result(1) = q5
-         result(2) = v5
-         result(3) = qtot
+         result(1) = Q_Boussinesq
+         result(2) = Q_Westergaard
+         result(3) = Q_2to1
       End If
       Return result
    End Function
