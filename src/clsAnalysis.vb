@@ -713,8 +713,8 @@ Exit_Sub:
                ' when LayerLabel was resized.
                Select Case xDeclare.cVariables.Get_Base_Variable(701, GroupID, 0, 1)
                   Case "Janbu j and modulus number"
-                     Dim dKey As String = xDeclare.cVariables.Get_Base_Variable(702, GroupID, 0, 1)
-                     xDeclare.LayerLabel(nLayers).Method = " (Janbu j = " & dKey & ")"
+                     Dim Janbu_j As String = xDeclare.cVariables.Get_Base_Variable(702, GroupID, 0, 1)
+                     xDeclare.LayerLabel(nLayers).Method = " (Janbu j = " & Janbu_j & ")"
                   Case "Conventional E, e0, Cc, Cr"
                      If xDeclare.cVariables.Get_Base_Variable(703, GroupID, 0, 1) = "Linear" Then
                         xDeclare.LayerLabel(nLayers).Method = " (Conventional, Linear)"
@@ -2852,7 +2852,7 @@ Exit_Sub:
       ReDim xDeclare.CalculationInfo(1)
       xDeclare.CalculationInfo(1).MeshZ = 0
 
-      Dim i, nT1, nT2, n, ms, k1, T1_ID, ord1, ordt, mst, tm, Pro As Integer
+      Dim i, nT1, nT2, n, ms, k1, T1_ID, Method, Elapsed_T, mst, tm, Pro As Integer
       Dim Time_Factor, Uv, Uh, Time_After_Drains, Drain_Time, Ch_Term, Drain_Factor, Exponent, U As Double
       Dim Creep_Factor, Creep_Final, Creep_Strain As Double
       Dim Creep_Time As Integer
@@ -2878,11 +2878,11 @@ Exit_Sub:
                   ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 313, n, MeshInfo(T1_ID).T1)
                   For k1 = 1 To ms
                      If xDeclare.ResultsInfo(k1).Value <> 0 Then
-                        ord1 = xDeclare.ResultsInfo(k1).MethodID
+                        Method = xDeclare.ResultsInfo(k1).MethodID
                         For mst = 1 To MeshInfo(0).T2
-                           ordt = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
-                           If ordt >= 0 Then
-                              Immediate_T(j1, mst, ord1) += xDeclare.ResultsInfo(k1).Value
+                           Elapsed_T = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
+                           If Elapsed_T >= 0 Then
+                              Immediate_T(j1, mst, Method) += xDeclare.ResultsInfo(k1).Value
                            End If
                         Next mst
                      End If
@@ -2923,14 +2923,14 @@ Exit_Sub:
                   ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 314, n, MeshInfo(T1_ID).T1)
                   For k1 = 1 To ms
                      If xDeclare.ResultsInfo(k1).Value <> 0 Then
-                        ord1 = xDeclare.ResultsInfo(k1).MethodID
+                        Method = xDeclare.ResultsInfo(k1).MethodID
                         For mst = 1 To MeshInfo(0).T2
                            Uv = 0
                            Uh = 0
-                           ordt = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
-                           If ordt > 0 Then
+                           Elapsed_T = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
+                           If Elapsed_T > 0 Then
                               'Vertical drainage
-                              Time_Factor = Cv(j1) * ordt / Drain_Path_Sq(j1) * 864 / 1000000.0
+                              Time_Factor = Cv(j1) * Elapsed_T / Drain_Path_Sq(j1) * 864 / 1000000.0
                               If xDeclare.ResultsInfo(k1).Value < 0 Then Time_Factor *= Cv_Factor(j1)
                               If Time_Factor < 0.28275 Then
                                  Uv = Math.Sqrt(4 * Time_Factor / Math.PI)
@@ -2948,7 +2948,7 @@ Exit_Sub:
                               Time_After_Drains = MeshInfo(mst).T2 - Tlaps_Time
                               If Time_After_Drains >= 0 Then
                                  Drain_Time = Time_After_Drains
-                                 If Drain_Time > ordt Then Drain_Time = ordt
+                                 If Drain_Time > Elapsed_T Then Drain_Time = Elapsed_T
                                  Ch_Term = -8 * Ch(j1) * Drain_Time
                                  If xDeclare.ResultsInfo(k1).Value < 0 Then Ch_Term *= Ch_Factor(j1)
                                  ' Drain_Factor is the second drain value squared times (ln(second
@@ -2979,7 +2979,7 @@ Exit_Sub:
                               If U < Uh Then U = Uh
                               ' A degree of 0.6 on an amount of 0.05 adds 0.03 at that T2 time. T2
                               ' times at or before the computation time add nothing.
-                              Consolidation_T(j1, mst, ord1) += U * xDeclare.ResultsInfo(k1).Value
+                              Consolidation_T(j1, mst, Method) += U * xDeclare.ResultsInfo(k1).Value
                            End If
                         Next mst
                      End If
@@ -3020,7 +3020,7 @@ Exit_Sub:
                ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 320, n, 3650001)
                For k1 = 1 To ms
                   If xDeclare.ResultsInfo(k1).Value <> 0 Then
-                     ord1 = xDeclare.ResultsInfo(k1).MethodID
+                     Method = xDeclare.ResultsInfo(k1).MethodID
                      ' With the setting on, Creep_Factor scales the log-time curve so that it
                      ' equals the stored amount at t_End. For example, C_Alpha 0.02, 1 + e of 1.8,
                      ' t_Start 0, t_End 1000 and t_Ref 10 give a strain of 0.02 / 1.8 * 2 = 0.0222
@@ -3042,9 +3042,9 @@ Exit_Sub:
                         If Creep_Time > t_Ref(j1) Then
                            Creep_Strain = C_Alpha(j1) / One_Plus_e(j1) * Math.Log10(Creep_Time / t_Ref(j1))
                            Creep_Strain *= Creep_Factor
-                           Creep_T(j1, tm, ord1) = Creep_Strain * Layer_Thickness(j1)
-                           If Limit_Ss AndAlso Creep_T(j1, tm, ord1) > Consolidation_T(j1, tm, ord1) Then
-                              Creep_T(j1, tm, ord1) = Consolidation_T(j1, tm, ord1)
+                           Creep_T(j1, tm, Method) = Creep_Strain * Layer_Thickness(j1)
+                           If Limit_Ss AndAlso Creep_T(j1, tm, Method) > Consolidation_T(j1, tm, Method) Then
+                              Creep_T(j1, tm, Method) = Consolidation_T(j1, tm, Method)
                            End If
                         End If
                      Next tm
@@ -3117,8 +3117,8 @@ Exit_Sub:
                   ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 314, n, MeshInfo(T1_ID).T1)
                   For k1 = 1 To ms
                      If xDeclare.ResultsInfo(k1).Value > 0 Then
-                        ord1 = xDeclare.ResultsInfo(k1).MethodID
-                        Consolidation_Final(j1, ord1) += xDeclare.ResultsInfo(k1).Value
+                        Method = xDeclare.ResultsInfo(k1).MethodID
+                        Consolidation_Final(j1, Method) += xDeclare.ResultsInfo(k1).Value
                      End If
                   Next k1
                Next T1_ID
