@@ -2824,7 +2824,7 @@ Exit_Sub:
             If xDeclare.cVariables.Get_Base_Variable(751, GroupID, 0, 1) = "Double" Then Drain_Sides = 2
             ' The drainage path is the full thickness, or half of it for double drainage, squared.
             ' A thickness of 4 with double drainage gives 4.
-            Drain_Path_Sq(j1) = (CDbl(xDeclare.LayerInfo(j1).Thickness) / Drain_Sides) ^ 2
+            Drain_Path_Sq(j1) = (xDeclare.LayerInfo(j1).Thickness / Drain_Sides) ^ 2
             Cv(j1) = CDbl(xDeclare.cVariables.Get_Base_Variable(752, GroupID, 0, 1))
             Cv_Factor(j1) = CDbl(xDeclare.cVariables.Get_Base_Variable(756, GroupID, 0, 1))
             Ch(j1) = CDbl(xDeclare.cVariables.Get_Base_Variable(762, GroupID, 0, 1))
