@@ -15,8 +15,7 @@ Public Class clsAnalysis
 #Region " Constants "
    ''' <summary>
    ''' Values of strDataInfo.Type. Build_DataInfo_Array assigns them from the tree node name (Soil
-   ''' 0, frmLayer 1, frmPore 2, frmExcv 3, frmLoad 4) using literal numbers, so a change here must
-   ''' also be made there and in the Select in Integrate_Load_Excv.
+   ''' 0, frmLayer 1, frmPore 2, frmExcv 3, frmLoad 4).
    ''' </summary>
    Private Const kgrp_Soil = 0
    Private Const kgrp_Layer = 1
@@ -26,8 +25,7 @@ Public Class clsAnalysis
 
    ''' <summary>
    ''' Compared with the stored enable flag of each individual mesh point and with the load or
-   ''' excavation state read in Integrate_Load_Excv. The disabled state is tested there with its own
-   ''' literal, not with kDisable.
+   ''' excavation state read in Integrate_Load_Excv.
    ''' </summary>
    Private Const kEnable = "Enable"
    Private Const kDisable = "Disable"
@@ -482,11 +480,10 @@ Public Class clsAnalysis
       ' The limit applies to the sum of individual points and grid points. For example, nMaxMesh 2
       ' rejects even a single 2 by 2 grid.
       If nMeshs > nMaxMesh Then
-         Dim msg1 As String
-         msg1 = ""
-         msg1 &= "This version of the software is limited to " & nMaxMesh & " enabled mesh points.  "
-         msg1 &= "Reduce site area, X and Y mesh steps, or disable individual mesh points."
-         MsgBox(msg1, MsgBoxStyle.Information, "Limits Exceeded")
+         msg = ""
+         msg &= "This version of the software is limited to " & nMaxMesh & " enabled mesh points.  "
+         msg &= "Reduce site area, X and Y mesh steps, or disable individual mesh points."
+         MsgBox(msg, MsgBoxStyle.Information, "Limits Exceeded")
          ok = False
          GoTo Exit_Sub
       End If
@@ -502,12 +499,11 @@ Public Class clsAnalysis
                If DataInfo(j).Name = "frmPore" Then
                   If i <> j Then
                      If DataInfo(i).Time = DataInfo(j).Time Then
-                        Dim msg1 As String
-                        msg1 = ""
-                        msg1 &= "Pore pressure profiles " & DataInfo(i).Text & " and "
-                        msg1 &= DataInfo(j).Text & " have conflicting time periods.  "
-                        msg1 &= "Revise Pore Pressure data before proceeding."
-                        MsgBox(msg1, MsgBoxStyle.Information, "Invalid Data")
+                        msg = ""
+                        msg &= "Pore pressure profiles " & DataInfo(i).Text & " and "
+                        msg &= DataInfo(j).Text & " have conflicting time periods.  "
+                        msg &= "Revise Pore Pressure data before proceeding."
+                        MsgBox(msg, MsgBoxStyle.Information, "Invalid Data")
                         ok = False
                         GoTo Exit_Sub
                      End If
@@ -559,25 +555,23 @@ Public Class clsAnalysis
          End If
       Next i
       If Found Then
-         Dim D As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1)) 'Diameter of influence
-         Dim d_drain As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1)) 'Diameter of vertical drains
+         Dim Drain_Diam As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1)) 'Diameter of vertical drains
+         Dim Drain_Zone As Double = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1)) 'Diameter of influence
          ' A product of zero or less rejects either value being zero, and also rejects exactly one
          ' of them being negative.
-         If D * d_drain <= 0 Then
-            Dim msg3 As String
-            msg3 = ""
-            msg3 &= "Horizontal drainage is specified in layer " & xDeclare.LayerInfo(Layer_Num).Text & ".  "
-            msg3 &= "Revise vertical drains configuration in Settings window before continuing."
-            MsgBox(msg3, MsgBoxStyle.Information, "Revise Input")
+         If Drain_Diam * Drain_Zone <= 0 Then
+            msg = ""
+            msg &= "Horizontal drainage is specified in layer " & xDeclare.LayerInfo(Layer_Num).Text & ".  "
+            msg &= "Revise vertical drains configuration in Settings window before continuing."
+            MsgBox(msg, MsgBoxStyle.Information, "Revise Input")
             ok = False
             GoTo Exit_Sub
          End If
-         If d_drain / D < 2.117! Then
-            Dim msg3 As String
-            msg3 = ""
-            msg3 &= "Invalid vertical drains configuration.  D/d must be larger than 2.17.  "
-            msg3 &= "Revise vertical drains configuration in Settings window before continuing."
-            MsgBox(msg3, MsgBoxStyle.Information, "Revise Input")
+         If Drain_Zone / Drain_Diam < 2.117! Then
+            msg = ""
+            msg &= "Invalid vertical drains configuration.  D/d must be larger than 2.17.  "
+            msg &= "Revise vertical drains configuration in Settings window before continuing."
+            MsgBox(msg, MsgBoxStyle.Information, "Revise Input")
             ok = False
             GoTo Exit_Sub
          End If
@@ -719,8 +713,8 @@ Exit_Sub:
                ' when LayerLabel was resized.
                Select Case xDeclare.cVariables.Get_Base_Variable(701, GroupID, 0, 1)
                   Case "Janbu j and modulus number"
-                     Dim dKey As String = xDeclare.cVariables.Get_Base_Variable(702, GroupID, 0, 1)
-                     xDeclare.LayerLabel(nLayers).Method = " (Janbu j = " & dKey & ")"
+                     Dim Janbu_j As String = xDeclare.cVariables.Get_Base_Variable(702, GroupID, 0, 1)
+                     xDeclare.LayerLabel(nLayers).Method = " (Janbu j = " & Janbu_j & ")"
                   Case "Conventional E, e0, Cc, Cr"
                      If xDeclare.cVariables.Get_Base_Variable(703, GroupID, 0, 1) = "Linear" Then
                         xDeclare.LayerLabel(nLayers).Method = " (Conventional, Linear)"
@@ -782,20 +776,19 @@ Exit_Sub:
 
       'Add Type and Time
       DataInfo(0).Count = DataInfo_Count
-      ' The Type numbers here match the kgrp_ constants. The pore group with GroupID 131 reads its
-      ' period from a different variable than the other pore groups, while loads and excavations
-      ' share one period variable.
+      ' The pore group with GroupID 131 reads its period from a different variable than the other
+      ' pore groups, while loads and excavations share one period variable.
       For i = 1 To DataInfo(0).Count
          GroupID = DataInfo(i).GroupID
          Select Case DataInfo(i).Name
             Case "Soil"
-               DataInfo(i).Type = 0
+               DataInfo(i).Type = kgrp_Soil
                DataInfo(i).Time = 0
             Case "frmLayer"
-               DataInfo(i).Type = 1
+               DataInfo(i).Type = kgrp_Layer
                DataInfo(i).Time = 0
             Case "frmPore"
-               DataInfo(i).Type = 2
+               DataInfo(i).Type = kgrp_Pore
                Dim Period As String = ""
                Select Case GroupID
                   Case 131
@@ -805,12 +798,12 @@ Exit_Sub:
                End Select
                DataInfo(i).Time = xDeclare.cVariables.yPeriod_To_Numerical(Period)
             Case "frmExcv"
-               DataInfo(i).Type = 3
+               DataInfo(i).Type = kgrp_Excv
                Dim Period As String
                Period = xDeclare.cVariables.Get_Validated_Variable(604, GroupID, 0, 1)
                DataInfo(i).Time = xDeclare.cVariables.yPeriod_To_Numerical(Period)
             Case "frmLoad"
-               DataInfo(i).Type = 4
+               DataInfo(i).Type = kgrp_Load
                Dim Period As String
                Period = xDeclare.cVariables.Get_Validated_Variable(604, GroupID, 0, 1)
                DataInfo(i).Time = xDeclare.cVariables.yPeriod_To_Numerical(Period)
@@ -853,7 +846,7 @@ Exit_Sub:
 
       Dim GroupID As Integer
       Dim nMeshs As Integer
-      Dim Type As String
+      Dim Drainage As String
       Dim Value As String
       Dim i, n, ff, K, Counter As Integer
 
@@ -988,16 +981,16 @@ Exit_Sub:
       For i = 1 To DataInfo(0).Count
          If DataInfo(i).Type = kgrp_Excv Or DataInfo(i).Type = kgrp_Load Then
             GroupID = DataInfo(i).GroupID
-            Dim Shape As String
-            Shape = xDeclare.cVariables.Get_Base_Variable(608, GroupID, 0, 1)
-            Dim strT As String
-            strT = "_" & DataInfo(i).Text
+            Dim Add_XY As String
+            Add_XY = xDeclare.cVariables.Get_Base_Variable(608, GroupID, 0, 1)
+            Dim sLabel As String
+            sLabel = "_" & DataInfo(i).Text
 
             intT = CInt(DataInfo(i).Time)
             T1_List.Add(intT)   'To be stored in Coordinates Table T1 column
             T2_List.Add(intT)   'To be stored in Mesh Time Steps 2
-            Dim resultLastField As String
-            resultLastField = Integrate_Load_Excv(GroupID, i, False, 0)
+            Dim Shape As String
+            Shape = Integrate_Load_Excv(GroupID, i, False, 0)
 
             'Create Z Coordinate list for load or excavations
             Zc_List.Add(xDeclare.IntgInfo(0, 0).Z) 'Add at layer boundary
@@ -1007,70 +1000,70 @@ Exit_Sub:
                Zc_List.Add(xDeclare.IntgInfo(0, 0).Z - 1) 'Extend full-load stress
             End If
 
-            Select Case resultLastField
+            Select Case Shape
                Case "Rectangle", "Circle", "Entire Site"
                Case Else
                   Shape_Warning = True
             End Select
 
-            ' When the value read into Shape is "Yes", the shape's defining points become plan
+            ' When the value read into Add_XY is "Yes", the shape's defining points become plan
             ' points. Points, rectangles and circles add their reference point, lines and
             ' embankments add 2 points, triangles 3 and polygons 4.
-            Select Case resultLastField
+            Select Case Shape
                Case "Point"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      Dim X As String = xDeclare.IntgInfo(0, 0).X.ToString("+0;-0")
                      Dim Y As String = xDeclare.IntgInfo(0, 0).Y.ToString("+0;-0")
-                     Xc_List.Add("00002_" & X & "_" & Y & strT)
+                     Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                   End If
 
                Case "Line"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 2
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
                Case "Rectangle"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      Dim X As String = xDeclare.IntgInfo(0, 0).X.ToString("+0;-0")
                      Dim Y As String = xDeclare.IntgInfo(0, 0).Y.ToString("+0;-0")
-                     Xc_List.Add("00002_" & X & "_" & Y & strT)
+                     Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                   End If
 
                Case "Triangle"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 3
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
                Case "Circle"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      Dim X As String = xDeclare.IntgInfo(0, 0).X.ToString("+0;-0")
                      Dim Y As String = xDeclare.IntgInfo(0, 0).Y.ToString("+0;-0")
-                     Xc_List.Add("00002_" & X & "_" & Y & strT)
+                     Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                   End If
 
                Case "Polygon"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 4
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
                Case "Embankment - Symmetrical", "Embankment - Half"
-                  If Shape = "Yes" Then
+                  If Add_XY = "Yes" Then
                      For K = 1 To 2
                         Dim X As String = xDeclare.IntgInfo(0, K).X.ToString("+0;-0")
                         Dim Y As String = xDeclare.IntgInfo(0, K).Y.ToString("+0;-0")
-                        Xc_List.Add("00002_" & X & "_" & Y & strT)
+                        Xc_List.Add("00002_" & X & "_" & Y & sLabel)
                      Next K
                   End If
 
@@ -1089,8 +1082,8 @@ Exit_Sub:
       For i = 1 To xDeclare.LayerInfo(0).Count
          If xDeclare.LayerInfo(i).Thickness > 0 Then  'Soil layer has a real thickness
             GroupID = xDeclare.LayerInfo(i).GroupID
-            Type = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
-            Select Case Type
+            Drainage = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
+            Select Case Drainage
                Case "Horizontal only", "Combined" 'Horizontal drainage is included
                   T2_List.Add(Tlaps_Time)
             End Select
@@ -1101,25 +1094,24 @@ Exit_Sub:
       For i = 1 To xDeclare.LayerInfo(0).Count
          If xDeclare.LayerInfo(i).Thickness > 0 Then
             GroupID = xDeclare.LayerInfo(i).GroupID
-            Dim Layer_N_Xst As Integer
-            Dim Layer_Z_Top As Integer
-            Dim Layer_Z_Bot As Integer
+            Dim t_Start As Integer
+            Dim t_Ref As Integer
+            Dim t_Start_Ref As Integer
             ' Three time values of each layer go into T2. The second one added is the sum of the
             ' first two values read.
-            Layer_N_Xst = CInt(xDeclare.cVariables.Get_Base_Variable(755, GroupID, 0, 1))
-            Layer_Z_Top = CInt(xDeclare.cVariables.Get_Base_Variable(757, GroupID, 0, 1))
-            Layer_Z_Bot = Layer_N_Xst + Layer_Z_Top
-            Dim Layer_N_Xnd As Integer = CInt(xDeclare.cVariables.Get_Base_Variable(758, GroupID, 0, 1))
-            T2_List.Add(Layer_N_Xst)
-            T2_List.Add(Layer_Z_Bot)
-            T2_List.Add(Layer_N_Xnd)
+            t_Start = CInt(xDeclare.cVariables.Get_Base_Variable(755, GroupID, 0, 1))
+            t_Ref = CInt(xDeclare.cVariables.Get_Base_Variable(757, GroupID, 0, 1))
+            t_Start_Ref = t_Start + t_Ref
+            Dim t_End As Integer = CInt(xDeclare.cVariables.Get_Base_Variable(758, GroupID, 0, 1))
+            T2_List.Add(t_Start)
+            T2_List.Add(t_Start_Ref)
+            T2_List.Add(t_End)
          End If
       Next i
 
       'Determine the longest consolidation time of all layers
-      Dim Layer_N_Top As Integer
-      Dim Layer_H_Top As Integer
-      Dim Layer_Cv_Top As String
+      Dim tv90 As Integer
+      Dim th90 As Integer
       Dim N_init, N_max As Integer
 
       N_max = 0
@@ -1127,24 +1119,24 @@ Exit_Sub:
          If xDeclare.LayerInfo(i).Thickness > 0 Then
             GroupID = xDeclare.LayerInfo(i).GroupID
 
-            Layer_N_Top = CInt(xDeclare.cVariables.Get_Base_Variable(753, GroupID, 0, 1))
-            Layer_H_Top = CInt(xDeclare.cVariables.Get_Base_Variable(764, GroupID, 0, 1))
-            Layer_Cv_Top = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
+            tv90 = CInt(xDeclare.cVariables.Get_Base_Variable(753, GroupID, 0, 1))
+            th90 = CInt(xDeclare.cVariables.Get_Base_Variable(764, GroupID, 0, 1))
+            Drainage = xDeclare.cVariables.Get_Base_Variable(765, GroupID, 0, 1)
 
             ' Each layer's consolidation times go into T2: the vertical time, the horizontal time,
             ' or both for combined drainage. Immediate drainage adds none.
-            Select Case Layer_Cv_Top
+            Select Case Drainage
                Case "Vertical only"
-                  N_init = Layer_N_Top
-                  T2_List.Add(Layer_N_Top)
+                  N_init = tv90
+                  T2_List.Add(tv90)
                Case "Horizontal only"
-                  N_init = Layer_H_Top
-                  T2_List.Add(Layer_H_Top)
+                  N_init = th90
+                  T2_List.Add(th90)
                Case "Combined"
-                  N_init = Layer_N_Top
-                  If N_init > Layer_H_Top Then N_init = Layer_H_Top
-                  T2_List.Add(Layer_N_Top)
-                  T2_List.Add(Layer_H_Top)
+                  N_init = tv90
+                  If N_init > th90 Then N_init = th90
+                  T2_List.Add(tv90)
+                  T2_List.Add(th90)
                Case "Immediate"
                   N_init = 0
             End Select
@@ -1169,62 +1161,62 @@ Exit_Sub:
       ' add 5, 31 to 40 add 10, 41 to 46 add 30, 47 to 61 add 90, 62 adds 115, 63 to 72 add 182.5,
       ' 73 to 77 add 365 and 78 to 94 add 1825. Summed from an event, the offsets reach 10, 30,
       ' 80, 180, 360, 1710, 1825, 3650, 5475 and 36500 days.
-      Dim i_dblArray(94) As Double
+      Dim Day_Steps(94) As Double
       For i_new = 1 To 94
          If i_new <= 10 Then
             'Add 1 day each
-            i_dblArray(i_new) = 1
+            Day_Steps(i_new) = 1
          ElseIf i_new > 10 And i_new <= 20 Then
             'Add 2 day each
-            i_dblArray(i_new) = 2
+            Day_Steps(i_new) = 2
          ElseIf i_new > 20 And i_new <= 30 Then
             'Add 5 day each
-            i_dblArray(i_new) = 5
+            Day_Steps(i_new) = 5
          ElseIf i_new > 30 And i_new <= 40 Then
             'Add 10 day each
-            i_dblArray(i_new) = 10
+            Day_Steps(i_new) = 10
          ElseIf i_new > 40 And i_new <= 46 Then
             'Add 30 day each
-            i_dblArray(i_new) = 30
+            Day_Steps(i_new) = 30
          ElseIf i_new > 46 And i_new <= 61 Then
             'Add 90 day each
-            i_dblArray(i_new) = 90
+            Day_Steps(i_new) = 90
          ElseIf i_new = 62 Then
             'Add 115 day
-            i_dblArray(i_new) = 115
+            Day_Steps(i_new) = 115
          ElseIf i_new > 62 And i_new <= 72 Then
             'Add 182.5 day each
-            i_dblArray(i_new) = 182.5
+            Day_Steps(i_new) = 182.5
          ElseIf i_new > 72 And i_new <= 77 Then
             'Add 365 day each
-            i_dblArray(i_new) = 365
+            Day_Steps(i_new) = 365
          Else
             'Add 1825 day each
-            i_dblArray(i_new) = 1825
+            Day_Steps(i_new) = 1825
          End If
       Next
 
       'Combine T1_list with time dependent settlement intervals
-      Dim T1_Sort_Max, new_T, i_old, i_tempArray As Integer
-      Dim altered_T1_List As New ArrayList
+      Dim Last_T, new_T, i_old, i_Step As Integer
+      Dim Unique_T1_List As New ArrayList
       'Remove duplicate T value
       T1_List.Sort()
-      T1_Sort_Max = -1
+      Last_T = -1
       For Each temp_T As Object In T1_List
          new_T = CInt(temp_T)
-         If new_T > T1_Sort_Max Then altered_T1_List.Add(new_T)
-         T1_Sort_Max = new_T
+         If new_T > Last_T Then Unique_T1_List.Add(new_T)
+         Last_T = new_T
       Next
 
       'Combine T1_list with settlement intervals
-      For i_old = 1 To altered_T1_List.Count - 1
-         Dim temp_time As Double = CDbl(altered_T1_List.Item(i_old - 1))
-         For i_tempArray = 0 To 94
-            temp_time += i_dblArray(i_tempArray)
-            If temp_time > CDbl(altered_T1_List.Item(i_old)) Then Exit For
+      For i_old = 1 To Unique_T1_List.Count - 1
+         Dim temp_time As Double = CDbl(Unique_T1_List.Item(i_old - 1))
+         For i_Step = 0 To 94
+            temp_time += Day_Steps(i_Step)
+            If temp_time > CDbl(Unique_T1_List.Item(i_old)) Then Exit For
             If temp_time >= 36500 Then Exit For
             T2_List.Add(CInt(temp_time))
-         Next i_tempArray
+         Next i_Step
       Next i_old
 
       ' 36500 always closes the T2 axis, whatever events exist.
@@ -1275,12 +1267,12 @@ Exit_Sub:
                   dy_grid = Y(2)
                   Exit_Loop2 = True
                End If
-               Dim Y1 As String = dy_grid.ToString("+0;-0")
+               Dim sY As String = dy_grid.ToString("+0;-0")
                Counter += 1
                ' The counter starts at 3 and is padded to five digits, so grid points sort after
                ' individual and shape points.
                Dim Label As String = Format(Counter, "0000#")
-               Xc_List.Add(Label & "_" & sX & "_" & Y1 & "_Mesh")
+               Xc_List.Add(Label & "_" & sX & "_" & sY & "_Mesh")
                dy_grid = dy_grid + DeltaY
                If DeltaY < 30 Then Exit_Loop2 = True
                If Exit_Loop2 = True Then Exit Do
@@ -1454,11 +1446,7 @@ Exit_Sub:
    Private Sub Build_Coordinates_Table()
       cAdmin.AppLog.Add("...Build_Coordinates_Table()")
 
-      Dim nCoord, i As Integer
-      nCoord = 0
-      For i = 1 To DataInfo(0).Count
-         If DataInfo(i).Type = kgrp_Excv Then nCoord += 1
-      Next i
+      Dim i As Integer
 
       Dim nTotalTime As Integer
       nTotalTime = 1
@@ -1487,7 +1475,7 @@ Exit_Sub:
    Private Sub Build_Excavations_Table()
       cAdmin.AppLog.Add("...Build_Excavations_Table()")
 
-      Dim s_Expression0 As String
+      Dim Shape As String
       Dim iexcv, k, j, i As Integer
       Dim dT_Integration As Double
 
@@ -1500,8 +1488,8 @@ Exit_Sub:
             dT_Integration = DataInfo(i).Time
             ' Integration without full stresses only refreshes IntgInfo with the excavation
             ' geometry. An empty result means the excavation is disabled and is skipped.
-            s_Expression0 = Integrate_Load_Excv(iexcv, i, False, 0)
-            If s_Expression0 <> "" Then
+            Shape = Integrate_Load_Excv(iexcv, i, False, 0)
+            If Shape <> "" Then
                'j is the T1 time coordinate
                For j = 1 To MeshInfo(0).T1
                   If MeshInfo(j).T1 >= dT_Integration Then
@@ -1509,8 +1497,8 @@ Exit_Sub:
                         Dim tCoord(2) As Integer
                         tCoord = xDeclare.cUser_Results.Get_Data_From_tCoordinates(k)
 
-                        Dim Join1 As Boolean
-                        Join1 = False
+                        Dim Inside As Boolean
+                        Inside = False
                         ' nXY selects the inside test. 0 means the entire site. 2 is treated as a
                         ' circle with its centre at point 1 and its radius in point 2's X. Any
                         ' other value is treated as a polygon with that many vertices. A return of
@@ -1519,14 +1507,11 @@ Exit_Sub:
 
                            Case 0 'Entire Site
 
-                              Join1 = True
+                              Inside = True
 
                            Case 2
 
-                              Dim ii As Integer
-                              ii = xDeclare.cMath.Check_XY_Inside_Circle(tCoord(1), tCoord(2), xDeclare.IntgInfo(0, 1).X, xDeclare.IntgInfo(0, 1).Y, xDeclare.IntgInfo(0, 2).X)
-
-                              If ii >= 0 Then Join1 = True
+                              If xDeclare.cMath.Check_XY_Inside_Circle(tCoord(1), tCoord(2), xDeclare.IntgInfo(0, 1).X, xDeclare.IntgInfo(0, 1).Y, xDeclare.IntgInfo(0, 2).X) >= 0 Then Inside = True
 
                            Case Else
                               Dim k1 As Integer
@@ -1538,13 +1523,10 @@ Exit_Sub:
                                  iX(i1) = xDeclare.IntgInfo(0, i1).X
                                  iY(i1) = xDeclare.IntgInfo(0, i1).Y
                               Next
-                              Dim m As Integer
-                              m = xDeclare.cMath.Check_XY_Inside_Polygon(tCoord(1), tCoord(2), iX, iY)
-
-                              If m >= 0 Then Join1 = True
+                              If xDeclare.cMath.Check_XY_Inside_Polygon(tCoord(1), tCoord(2), iX, iY) >= 0 Then Inside = True
                         End Select
 
-                        If Join1 = True Then
+                        If Inside = True Then
                            Dim iz As Integer
                            For iz = 1 To MeshInfo(0).Z
                               ' The excavation level is stored for every mesh depth of the point,
@@ -1631,8 +1613,8 @@ Exit_Sub:
       xDeclare.Progress(1).Process = "Soil Layers Stresses..."
 
       Dim i, j, iz, GroupID As Integer
-      Dim D1, D2, Thickness, Slope, Z, SigmaZ_Offset, SigmaZ_H, Z_u, dZ As Double
-      Dim K0 As Double
+      Dim D1, D2, Thickness, Slope, Z, SigmaZ_Offset, SigmaZ_H, Z_Bot, dZ As Double
+      Dim Z_Top As Double
       Dim Interpolate As Boolean
 
       ReDim Soil_Stress(MeshInfo(0).Z)
@@ -1676,8 +1658,8 @@ Exit_Sub:
                   Slope = 0
                End If
 
-               K0 = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
-               Z_u = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
+               Z_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
+               Z_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
                For iz = 1 To MeshInfo(0).Z
                   Z = MeshInfo(iz).Z / 100000
                   ' Example using the layer above with its top at 3, at depth 4: dZ is 1, the unit
@@ -1685,12 +1667,12 @@ Exit_Sub:
                   ' A depth equal to the top gives 0. A uniform layer adds dZ / Thickness of its
                   ' full weight.
                   Select Case Z
-                     Case Is <= K0 'z_above_top
+                     Case Is <= Z_Top 'z_above_top
                         SigmaZ_Offset = 0
-                     Case Is > Z_u   'z_below_bottom
+                     Case Is > Z_Bot   'z_below_bottom
                         SigmaZ_Offset = SigmaZ_H
                      Case Else   'Contained inside soil layer
-                        dZ = Z - K0
+                        dZ = Z - Z_Top
                         If Interpolate = True Then
                            D2 = D1 + dZ * Slope  'Unit weight at dZ depth
                            SigmaZ_Offset = (D1 + D2) * dZ / 2 * Gravity
@@ -1741,10 +1723,10 @@ Exit_Sub:
       xDeclare.Progress(1).Process = "Soil Layers Stresses..."
 
       Dim iz, GroupID, i As Integer
-      Dim Z, Z_K0, Z_u As Double
-      Dim PCF_both_constant, OCF_both_constant, PCF_slope, OCF_slope As Double
+      Dim Z, Z_Top, Z_Bot As Double
+      Dim PCF_Top, OCF_Top, PCF_Bot, OCF_Bot As Double
       Dim PCF_Rate, OCF_Rate As Double
-      Dim D2 As Double
+      Dim Thickness As Double
       Dim Inclusion_flag, Use_OCF, Use_PreCF, Interpolate As Boolean
 
       ReDim Pre_Consolidation_Factors(1, MeshInfo(0).Z)
@@ -1753,8 +1735,8 @@ Exit_Sub:
          If DataInfo(i).Type = kgrp_Layer Then
             Cancel = frmProgress.Update_Progress(True)
             GroupID = DataInfo(i).GroupID
-            D2 = CDbl(xDeclare.cVariables.Get_Base_Variable(203, GroupID, 0, 1))
-            If D2 >= 0 Then  'Soil layer has a real thickness
+            Thickness = CDbl(xDeclare.cVariables.Get_Base_Variable(203, GroupID, 0, 1))
+            If Thickness >= 0 Then  'Soil layer has a real thickness
                Inclusion_flag = False
                Dim PreC_selectFlag As String = xDeclare.cVariables.Get_Base_Variable(704, GroupID, 0, 1)
                ' Only the exact text "Use overconsolidation ratio, OCR" selects the multiplier;
@@ -1775,50 +1757,50 @@ Exit_Sub:
 
                'Read input pre-consolidation/over-consolidation ratios
                If Use_PreCF = True Then
-                  PCF_both_constant = CDbl(xDeclare.cVariables.Get_Base_Variable(705, GroupID, 0, 1))
+                  PCF_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(705, GroupID, 0, 1))
                   If Interpolate = True Then
-                     PCF_slope = CDbl(xDeclare.cVariables.Get_Base_Variable(706, GroupID, 0, 1))
+                     PCF_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(706, GroupID, 0, 1))
                      ' The rate is per unit of depth. For example, a first value of 2.0, a second
                      ' of 1.5 and thickness 5 give -0.1, so 2 below the top the factor is 1.8.
-                     PCF_Rate = (PCF_slope - PCF_both_constant) / D2
+                     PCF_Rate = (PCF_Bot - PCF_Top) / Thickness
                   Else
-                     PCF_slope = PCF_both_constant
+                     PCF_Bot = PCF_Top
                      PCF_Rate = 0
                   End If
                   'Declare Inclusion_flag true if the pre-consolidation factor is larger than 1.
-                  If PCF_both_constant > 1 Then Inclusion_flag = True
-                  If PCF_slope > 1 Then Inclusion_flag = True
+                  If PCF_Top > 1 Then Inclusion_flag = True
+                  If PCF_Bot > 1 Then Inclusion_flag = True
                Else
-                  PCF_both_constant = 1
-                  PCF_slope = 1
+                  PCF_Top = 1
+                  PCF_Bot = 1
                End If
                If Use_OCF = True Then
-                  OCF_both_constant = CDbl(xDeclare.cVariables.Get_Base_Variable(707, GroupID, 0, 1))
+                  OCF_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(707, GroupID, 0, 1))
                   If Interpolate = True Then
-                     OCF_slope = CDbl(xDeclare.cVariables.Get_Base_Variable(708, GroupID, 0, 1))
-                     OCF_Rate = (OCF_slope - OCF_both_constant) / D2
+                     OCF_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(708, GroupID, 0, 1))
+                     OCF_Rate = (OCF_Bot - OCF_Top) / Thickness
                   Else
-                     OCF_slope = OCF_both_constant
+                     OCF_Bot = OCF_Top
                      OCF_Rate = 0
                   End If
                   'Turn on Inclusion flag if over-consolidation factor > 0
-                  If OCF_both_constant > 0 Then Inclusion_flag = True
-                  If OCF_slope > 0 Then Inclusion_flag = True
+                  If OCF_Top > 0 Then Inclusion_flag = True
+                  If OCF_Bot > 0 Then Inclusion_flag = True
                Else
-                  OCF_both_constant = 0
-                  OCF_slope = 0
+                  OCF_Top = 0
+                  OCF_Bot = 0
                End If
 
-               Z_K0 = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
-               Z_u = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
+               Z_Top = CDbl(xDeclare.cVariables.Get_Base_Variable(204, GroupID, 0, 1))          'Depth of layer top
+               Z_Bot = CDbl(xDeclare.cVariables.Get_Base_Variable(205, GroupID, 0, 1))         'Depth of layer bottom
                ' Moving a nonzero top down by one depth unit leaves the top depth itself to the
                ' layer above. This matches how ZLID assigns boundary depths.
-               If Z_K0 <> 0 Then Z_K0 += 0.00001 'Add 10-mu to avoid Z = K0 conflict
+               If Z_Top <> 0 Then Z_Top += 0.00001 'Add 10-mu to avoid Z = Z_Top conflict
                For iz = 1 To MeshInfo(0).Z
                   Z = MeshInfo(iz).Z / 100000
                   Select Case Z
-                     Case Is < Z_K0 'z_above_top
-                     Case Is > Z_u   'z_below_bottom
+                     Case Is < Z_Top 'z_above_top
+                     Case Is > Z_Bot   'z_below_bottom
                         ' Depths are ascending, so the first depth below the bottom ends this
                         ' layer's scan.
                         Exit For
@@ -1828,13 +1810,13 @@ Exit_Sub:
                            Pre_Consolidation_Factors(1, iz) = 0
                         Else
                            'Get distance from the top of the layer
-                           Dim dZ As Double = Z - Z_K0
+                           Dim dZ As Double = Z - Z_Top
                            If Use_PreCF = True Then
                               Pre_Consolidation_Factors(1, iz) = 0
-                              Pre_Consolidation_Factors(0, iz) = dZ * PCF_Rate + PCF_both_constant
+                              Pre_Consolidation_Factors(0, iz) = dZ * PCF_Rate + PCF_Top
                            Else
                               Pre_Consolidation_Factors(0, iz) = 1
-                              Pre_Consolidation_Factors(1, iz) = dZ * OCF_Rate + OCF_both_constant
+                              Pre_Consolidation_Factors(1, iz) = dZ * OCF_Rate + OCF_Top
                            End If
                         End If
                   End Select
@@ -2017,11 +1999,11 @@ Exit_Sub:
                nLoadT = CInt(DataInfo(i).Time)
                If nLoadT <= MeshInfo(k).T1 Then
                   'Function accepts ID and returns SHAPE
-                  Dim Class_Label As String
+                  Dim Shape As String
                   ' Full integration receives the T1 index k, so Integrate_Load_Excv can read
                   ' PoreT(k) and Soil_Stress at the excavation level to set the unloading stress.
-                  Class_Label = Integrate_Load_Excv(GroupID, i, True, k)
-                  If Class_Label <> "" Then
+                  Shape = Integrate_Load_Excv(GroupID, i, True, k)
+                  If Shape <> "" Then
                      Cancel = frmProgress.Update_Progress(False)
                      ReDim xDeclare.CalculationInfo(1)
                      xDeclare.CalculationInfo(1).MeshT = MeshInfo(k).T1
@@ -2113,9 +2095,9 @@ Exit_Sub:
             Cancel = frmProgress.Update_Progress(False)
             GroupID = DataInfo(i).GroupID
             'Function accepts ID and returns SHAPE
-            Dim Class_Label As String
-            Class_Label = Integrate_Load_Excv(GroupID, i, True, 0)
-            If Class_Label <> "" Then
+            Dim Shape As String
+            Shape = Integrate_Load_Excv(GroupID, i, True, 0)
+            If Shape <> "" Then
                ReDim xDeclare.CalculationInfo(1)
                xDeclare.CalculationInfo(1).CalcID = 103
                xDeclare.CalculationInfo(1).GroupID = GroupID
@@ -2194,12 +2176,12 @@ Exit_Sub:
       frmProgress.Reset_Progress()
 
       Dim t, Z, k1, zm As Integer
-      Dim Flag_Max As Integer = 0
-      Dim Sum_All(3) As Double
+      Dim nRows As Integer = 0
+      Dim Effective_Stress(3) As Double
       Dim Pre_Cons_State(3) As Double
-      Dim I1, P, Pro, Flag, Flag_CurrentGroupID As Integer
-      Dim Flag_Crack, Flag_Crack_Flag As Boolean
-      Dim pV(), pW(), Pore_Stress(), Load_Stress(), Sum_Load(), Result() As Double
+      Dim Row_GroupID, P, Row_T, Excv_Level As Integer
+      Dim Below_Excv, In_Footprint As Boolean
+      Dim pV(), pW(), Pore_Stress(), Load_Stress(), Excv_Stress(), Total_Stress() As Double
 
       ReDim xDeclare.CalculationInfo(1)
       For i = 1 To XYID_Count
@@ -2213,7 +2195,7 @@ Exit_Sub:
             xDeclare.CalculationInfo(1).GroupID = MeshInfo(Z).ZLID
             xDeclare.CalculationInfo(1).MeshZ = MeshInfo(Z).Z
             'Get length of array
-            Flag_Max = xDeclare.cUser_Results.Get_Stresses_From_tResults(i, MeshInfo(Z).Z)
+            nRows = xDeclare.cUser_Results.Get_Stresses_From_tResults(i, MeshInfo(Z).Z)
             ' Pre_Cons carries each method's preconsolidation stress from one T1 time to the next
             ' at this depth. It starts over at every depth.
             Dim Pre_Cons() As Double = {0, 0, 0, 0}
@@ -2221,32 +2203,31 @@ Exit_Sub:
             For t = 1 To MeshInfo(0).T1
                Cancel = frmProgress.Update_Progress(False)
                xDeclare.CalculationInfo(1).MeshT = MeshInfo(t).T1
-               Flag_Crack = False
-               ' Flag is the excavation level in force at this point and time; a value of 0 or
+               Below_Excv = False
+               ' Excv_Level is the excavation level in force at this point and time; a value of 0 or
                ' less means no excavation.
-               Flag = xDeclare.cUser_Results.Get_Data_From_tExcavations(i, MeshInfo(Z).Z, MeshInfo(t).T1)
+               Excv_Level = xDeclare.cUser_Results.Get_Data_From_tExcavations(i, MeshInfo(Z).Z, MeshInfo(t).T1)
 
                'Check if point is below an excavation
-               If Flag > 0 Then Flag_Crack = True
+               If Excv_Level > 0 Then Below_Excv = True
 
-               ReDim Result(3)
+               ReDim Total_Stress(3)
                xDeclare.CalculationInfo(1).CalcID = 200
                ReDim pV(0), Pore_Stress(0)
-               ReDim Load_Stress(3), Sum_Load(3)
+               ReDim Load_Stress(3), Excv_Stress(3)
                Cancel = frmProgress.Update_Progress(False)
 
                'DETERMINE TOTAL STRESS AT ELEMENT: STRESS FROM LOADS AND PORE PRESSURES
-               For k1 = 1 To Flag_Max
+               For k1 = 1 To nRows
                   P = xDeclare.ResultsInfo(k1).MethodID 'Method of analysis
-                  Pro = xDeclare.ResultsInfo(k1).MeshT
-                  I1 = xDeclare.ResultsInfo(k1).GroupID
-                  Flag_CurrentGroupID = xDeclare.ResultsInfo(k1).MeshT
+                  Row_T = xDeclare.ResultsInfo(k1).MeshT
+                  Row_GroupID = xDeclare.ResultsInfo(k1).GroupID
 
                   Select Case xDeclare.ResultsInfo(k1).CalcID
                      ' Soil stress at or above the excavation level is removed.
                      Case 101 'Soil stress
                         pV(0) = xDeclare.ResultsInfo(k1).Value
-                        If MeshInfo(Z).Z <= Flag Then
+                        If MeshInfo(Z).Z <= Excv_Level Then
                            pV(0) = 0
                         End If
 
@@ -2254,15 +2235,15 @@ Exit_Sub:
                      ' only below the excavation level, or at that level when the plan point lies
                      ' in the load's footprint.
                      Case 103 'Load
-                        If MeshInfo(t).T1 >= Pro Then
-                           If Flag_Crack = False Then
+                        If MeshInfo(t).T1 >= Row_T Then
+                           If Below_Excv = False Then
                               Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
                            Else
-                              If MeshInfo(Z).Z >= Flag Then
-                                 If MeshInfo(Z).Z = Flag Then
+                              If MeshInfo(Z).Z >= Excv_Level Then
+                                 If MeshInfo(Z).Z = Excv_Level Then
                                     'Soil interface with footprint element
-                                    Flag_Crack_Flag = xDeclare.cUser_Results.Get_Data_From_tFootprint(I1, i)
-                                    If Flag_Crack_Flag = True Then Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
+                                    In_Footprint = xDeclare.cUser_Results.Get_Data_From_tFootprint(Row_GroupID, i)
+                                    If In_Footprint = True Then Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
                                  Else
                                     'Soil below the footprint level
                                     Load_Stress(P) += xDeclare.ResultsInfo(k1).Value
@@ -2274,9 +2255,9 @@ Exit_Sub:
                      ' Excavation stresses are stored per T1 time, so only the rows of the current
                      ' time are added. At or above the excavation level the sum is cleared.
                      Case 104 'Excavation
-                        If MeshInfo(t).T1 = Flag_CurrentGroupID Then
-                           Sum_Load(P) += xDeclare.ResultsInfo(k1).Value
-                           If MeshInfo(Z).Z <= Flag Then Sum_Load(P) = 0
+                        If MeshInfo(t).T1 = Row_T Then
+                           Excv_Stress(P) += xDeclare.ResultsInfo(k1).Value
+                           If MeshInfo(Z).Z <= Excv_Level Then Excv_Stress(P) = 0
                         End If
 
                   End Select
@@ -2286,10 +2267,10 @@ Exit_Sub:
 
                ' The depth passed to the pore lookup is the point's own depth only when it lies at
                ' or above an excavation level; otherwise 0 is passed.
-               If Flag <= 0 Then
+               If Excv_Level <= 0 Then
                   Pore_Stress(0) = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(t), 0)
                Else
-                  If MeshInfo(Z).Z <= Flag Then
+                  If MeshInfo(Z).Z <= Excv_Level Then
                      Pore_Stress(0) = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(t), MeshInfo(Z).Z)
                   Else
                      Pore_Stress(0) = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(t), 0)
@@ -2299,10 +2280,10 @@ Exit_Sub:
                   Cancel = frmProgress.Update_Progress(False)
                   ' Total stress per method is soil plus pore plus load plus excavation stress.
                   ' For example, soil 100, pore 0, load 20 and excavation -30 give 90.
-                  Result(zm) = pV(0) + Pore_Stress(0) + Load_Stress(zm) + Sum_Load(zm)
-                  If Result(zm) <> 0 Then
+                  Total_Stress(zm) = pV(0) + Pore_Stress(0) + Load_Stress(zm) + Excv_Stress(zm)
+                  If Total_Stress(zm) <> 0 Then
                      xDeclare.CalculationInfo(1).MethodID = zm
-                     xDeclare.CalculationInfo(1).Value = Result(zm)
+                     xDeclare.CalculationInfo(1).Value = Total_Stress(zm)
                      xDeclare.cUser_Results.Set_Data_To_tResults(1)
                   End If
                Next zm
@@ -2314,7 +2295,7 @@ Exit_Sub:
                xDeclare.CalculationInfo(1).MethodID = 123
 
                'Extract pore pressure per layer (with GroupID)
-               For k1 = 1 To Flag_Max
+               For k1 = 1 To nRows
                   If xDeclare.ResultsInfo(k1).CalcID = 102 Then
                      If xDeclare.ResultsInfo(k1).GroupID = PoreT(t) Then
                         pW(0) = xDeclare.ResultsInfo(k1).Value
@@ -2334,11 +2315,11 @@ Exit_Sub:
                   Cancel = frmProgress.Update_Progress(False)
                   ' For example, a total of 90 with a pore value of 29.43 gives an effective
                   ' stress of 60.57.
-                  Sum_All(zm) = Result(zm) - pW(0)  'Effective stress
+                  Effective_Stress(zm) = Total_Stress(zm) - pW(0)  'Effective stress
 
-                  If Sum_All(zm) <> 0 Then
+                  If Effective_Stress(zm) <> 0 Then
                      xDeclare.CalculationInfo(1).MethodID = zm
-                     xDeclare.CalculationInfo(1).Value = Sum_All(zm)
+                     xDeclare.CalculationInfo(1).Value = Effective_Stress(zm)
                      xDeclare.cUser_Results.Set_Data_To_tResults(1)
                   End If
 
@@ -2356,12 +2337,12 @@ Exit_Sub:
                   ' keeps the highest value reached.
                   If t = 1 Then
                      'Pre-consolidation stress as effective stress multiplied by Pre_Consolidation_Factor
-                     Pre_Cons_State(zm) = Sum_All(zm) * Pre_Consolidation_Factors(0, Z) + Pre_Consolidation_Factors(1, Z)
+                     Pre_Cons_State(zm) = Effective_Stress(zm) * Pre_Consolidation_Factors(0, Z) + Pre_Consolidation_Factors(1, Z)
                   Else
                      Pre_Cons_State(zm) = Pre_Cons(zm)
 
                      'Pre-consolidation stress is never lower than the effective stress
-                     If Pre_Cons_State(zm) < Sum_All(zm) Then Pre_Cons_State(zm) = Sum_All(zm)
+                     If Pre_Cons_State(zm) < Effective_Stress(zm) Then Pre_Cons_State(zm) = Effective_Stress(zm)
 
                   End If
 
@@ -2369,7 +2350,7 @@ Exit_Sub:
 
                   ' Stored only when above the effective stress. Compute_Settlements replaces a
                   ' missing 203 row by the starting effective stress.
-                  If Pre_Cons_State(zm) > Sum_All(zm) Then
+                  If Pre_Cons_State(zm) > Effective_Stress(zm) Then
                      xDeclare.CalculationInfo(1).MethodID = zm
                      xDeclare.CalculationInfo(1).Value = Pre_Cons_State(zm)
                      xDeclare.cUser_Results.Set_Data_To_tResults(1)
@@ -2414,19 +2395,17 @@ Exit_Sub:
       xDeclare.Progress(1).Maximum = nTotalTime
       frmProgress.Reset_Progress()
 
-      Dim jj1 As Boolean = True
-      Dim Load_Program As String
-      Load_Program = xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1)
+      Dim Limit_Ss As Boolean = True
       ' When this setting is "No", the third component is not capped by the second component
       ' accumulated at the same element.
-      If Load_Program = "No" Then jj1 = False
+      If xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1) = "No" Then Limit_Ss = False
 
-      Dim nn1 As Integer = 0
+      Dim nRows As Integer = 0
 
       ReDim xDeclare.CalculationInfo(1) 'Clear storage array
 
-      Dim t, Z, Z1, k1, p, B, Pro, nMZ As Integer
-      Dim dz, the_Layer, Z1_Avg, Depth, Method, Pro1, CalcID As Integer
+      Dim t, Z, Z1, k1, p, B, nMZ As Integer
+      Dim dz, the_Layer, Z1_Avg, Depth, Method, Row_T, CalcID As Integer
       Dim STH, SP, SP1, z_max As Double
       Dim myS() As Double
 
@@ -2456,13 +2435,13 @@ Exit_Sub:
                ' Rows at the earlier time give the starting effective stress (202) and the
                ' preconsolidation stress (203). 202 rows at the later time give the end stress.
                ' Missing rows leave 0.
-               nn1 = xDeclare.cUser_Results.Get_Effective_Stresses_From_tResults(i, MeshInfo(t - 1).T1, MeshInfo(t).T1, MeshInfo(Z).Z)
-               For k1 = 1 To nn1
+               nRows = xDeclare.cUser_Results.Get_Effective_Stresses_From_tResults(i, MeshInfo(t - 1).T1, MeshInfo(t).T1, MeshInfo(Z).Z)
+               For k1 = 1 To nRows
                   Method = xDeclare.ResultsInfo(k1).MethodID
-                  Pro1 = xDeclare.ResultsInfo(k1).MeshT
+                  Row_T = xDeclare.ResultsInfo(k1).MeshT
                   CalcID = xDeclare.ResultsInfo(k1).CalcID
 
-                  If Pro1 = MeshInfo(t - 1).T1 Then
+                  If Row_T = MeshInfo(t - 1).T1 Then
                      If CalcID = 202 Then sigZt_lL(Method, Z) = xDeclare.ResultsInfo(k1).Value
                      If CalcID = 203 Then sigmaZ_o(Method, Z) = xDeclare.ResultsInfo(k1).Value
                   ElseIf CalcID = 202 Then
@@ -2526,7 +2505,7 @@ Exit_Sub:
                   ' With the cap on, the third component never exceeds the second component
                   ' accumulated at this element over all intervals so far, and is never negative.
                   ' For example, an accumulated 0.02 clips a third component of 0.03 to 0.02.
-                  If jj1 = True Then
+                  If Limit_Ss = True Then
                      temp_Set(p, Z) += myS(2)
                      If myS(3) > temp_Set(p, Z) Then myS(3) = temp_Set(p, Z)
                      If myS(3) < 0 Then myS(3) = 0
@@ -2603,9 +2582,9 @@ Exit_Sub:
             Depth = xDeclare.cUser_Results.Get_Data_From_tExcavations(i, MeshInfo(Z).Z, 3650001)
             If MeshInfo(Z1).Z <= Depth Then
                For p = M1 To M2
-                  For Pro = 1 To 4
-                     Settlement(p, Pro, Z) = 0
-                  Next Pro
+                  For B = 1 To 4
+                     Settlement(p, B, Z) = 0
+                  Next B
                   Settlement_Total(p, Z) = Settlement_Total(p, Z1)
                Next p
 
@@ -2819,19 +2798,19 @@ Exit_Sub:
       xDeclare.Progress(1).Maximum = nTotalTime
       frmProgress.Reset_Progress()
 
-      Dim Hdrain, Hverti As Double
-      Hdrain = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1))
-      Hverti = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1))
+      Dim Drain_Diam, Drain_Zone As Double
+      Drain_Diam = CDbl(xDeclare.cVariables.Get_Base_Variable(141, 110, 0, 1))
+      Drain_Zone = CDbl(xDeclare.cVariables.Get_Base_Variable(142, 110, 0, 1))
       ' Values of 0 or less fall back to 1, so the logarithm and the division in the horizontal
       ' drainage formula stay defined.
-      If Hdrain <= 0 Then Hdrain = 1
-      If Hverti <= 0 Then Hverti = 1
+      If Drain_Diam <= 0 Then Drain_Diam = 1
+      If Drain_Zone <= 0 Then Drain_Zone = 1
       Dim Tlaps As String = xDeclare.cVariables.Get_Base_Variable(143, 110, 0, 1)
 
-      Dim Tlaps_Temp As Double = xDeclare.cVariables.yPeriod_To_Numerical(Tlaps)
+      Dim Tlaps_Time As Double = xDeclare.cVariables.yPeriod_To_Numerical(Tlaps)
 
-      Dim jjj As Boolean = True
-      If xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1) = "No" Then jjj = False
+      Dim Limit_Ss As Boolean = True
+      If xDeclare.cVariables.Get_Base_Variable(132, 110, 0, 1) = "No" Then Limit_Ss = False
 
       'Read layer parameters
       Dim j1, GroupID, Drain_Sides As Integer
@@ -2845,7 +2824,7 @@ Exit_Sub:
             If xDeclare.cVariables.Get_Base_Variable(751, GroupID, 0, 1) = "Double" Then Drain_Sides = 2
             ' The drainage path is the full thickness, or half of it for double drainage, squared.
             ' A thickness of 4 with double drainage gives 4.
-            Drain_Path_Sq(j1) = (CDbl(xDeclare.LayerInfo(j1).Thickness) / Drain_Sides) ^ 2
+            Drain_Path_Sq(j1) = (xDeclare.LayerInfo(j1).Thickness / Drain_Sides) ^ 2
             Cv(j1) = CDbl(xDeclare.cVariables.Get_Base_Variable(752, GroupID, 0, 1))
             Cv_Factor(j1) = CDbl(xDeclare.cVariables.Get_Base_Variable(756, GroupID, 0, 1))
             Ch(j1) = CDbl(xDeclare.cVariables.Get_Base_Variable(762, GroupID, 0, 1))
@@ -2873,7 +2852,7 @@ Exit_Sub:
       ReDim xDeclare.CalculationInfo(1)
       xDeclare.CalculationInfo(1).MeshZ = 0
 
-      Dim i, nT1, nT2, n, ms, k1, T1_ID, ord1, ordt, mst, tm, Pro As Integer
+      Dim i, nT1, nT2, n, ms, k1, T1_ID, Method, Elapsed_T, mst, tm, Pro As Integer
       Dim Time_Factor, Uv, Uh, Time_After_Drains, Drain_Time, Ch_Term, Drain_Factor, Exponent, U As Double
       Dim Creep_Factor, Creep_Final, Creep_Strain As Double
       Dim Creep_Time As Integer
@@ -2899,11 +2878,11 @@ Exit_Sub:
                   ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 313, n, MeshInfo(T1_ID).T1)
                   For k1 = 1 To ms
                      If xDeclare.ResultsInfo(k1).Value <> 0 Then
-                        ord1 = xDeclare.ResultsInfo(k1).MethodID
+                        Method = xDeclare.ResultsInfo(k1).MethodID
                         For mst = 1 To MeshInfo(0).T2
-                           ordt = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
-                           If ordt >= 0 Then
-                              Immediate_T(j1, mst, ord1) += xDeclare.ResultsInfo(k1).Value
+                           Elapsed_T = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
+                           If Elapsed_T >= 0 Then
+                              Immediate_T(j1, mst, Method) += xDeclare.ResultsInfo(k1).Value
                            End If
                         Next mst
                      End If
@@ -2944,14 +2923,14 @@ Exit_Sub:
                   ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 314, n, MeshInfo(T1_ID).T1)
                   For k1 = 1 To ms
                      If xDeclare.ResultsInfo(k1).Value <> 0 Then
-                        ord1 = xDeclare.ResultsInfo(k1).MethodID
+                        Method = xDeclare.ResultsInfo(k1).MethodID
                         For mst = 1 To MeshInfo(0).T2
                            Uv = 0
                            Uh = 0
-                           ordt = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
-                           If ordt > 0 Then
+                           Elapsed_T = MeshInfo(mst).T2 - MeshInfo(T1_ID).T1
+                           If Elapsed_T > 0 Then
                               'Vertical drainage
-                              Time_Factor = Cv(j1) * ordt / Drain_Path_Sq(j1) * 864 / 1000000.0
+                              Time_Factor = Cv(j1) * Elapsed_T / Drain_Path_Sq(j1) * 864 / 1000000.0
                               If xDeclare.ResultsInfo(k1).Value < 0 Then Time_Factor *= Cv_Factor(j1)
                               If Time_Factor < 0.28275 Then
                                  Uv = Math.Sqrt(4 * Time_Factor / Math.PI)
@@ -2966,10 +2945,10 @@ Exit_Sub:
                               If Uv < 0 Then Uv = 0
 
                               'Horizontal drainage after installation of vertical drains
-                              Time_After_Drains = MeshInfo(mst).T2 - Tlaps_Temp
+                              Time_After_Drains = MeshInfo(mst).T2 - Tlaps_Time
                               If Time_After_Drains >= 0 Then
                                  Drain_Time = Time_After_Drains
-                                 If Drain_Time > ordt Then Drain_Time = ordt
+                                 If Drain_Time > Elapsed_T Then Drain_Time = Elapsed_T
                                  Ch_Term = -8 * Ch(j1) * Drain_Time
                                  If xDeclare.ResultsInfo(k1).Value < 0 Then Ch_Term *= Ch_Factor(j1)
                                  ' Drain_Factor is the second drain value squared times (ln(second
@@ -2977,7 +2956,7 @@ Exit_Sub:
                                  ' keeps this ratio at 2.117 or more, where ln is at least 0.75,
                                  ' so the factor is not negative. For example, 1.5 and 0.1 give
                                  ' 2.25 * 1.958 = 4.41.
-                                 Drain_Factor = Hverti ^ 2 * (Math.Log(Hverti / Hdrain) - 0.75)
+                                 Drain_Factor = Drain_Zone ^ 2 * (Math.Log(Drain_Zone / Drain_Diam) - 0.75)
                                  Uh = 1 - Math.Exp(Ch_Term * 86400 / 100 / Drain_Factor)
                                  If Uh < 0 Then Uh = 0
                               End If
@@ -3000,7 +2979,7 @@ Exit_Sub:
                               If U < Uh Then U = Uh
                               ' A degree of 0.6 on an amount of 0.05 adds 0.03 at that T2 time. T2
                               ' times at or before the computation time add nothing.
-                              Consolidation_T(j1, mst, ord1) += U * xDeclare.ResultsInfo(k1).Value
+                              Consolidation_T(j1, mst, Method) += U * xDeclare.ResultsInfo(k1).Value
                            End If
                         Next mst
                      End If
@@ -3041,13 +3020,13 @@ Exit_Sub:
                ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 320, n, 3650001)
                For k1 = 1 To ms
                   If xDeclare.ResultsInfo(k1).Value <> 0 Then
-                     ord1 = xDeclare.ResultsInfo(k1).MethodID
+                     Method = xDeclare.ResultsInfo(k1).MethodID
                      ' With the setting on, Creep_Factor scales the log-time curve so that it
                      ' equals the stored amount at t_End. For example, C_Alpha 0.02, 1 + e of 1.8,
                      ' t_Start 0, t_End 1000 and t_Ref 10 give a strain of 0.02 / 1.8 * 2 = 0.0222
                      ' times Layer_Thickness. A stored amount half of that gives a factor of 0.5.
                      Creep_Factor = 1
-                     If jjj Then
+                     If Limit_Ss Then
                         Creep_Time = t_End(j1) - t_Start(j1)
                         If Creep_Time > t_Ref(j1) Then
                            Creep_Final = 0
@@ -3063,9 +3042,9 @@ Exit_Sub:
                         If Creep_Time > t_Ref(j1) Then
                            Creep_Strain = C_Alpha(j1) / One_Plus_e(j1) * Math.Log10(Creep_Time / t_Ref(j1))
                            Creep_Strain *= Creep_Factor
-                           Creep_T(j1, tm, ord1) = Creep_Strain * Layer_Thickness(j1)
-                           If jjj AndAlso Creep_T(j1, tm, ord1) > Consolidation_T(j1, tm, ord1) Then
-                              Creep_T(j1, tm, ord1) = Consolidation_T(j1, tm, ord1)
+                           Creep_T(j1, tm, Method) = Creep_Strain * Layer_Thickness(j1)
+                           If Limit_Ss AndAlso Creep_T(j1, tm, Method) > Consolidation_T(j1, tm, Method) Then
+                              Creep_T(j1, tm, Method) = Consolidation_T(j1, tm, Method)
                            End If
                         End If
                      Next tm
@@ -3138,8 +3117,8 @@ Exit_Sub:
                   ms = xDeclare.cUser_Results.Get_Layer_Compression_From_tResults(i, 314, n, MeshInfo(T1_ID).T1)
                   For k1 = 1 To ms
                      If xDeclare.ResultsInfo(k1).Value > 0 Then
-                        ord1 = xDeclare.ResultsInfo(k1).MethodID
-                        Consolidation_Final(j1, ord1) += xDeclare.ResultsInfo(k1).Value
+                        Method = xDeclare.ResultsInfo(k1).MethodID
+                        Consolidation_Final(j1, Method) += xDeclare.ResultsInfo(k1).Value
                      End If
                   Next k1
                Next T1_ID
@@ -3185,38 +3164,38 @@ Exit_Sub:
    ''' or its state text is neither value. Callers read IntgInfo immediately afterwards, because the
    ''' next call replaces it.
    ''' </summary>
-   Private Function Integrate_Load_Excv(ByVal GroupID As Integer, ByVal DataInfoID As Integer, ByVal Full_Intg As Boolean, Optional ByVal Period As Integer = 0) As String
+   Private Function Integrate_Load_Excv(ByVal GroupID As Integer, ByVal DataInfoID As Integer, ByVal Full_Intg As Boolean, Optional ByVal T1_ID As Integer = 0) As String
       'Purpose: Return information pertaining to SURFACE load or excavation
 
-      Dim Type As String
+      Dim Status As String
       Dim Shape As String = ""
       Integrate_Load_Excv = ""
 
       Dim Active As Boolean
-      Dim Child_T As Integer
-      Dim Strength, Strength_ As String
-      Dim Depth_ As Integer
+      Dim Shape_VarID As Integer
+      Dim Strength, Item_Name As String
+      Dim Depth As Integer
 
-      Type = xDeclare.cVariables.Get_Base_Variable(605, GroupID, 0, 1)
-      Select Case Type
-         Case "Disable"
+      Status = xDeclare.cVariables.Get_Base_Variable(605, GroupID, 0, 1)
+      Select Case Status
+         Case kDisable
             Exit Function
          Case kEnable
-            Child_T = 0
+            Shape_VarID = 0
             Active = True
-            Strength_ = ""
-            ' DataInfo type 3 (excavation) or 4 (load) selects the shape variable and the level,
+            Item_Name = ""
+            ' DataInfo type kgrp_Excv or kgrp_Load selects the shape variable and the level,
             ' which is scaled by 100000 like mesh depths. Any other type leaves Active False and
             ' returns an empty shape.
             Select Case DataInfo(DataInfoID).Type
-               Case 3
-                  Child_T = 606
-                  Depth_ = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(622, GroupID, 0, 1)) * 100000)
-                  Strength_ = xDeclare.cVariables.Get_Base_Variable(601, GroupID, 0, 1)
-               Case 4
-                  Child_T = 607
-                  Depth_ = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(623, GroupID, 0, 1)) * 100000)
-                  Strength_ = xDeclare.cVariables.Get_Base_Variable(602, GroupID, 0, 1)
+               Case kgrp_Excv
+                  Shape_VarID = 606
+                  Depth = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(622, GroupID, 0, 1)) * 100000)
+                  Item_Name = xDeclare.cVariables.Get_Base_Variable(601, GroupID, 0, 1)
+               Case kgrp_Load
+                  Shape_VarID = 607
+                  Depth = CInt(CDbl(xDeclare.cVariables.Get_Base_Variable(623, GroupID, 0, 1)) * 100000)
+                  Item_Name = xDeclare.cVariables.Get_Base_Variable(602, GroupID, 0, 1)
                Case Else
                   Active = False
             End Select
@@ -3227,19 +3206,17 @@ Exit_Sub:
             ' then negated. For example, soil stress 90 and pore 40 at depth 3, with hydrostatic
             ' 29.43, give -(90 - 29.43) = -60.57. Strength is set only when the level matches a
             ' mesh depth exactly.
-            If Active And Child_T = 606 Then
+            If Active And Shape_VarID = 606 Then
                If Full_Intg = True Then
-                  Dim i2, iz As Integer
-                  Dim u, s, T As Double
-                  i2 = Period
+                  Dim iz As Integer
+                  Dim u, s As Double
                   'Find Z slice at the excavation depth to compute the stress removed
                   For iz = 1 To MeshInfo(0).Z
-                     If MeshInfo(iz).Z = Depth_ Then
-                        u = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(i2), MeshInfo(iz).Z)
+                     If MeshInfo(iz).Z = Depth Then
+                        u = xDeclare.cUser_Results.Get_Pore_From_tResults(PoreT(T1_ID), MeshInfo(iz).Z)
                         s = MeshInfo(iz).Z * Water_Density * Gravity / 100000
                         If u > s Then u = s
-                        T = Soil_Stress(iz)
-                        s = T - u
+                        s = Soil_Stress(iz) - u
                         If s < 0 Then s = 0
                         s = -s
                         Strength = CStr(s)
@@ -3251,29 +3228,28 @@ Exit_Sub:
 
             If Active = True Then
                GroupID = DataInfo(DataInfoID).GroupID
-               ' Entire Site returns no value into T1. Any unknown shape name resizes IntgInfo to
-               ' indices (0..1, 0..4), which clears it, and the name is still returned.
-               Shape = xDeclare.cVariables.Get_Base_Variable(Child_T, GroupID, 0, 1)
-               Dim T1 As Double
+               ' Any unknown shape name resizes IntgInfo to indices (0..1, 0..4), which clears it,
+               ' and the name is still returned.
+               Shape = xDeclare.cVariables.Get_Base_Variable(Shape_VarID, GroupID, 0, 1)
                Select Case Shape
                   Case "Point"
-                     T1 = xDeclare.cMath.Integrate_Point(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Point(GroupID, Depth, Full_Intg)
                   Case "Line"
-                     T1 = xDeclare.cMath.Integrate_Line(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Line(GroupID, Depth, Full_Intg)
                   Case "Rectangle"
-                     T1 = xDeclare.cMath.Integrate_Rectangle(GroupID, Depth_, Strength, Full_Intg)
+                     xDeclare.cMath.Integrate_Rectangle(GroupID, Depth, Strength, Full_Intg)
                   Case "Triangle"
-                     T1 = xDeclare.cMath.Integrate_Polygon(GroupID, Depth_, Strength, Full_Intg, 3)
+                     xDeclare.cMath.Integrate_Polygon(GroupID, Depth, Strength, Full_Intg, 3)
                   Case "Circle"
-                     T1 = xDeclare.cMath.Integrate_Circle(GroupID, Depth_, Strength, Full_Intg)
+                     xDeclare.cMath.Integrate_Circle(GroupID, Depth, Strength, Full_Intg)
                   Case "Polygon"
-                     T1 = xDeclare.cMath.Integrate_Polygon(GroupID, Depth_, Strength, Full_Intg, 4)
+                     xDeclare.cMath.Integrate_Polygon(GroupID, Depth, Strength, Full_Intg, 4)
                   Case "Embankment - Symmetrical"
-                     T1 = xDeclare.cMath.Integrate_Embankment_Full(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Embankment_Full(GroupID, Depth, Full_Intg)
                   Case "Embankment - Half"
-                     T1 = xDeclare.cMath.Integrate_Embankment_Half(GroupID, Depth_, Full_Intg)
+                     xDeclare.cMath.Integrate_Embankment_Half(GroupID, Depth, Full_Intg)
                   Case "Entire Site"
-                     xDeclare.cMath.Integrate_Entire_Site(GroupID, Depth_, Strength, Full_Intg)
+                     xDeclare.cMath.Integrate_Entire_Site(GroupID, Depth, Strength, Full_Intg)
                   Case Else
                      ReDim xDeclare.IntgInfo(1, 4)
                End Select
@@ -3299,19 +3275,19 @@ Exit_Sub:
 
       Dim ij As Integer
       Dim Sx, Sy, x1, y1, k As Integer
-      Dim qx, qy, q5, v5, qtot As Double
+      Dim qx, qy, Q_Boussinesq, Q_Westergaard, Q_2to1 As Double
       Footprint = False
       ' ij is the depth below the level of IntgInfo(1,0), in mesh units. For loads, points above
       ' that level return all zeros. Excavations, marked by iz greater than 0, are always
       ' evaluated.
       ij = Z - xDeclare.IntgInfo(1, 0).Z
-      Dim exceeds_footprint As Boolean = False
-      Dim within_footprint As Boolean = True
+      Dim Is_Excavation As Boolean = False
+      Dim Not_Below_Level As Boolean = True
       'iz is nonzero only when called for excavations
 
-      If iz > 0 Then exceeds_footprint = True
-      If ij > 0 Then within_footprint = False
-      If ((exceeds_footprint = False) And (ij < 0)) Then
+      If iz > 0 Then Is_Excavation = True
+      If ij > 0 Then Not_Below_Level = False
+      If ((Is_Excavation = False) And (ij < 0)) Then
       Else
          ' Integer division by 100 turns hundred-thousandths into thousandths, the scale of X and
          ' Y; for example, 250000 becomes 2500.
@@ -3386,16 +3362,16 @@ Exit_Sub:
                   ' For an excavation at a depth not below its level, the sub-area intensity in
                   ' row 1 is cleared. Inside the footprint the depth becomes 0; outside it, the
                   ' depth becomes half the point's depth in thousandths.
-                  If exceeds_footprint = True Then
+                  If Is_Excavation = True Then
                      'If within footprint, do not calculate influence of footprint itself
                      If Footprint = True Then
-                        If within_footprint = True Then
+                        If Not_Below_Level = True Then
                            xDeclare.IntgInfo(nInt, 1).Qo = 0
                            ij = 0
                         End If
                      Else
                         'For points outside footprint set ij to half of depth
-                        If within_footprint = True Then
+                        If Not_Below_Level = True Then
                            xDeclare.IntgInfo(nInt, 1).Qo = 0
                            ij = Z \ 2 \ 100
                         End If
@@ -3419,22 +3395,22 @@ Exit_Sub:
                            y2 = y2 + qy * S(k)
                         Next k
                      End If
-                     q5 += xDeclare.IntgInfo(nInt, 1).Qo * x2
-                     v5 += xDeclare.IntgInfo(nInt, 1).Qo * y2
+                     Q_Boussinesq += xDeclare.IntgInfo(nInt, 1).Qo * x2
+                     Q_Westergaard += xDeclare.IntgInfo(nInt, 1).Qo * y2
 
                      x2 = 0
                      ' The 2:1 value is computed once, for the first sub-area, using the intensity
                      ' in IntgInfo(0,0).
                      If Include_2to1 And nInt = 1 Then
                         Call xDeclare.cMath.zCalc_Influence_Factor_2To1(0, X, Y, ij, x2)
-                        qtot = xDeclare.IntgInfo(0, 0).Qo * x2
+                        Q_2to1 = xDeclare.IntgInfo(0, 0).Qo * x2
                      End If
                   ElseIf (ij = 0) Then
                      'Stress due to surface load
                      If Footprint = True Then
-                        If Include_Boussinesq = True Then q5 = xDeclare.IntgInfo(nInt, 1).Qo
-                        If Include_Westergaard = True Then v5 = xDeclare.IntgInfo(nInt, 1).Qo
-                        If Include_2to1 = True Then qtot = xDeclare.IntgInfo(nInt, 1).Qo
+                        If Include_Boussinesq = True Then Q_Boussinesq = xDeclare.IntgInfo(nInt, 1).Qo
+                        If Include_Westergaard = True Then Q_Westergaard = xDeclare.IntgInfo(nInt, 1).Qo
+                        If Include_2to1 = True Then Q_2to1 = xDeclare.IntgInfo(nInt, 1).Qo
                         Exit For
                      End If
                   End If
@@ -3449,22 +3425,22 @@ Exit_Sub:
             q = xDeclare.IntgInfo(1, 0).Qo
             If q <> 0 Then
                Footprint = True
-               If exceeds_footprint = True Then
-                  If within_footprint = True Then
+               If Is_Excavation = True Then
+                  If Not_Below_Level = True Then
                      q = 0
                   End If
                End If
 
-               If Include_Boussinesq = True Then q5 = q
-               If Include_Westergaard = True Then v5 = q
-               If Include_2to1 = True Then qtot = q
+               If Include_Boussinesq = True Then Q_Boussinesq = q
+               If Include_Westergaard = True Then Q_Westergaard = q
+               If Include_2to1 = True Then Q_2to1 = q
             End If
 
          End If
 
-         result(1) = q5
-         result(2) = v5
-         result(3) = qtot
+         result(1) = Q_Boussinesq
+         result(2) = Q_Westergaard
+         result(3) = Q_2to1
       End If
       Return result
    End Function
