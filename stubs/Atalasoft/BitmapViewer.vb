@@ -8,7 +8,7 @@ Imports System.Windows.Forms
 Namespace Atalasoft.Imaging.WinControls
 
     ''' <summary>
-    ''' Only the values 1 and 2 are used by the program; 2 shows each scroll bar when the zoomed
+    ''' Only Always and Auto are used by the program; Auto shows each scroll bar when the zoomed
     ''' image does not fit.
     ''' </summary>
     Public Enum ScrollBarVisibility
