@@ -118,7 +118,7 @@ Public Class frmChart
         Me.Location = New Point(FormLeft, FormTop)
 
         ' A saved state of 2 restores the window maximized; every other value opens it normal.
-        If FormState = 2 Then
+        If FormState = FormWindowState.Maximized Then
             Me.WindowState = FormWindowState.Maximized
         Else
             Me.WindowState = FormWindowState.Normal

@@ -95,7 +95,7 @@ Public Class frmOutput
         Me.StartPosition = FormStartPosition.Manual
         Me.Location = New System.Drawing.Point(X_Pos, Y_Pos)
         ' Only a stored value of 2 maximizes the window; any other value restores it to normal.
-        If State = 2 Then
+        If State = FormWindowState.Maximized Then
             Me.WindowState = FormWindowState.Maximized
         Else
             Me.WindowState = FormWindowState.Normal
