@@ -752,7 +752,7 @@ Public Class frmCad
 
         ' Declare Variables...
         Dim Information As String = Me.Text & vbTab & vbTab & _
-                                     cVariables.Get_Base_Variable(101, 100, 0, 1)
+                                     cVariables.Get_Base_Variable(kProj_Name, kGroup_Info, 0, 1)
         ' The code reads the array as: 0 printer name, 1 to 4 the left, right, top and bottom
         ' margins, 5 landscape, 6 paper name, 7 source name.
         Dim PrinterArray() As String = cPrinting.Get_Printer_Settings()

@@ -640,7 +640,7 @@ Public Class frmChart
         Dim Head As String = ""
         If Len(Hdr(0)) > 0 Then Head = Hdr(0)
         If Len(Hdr(1)) > 0 Then Head &= vbLf & Hdr(1)
-        Dim ProjName As String = cVariables.Get_Base_Variable(kProj_Name, 100, 0, 1)
+        Dim ProjName As String = cVariables.Get_Base_Variable(kProj_Name, kGroup_Info, 0, 1)
         If Len(ProjName) > 0 Then Head &= vbLf & ProjName
 
         cChart.Header.Style.Font = New Font(FontName, 12, FontStyle.Bold)
@@ -700,7 +700,7 @@ Public Class frmChart
             Case 8
                 ' Base variable kTime_Scale picks the time unit; any value other than "Days" or
                 ' "Months" is shown as years.
-                Select Case cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
+                Select Case cVariables.Get_Base_Variable(kTime_Scale, kGroup_Settings, 0, 1)
                     Case "Days" : XAxisText = "Time (days)"
                     Case "Months" : XAxisText = "Time (months)"
                     Case Else : XAxisText = "Time (years)"

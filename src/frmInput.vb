@@ -717,7 +717,7 @@ Public Class frmInput
         Dim Title_Old As String = Me.Text
 
         'Get Group Label - Fourth Sublayer for now
-        Dim Group_Label As String = cVariables.Get_Base_Variable(101, 100, 0, 1)
+        Dim Group_Label As String = cVariables.Get_Base_Variable(kProj_Name, kGroup_Info, 0, 1)
         ' The title goes into column 7, the first cell of the merged header range, so it spans the
         ' value columns.
         Dim Title_New As String = Title_Old & " - " & Group_Label

@@ -360,7 +360,7 @@ Public Class frmOutput
                 HasMethod = True
                 ' The value read here selects the unit label written to the header cell at row 4,
                 ' column 1; any other value leaves that cell as built from OutputInfo.
-                Select Case cVariables.Get_Base_Variable(kTime_Scale, 110, 0, 1)
+                Select Case cVariables.Get_Base_Variable(kTime_Scale, kGroup_Settings, 0, 1)
                     Case "Days"
                         grid(4, 1) = "(days)"
                     Case "Months"
@@ -426,7 +426,7 @@ Public Class frmOutput
         '*********************************************************************************
         Dim Title As String = Me.Text
 
-        Dim Footer_Text As String = cVariables.Get_Base_Variable(kProj_Name, 100, 0, 1)
+        Dim Footer_Text As String = cVariables.Get_Base_Variable(kProj_Name, kGroup_Info, 0, 1)
         Dim Footer_Left As String = Title & " - " & Footer_Text
 
         ' The hidden title row gets the window title and footer text and is shown only for the
