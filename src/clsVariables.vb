@@ -230,6 +230,16 @@ Public Class clsVariables
 
                 End If
 
+            '--------------------------------------------------------------------
+            ' MESH POINTS FORM
+            '--------------------------------------------------------------------
+            Case kMesh_Z
+                New_ArrayID = cMesh_Action.Sort_MeshZ_By_Depth(ArrayID, GroupID)
+                If New_ArrayID > 0 Then
+                    frmMeshZ.Refresh_Form(True)
+                    frmMeshZ.Set_Focus(kMesh_Z, New_ArrayID)
+                End If
+
         End Select
 
         '------------------------------------------------------------------------

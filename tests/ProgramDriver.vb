@@ -358,6 +358,22 @@ Public MustInherit Class ProgramDriver
         Return Path.Combine(Work_Folder, Name)
     End Function
 
+    ''' <summary>
+    ''' Row and value column of VarID in an input window: columns 3 to 6 hold the variables of
+    ''' value columns 8 to 11, the ArrayID column the record ("1.", or empty).
+    ''' </summary>
+    Friend Function Find_Cell(ByVal Window As frmInput, ByVal VarID As Integer, ByVal ArrayID As Integer, ByRef g As C1.Win.C1FlexGrid.C1FlexGrid) As Integer()
+        g = CType(GetType(frmInput).GetField("_grid", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Window), C1.Win.C1FlexGrid.C1FlexGrid)
+        Dim Key As String = If(ArrayID > 0, ArrayID & ".", "")
+        For r As Integer = g.Rows.Fixed To g.Rows.Count - 1
+            If CStr(g(r, "ArrayID")) <> Key Then Continue For
+            For c As Integer = 3 To 6
+                If Val(CStr(g(r, c))) = VarID Then Return New Integer() {r, c + 5}
+            Next
+        Next
+        Throw New Exception("the window shows no cell for variable " & VarID & " (" & ArrayID & ")")
+    End Function
+
 #End Region
 
 #Region "Scenarios"

@@ -69,6 +69,11 @@ Public Class ShellTests
     End Sub
 
     <Fact>
+    Public Sub Depths_Typed_Out_Of_Order_Are_Sorted_With_Their_Names()
+        Run("Sort_Depths")
+    End Sub
+
+    <Fact>
     Public Sub Add_Copy_Paste_And_Delete_Change_Tree_And_Data()
         Run("Add_Copy_Paste_Delete")
     End Sub
@@ -172,8 +177,8 @@ Public Class ShellDriver
                   End Function)
     End Function
 
-    Private Function Get_Value(ByVal VarID As Integer, ByVal GroupID As Integer) As String
-        Return UI(Function() xDeclare.cVariables.Get_Base_Variable(VarID, GroupID, 0, 1))
+    Private Function Get_Value(ByVal VarID As Integer, ByVal GroupID As Integer, Optional ByVal ArrayID As Integer = 0) As String
+        Return UI(Function() xDeclare.cVariables.Get_Base_Variable(VarID, GroupID, ArrayID, 1))
     End Function
 
     ''' <summary>
@@ -273,6 +278,43 @@ Public Class ShellDriver
         Type_Keys(xDeclare.frmSettings, xDeclare.kDrain_Period, "3" & vbCr)
         Assert.Equal(3.0, Val(UI(Function() Shown_Value(xDeclare.frmSettings, xDeclare.kDrain_Period))))
         Assert.False(UI(Function() xDeclare.cMainMenu.MenuBar.Items.Cast(Of ToolStripMenuItem).Any(Function(m) m.DropDown.Visible)), "a menu is open")
+    End Sub
+
+    ' Each depth, with its name, goes into a record inserted below the last one: 8, then 3, then
+    ' 12. The table keeps them by depth, each name moving with its depth, and the focus follows
+    ' the depth just typed. A single depth, and one already in order, stay where they are.
+    Private Sub Sort_Depths()
+        Fresh_Project()
+        Dim Group As Integer = Groups_Of("frmMeshZ")(0)
+        Select_Group(Group)
+        Dim Typed(,) As String = {{"8", "Sand mid"}, {"3", "Clay mid"}, {"12", "Till top"}}
+        Dim Focus() As String = {"1.", "1.", "3."}
+        For k As Integer = 1 To 3
+            Dim Record As Integer = k
+            UI(Sub()
+                   If Record > 1 Then
+                       Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Nothing
+                       Dim Cell() As Integer = Find_Cell(xDeclare.frmMeshZ, xDeclare.kMesh_Z, Record - 1, g)
+                       g.Select(Cell(0), Cell(1), Cell(0), Cell(1))
+                       CType(GetType(frmInput).GetField("ToolButtons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(xDeclare.frmMeshZ), ToolStripButton())(1).PerformClick()
+                   End If
+                   Type_Into(xDeclare.frmMeshZ, xDeclare.kMesh_Z_Name, Typed(Record - 1, 1), Record)
+                   Type_Into(xDeclare.frmMeshZ, xDeclare.kMesh_Z, Typed(Record - 1, 0), Record)
+               End Sub)
+            ' The current cell is the depth (value column 8) of the record that holds it now.
+            Assert.Equal(Focus(k - 1) & " 8", UI(Function()
+                                                     Dim g = Input_Grid(xDeclare.frmMeshZ)
+                                                     Return CStr(g(g.Row, "ArrayID")) & " " & g.Col
+                                                 End Function))
+        Next
+        Dim Stored As String = "", Shown As String = ""
+        For k As Integer = 1 To 3
+            Dim Record As Integer = k
+            Stored &= Get_Value(xDeclare.kMesh_Z, Group, Record) & " " & Get_Value(xDeclare.kMesh_Z_Name, Group, Record) & "|"
+            Shown &= UI(Function() Shown_Value(xDeclare.frmMeshZ, xDeclare.kMesh_Z, Record) & " " & Shown_Value(xDeclare.frmMeshZ, xDeclare.kMesh_Z_Name, Record)) & "|"
+        Next
+        Assert.Equal("3 Clay mid|8 Sand mid|12 Till top|", Stored)
+        Assert.Equal("3.00 Clay mid|8.00 Sand mid|12.00 Till top|", Shown)
     End Sub
 
     Private Sub Add_Copy_Paste_Delete()
@@ -499,14 +541,15 @@ Public Class ShellDriver
 #Region "Input windows"
 
     ''' <summary>
-    ''' Types Text into the value cell (column 9) of VarID in an input window, as the user does: the cell is
-    ''' selected, F2 opens its editor, the text goes in and the edit is finished, so the window's own
+    ''' Types Text into the value cell (column 9, or VarID's column in record ArrayID) of VarID in an
+    ''' input window, as the user does: the cell is selected, F2 opens its editor, the text goes in and the edit is finished, so the window's own
     ''' validation stores it.
     ''' </summary>
-    Private Sub Type_Into(ByVal Window As frmInput, ByVal VarID As Integer, ByVal Text As String)
+    Private Sub Type_Into(ByVal Window As frmInput, ByVal VarID As Integer, ByVal Text As String, Optional ByVal ArrayID As Integer = 0)
         Dim g = Input_Grid(Window)
-        Dim Row As Integer = Row_Of(g, VarID)
-        g.Select(Row, 9, Row, 9)
+        Dim Cell() As Integer
+        If ArrayID > 0 Then Cell = Find_Cell(Window, VarID, ArrayID, g) Else Cell = New Integer() {Row_Of(g, VarID), 9}
+        g.Select(Cell(0), Cell(1), Cell(0), Cell(1))
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, New Object() {New KeyEventArgs(Keys.F2)})
         If g.Editor Is Nothing Then Throw New Exception("no editor opened on variable " & VarID)
         g.Editor.Text = Text
@@ -540,9 +583,11 @@ Public Class ShellDriver
     ''' <summary>
     ''' The text the window shows for VarID.
     ''' </summary>
-    Private Function Shown_Value(ByVal Window As frmInput, ByVal VarID As Integer) As String
+    Private Function Shown_Value(ByVal Window As frmInput, ByVal VarID As Integer, Optional ByVal ArrayID As Integer = 0) As String
         Dim g = Input_Grid(Window)
-        Return g.GetDataDisplay(Row_Of(g, VarID), 9)
+        If ArrayID = 0 Then Return g.GetDataDisplay(Row_Of(g, VarID), 9)
+        Dim Cell() As Integer = Find_Cell(Window, VarID, ArrayID, g)
+        Return g.GetDataDisplay(Cell(0), Cell(1))
     End Function
 
     Private Function Input_Grid(ByVal Window As frmInput) As C1.Win.C1FlexGrid.C1FlexGrid
